@@ -8,7 +8,7 @@ Partial Public Class CustomBitmapClass
     ''' predrawn means the bitmap already holds hex art, so clearing and line drawing are skipped.
     ''' humanplayer selects whose fog view is shown, and showflag adds an owner sprite to VP hexes.
     ''' </summary>
-    Sub MakeMiniMap(ByVal tempBmp As Bitmap, ByVal bwidth As Integer, ByVal bheight As Integer, ByVal alsounits As Boolean, Optional ByVal realhex As Boolean = False, Optional ByVal alsoshading As Boolean = True, Optional ByVal predrawn As Boolean = False, Optional ByVal humanplayer As Integer = -1, Optional showflag As Boolean = False)
+    Sub MakeMiniMap(ByVal tempBmp As Bitmap, ByVal bwidth As Integer, ByVal bheight As Integer, Optional ByVal alsounits As Boolean = False, Optional ByVal realhex As Boolean = False, Optional ByVal alsoshading As Boolean = True, Optional ByVal predrawn As Boolean = False, Optional ByVal humanplayer As Integer = -1, Optional showflag As Boolean = False)
 
 
         Dim tempcolour As Color

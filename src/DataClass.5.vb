@@ -259,7 +259,7 @@ Partial Public Class DataClass
             Next xcounter
         Next mnr
 
-        For counter = 0 To RegimeCounter - 1
+        For counter = 0 To RegimeCounter
             RegimeObj(counter).Removeregime(nr)
         Next counter
         If RegimeCounter <> -1 Then ReDim Preserve RegimeObj(RegimeCounter)

@@ -71,7 +71,7 @@ Partial Public Class DataClass
         Dim SPOrg(,,) As Object
 
         For rc = 0 To RegimeCounter
-            ReDim RegimeObj(rc).SProd(ItemTypeCounter, Round + 1)
+            ReDim Preserve RegimeObj(rc).SProd(ItemTypeCounter, Round + 1)
             ReDim Preserve RegimeObj(rc).SASProdLost(ItemTypeCounter)
         Next
 
@@ -184,21 +184,22 @@ Partial Public Class DataClass
     End Sub
     ''' <summary>
     ''' Regimes hold cards as indices in their ActionCard list. A non-negative Newnr rewrites
-    ''' matching entries in place. A Newnr of -1 hands Oldnr to the regime's own RemoveActionCard
-    ''' instead of leaving -1 in the list.
+    ''' matching entries in place. A Newnr of -1 removes each hand slot holding Oldnr through the
+    ''' regime's own RemoveActionCard instead of leaving -1 in the list; the slots are walked from
+    ''' the top, so a removal never shifts a slot that is still to be checked.
     ''' </summary>
     Public Sub ChangeActionCardNr(ByVal Oldnr As Integer, ByVal Newnr As Integer)
         Dim c1 As Integer
         Dim c2 As Integer
 
         For c1 = 0 To RegimeCounter
-            For c2 = 0 To RegimeObj(c1).ActionCardCounter
+            For c2 = RegimeObj(c1).ActionCardCounter To 0 Step -1
                 If Newnr > -1 Then
                     If RegimeObj(c1).ActionCard(c2) = Oldnr Then
                         RegimeObj(c1).ActionCard(c2) = Newnr
                     End If
-                Else
-                    RegimeObj(c1).RemoveActionCard(Oldnr)
+                ElseIf RegimeObj(c1).ActionCard(c2) = Oldnr Then
+                    RegimeObj(c1).RemoveActionCard(c2)
                 End If
             Next
         Next

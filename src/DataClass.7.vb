@@ -334,7 +334,7 @@ Partial Public Class DataClass
                 ReDim RegimeSlotNato(LocTypeGroup1 - 1)
             End Try
             Try
-                GameSlotNato = info.GetValue("RegimeSlotnato", GameSlotNato.GetType())
+                GameSlotNato = info.GetValue("GameSlotNato", GameSlotNato.GetType())
             Catch
                 ReDim GameSlotNato(LocTypeGroup1 - 1)
             End Try
@@ -392,7 +392,7 @@ Partial Public Class DataClass
 
             RegimeSlotShow2 = info.GetValue("RegimeSlotShow2", RegimeSlotShow2.GetType())
             RegimeSlotNato = info.GetValue("RegimeSlotnato", RegimeSlotNato.GetType())
-            GameSlotNato = info.GetValue("RegimeSlotnato", GameSlotNato.GetType())
+            GameSlotNato = info.GetValue("GameSlotNato", GameSlotNato.GetType())
 
             GameSlotShow = info.GetValue("GameSlotShow", GameSlotShow.GetType())
 
@@ -488,7 +488,7 @@ Partial Public Class DataClass
         WheaterColor = info.GetValue("WheaterColor", WheaterColor.GetType())
 
         Designer = info.GetString("Designer")
-        Designer = info.GetString("Designer2")
+        Designer2 = info.GetString("Designer2")
 
         MasterfileReadPeople = info.GetBoolean("MasterfileReadPeople")
         Try

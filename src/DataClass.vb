@@ -264,6 +264,7 @@ Partial Public Class DataClass
         Round = 0
         Turn = 0
         Version = CONSTVERSION
+        Product = 1
 
         'Add general terrain information
         LandscapeTypeCounter = 1

@@ -375,7 +375,7 @@ Public Class Form1
                 End If
             End If
             If m.NewScreen = 3 Then Screeny = New PlayScreenClass(Game, Me)
-            If m.NewScreen = 11 Then Screeny = New PlayScreenClass2(Game, Me)
+            If m.NewScreen = 11 Then Screeny = New PlayScreenClass(Game, Me)
             ' The value of rule variable 839 selects alternative constructors or classes for
             ' screens 4, 6 and 8. The same selection appears in every input and timer handler, and
             ' all copies must be kept in step.
@@ -386,9 +386,9 @@ Public Class Form1
             End If
             If m.NewScreen = 5 Then Screeny = New CombatScreenClass(Game)
             If Game.Data.RuleVar(839) = 1 Then
-                If m.NewScreen = 6 Then Screeny = New HistoryScreenClass2(Game, Me)
+                If m.NewScreen = 6 Then Screeny = New EntertainmentScreenClass(Game)
             Else
-                If m.NewScreen = 6 Then Screeny = New HistoryScreenClass(Game)
+                If m.NewScreen = 6 Then Screeny = New EntertainmentScreenClass(Game)
             End If
             If m.NewScreen = 7 Then Screeny = New EventScreenClass(Game, Me)
             If Game.Data.RuleVar(839) = 1 Then
@@ -488,7 +488,7 @@ Public Class Form1
                 End If
             End If
             If m.NewScreen = 3 Then Screeny = New PlayScreenClass(Game, Me)
-            If m.NewScreen = 11 Then Screeny = New PlayScreenClass2(Game, Me)
+            If m.NewScreen = 11 Then Screeny = New PlayScreenClass(Game, Me)
             If Game.Data.RuleVar(839) = 1 Then
                 If m.NewScreen = 4 Then Screeny = New GameLoopScreenClass(Game, Me, True)
             Else
@@ -496,9 +496,9 @@ Public Class Form1
             End If
             If m.NewScreen = 5 Then Screeny = New CombatScreenClass(Game)
             If Game.Data.RuleVar(839) = 1 Then
-                If m.NewScreen = 6 Then Screeny = New HistoryScreenClass2(Game, Me)
+                If m.NewScreen = 6 Then Screeny = New EntertainmentScreenClass(Game)
             Else
-                If m.NewScreen = 6 Then Screeny = New HistoryScreenClass(Game)
+                If m.NewScreen = 6 Then Screeny = New EntertainmentScreenClass(Game)
             End If
             If m.NewScreen = 7 Then Screeny = New EventScreenClass(Game, Me)
             If Game.Data.RuleVar(839) = 1 Then
@@ -616,7 +616,7 @@ Public Class Form1
                 End If
             End If
             If m.NewScreen = 3 Then Screeny = New PlayScreenClass(Game, Me)
-            If m.NewScreen = 11 Then Screeny = New PlayScreenClass2(Game, Me)
+            If m.NewScreen = 11 Then Screeny = New PlayScreenClass(Game, Me)
             If Game.Data.RuleVar(839) = 1 Then
                 If m.NewScreen = 4 Then Screeny = New GameLoopScreenClass(Game, Me, True)
             Else
@@ -624,9 +624,9 @@ Public Class Form1
             End If
             If m.NewScreen = 5 Then Screeny = New CombatScreenClass(Game)
             If Game.Data.RuleVar(839) = 1 Then
-                If m.NewScreen = 6 Then Screeny = New HistoryScreenClass2(Game, Me)
+                If m.NewScreen = 6 Then Screeny = New EntertainmentScreenClass(Game)
             Else
-                If m.NewScreen = 6 Then Screeny = New HistoryScreenClass(Game)
+                If m.NewScreen = 6 Then Screeny = New EntertainmentScreenClass(Game)
             End If
             If m.NewScreen = 7 Then Screeny = New EventScreenClass(Game, Me)
             If Game.Data.RuleVar(839) = 1 Then
@@ -695,7 +695,7 @@ Public Class Form1
                 End If
             End If
             If m.NewScreen = 3 Then Screeny = New PlayScreenClass(Game, Me)
-            If m.NewScreen = 11 Then Screeny = New PlayScreenClass2(Game, Me)
+            If m.NewScreen = 11 Then Screeny = New PlayScreenClass(Game, Me)
             If Game.Data.RuleVar(839) = 1 Then
                 If m.NewScreen = 4 Then Screeny = New GameLoopScreenClass(Game, Me, True)
             Else
@@ -703,9 +703,9 @@ Public Class Form1
             End If
             If m.NewScreen = 5 Then Screeny = New CombatScreenClass(Game)
             If Game.Data.RuleVar(839) = 1 Then
-                If m.NewScreen = 6 Then Screeny = New HistoryScreenClass2(Game, Me)
+                If m.NewScreen = 6 Then Screeny = New EntertainmentScreenClass(Game)
             Else
-                If m.NewScreen = 6 Then Screeny = New HistoryScreenClass(Game)
+                If m.NewScreen = 6 Then Screeny = New EntertainmentScreenClass(Game)
             End If
             If m.NewScreen = 7 Then Screeny = New EventScreenClass(Game, Me)
             If Game.Data.RuleVar(839) = 1 Then
@@ -882,7 +882,7 @@ Public Class Form1
                 End If
             End If
             If m.NewScreen = 3 Then Screeny = New PlayScreenClass(Game, Me)
-            If m.NewScreen = 11 Then Screeny = New PlayScreenClass2(Game, Me)
+            If m.NewScreen = 11 Then Screeny = New PlayScreenClass(Game, Me)
             If Game.Data.RuleVar(839) = 1 Then
                 If m.NewScreen = 4 Then Screeny = New GameLoopScreenClass(Game, Me, True)
             Else
@@ -890,9 +890,9 @@ Public Class Form1
             End If
             If m.NewScreen = 5 Then Screeny = New CombatScreenClass(Game)
             If Game.Data.RuleVar(839) = 1 Then
-                If m.NewScreen = 6 Then Screeny = New HistoryScreenClass2(Game, Me)
+                If m.NewScreen = 6 Then Screeny = New EntertainmentScreenClass(Game)
             Else
-                If m.NewScreen = 6 Then Screeny = New HistoryScreenClass(Game)
+                If m.NewScreen = 6 Then Screeny = New EntertainmentScreenClass(Game)
             End If
             If m.NewScreen = 7 Then Screeny = New EventScreenClass(Game, Me)
             If Game.Data.RuleVar(839) = 1 Then

@@ -134,9 +134,9 @@ Public Class PlayScreenClass
             ' Resetting CameFrom here has the same purpose as in the production branch.
             Game.EditObj.CameFrom = -1
         Else
-            ' Default arrival: the lower slot gets the PlayExtraWindowClass panel at full 1024
+            ' Default arrival: the lower slot gets the PlayExtraWindowClass2 panel at full 1024
             ' width, and CameFrom is left unchanged.
-            WDown = AddWindow(New PlayExtraWindowClass(tgame, OwnBackground, OffSetX, Game.ScreenHeight - 200), OffSetX, Game.ScreenHeight - 200, 1024, 200)
+            WDown = AddWindow(New PlayExtraWindowClass2(tgame, OwnBackground, OffSetX, Game.ScreenHeight - 200), OffSetX, Game.ScreenHeight - 200, 1024, 200)
             WLeft = AddWindow(New PlayMainWindowClass(tgame, 0), Game.ScreenWidth - 220, 0, 220, Game.ScreenHeight - 245)
 
             If Game.Data.RuleVar(808) = 0 Then
@@ -379,7 +379,7 @@ Public Class PlayScreenClass
                                     End If
 
                                     If WR.CommandData(i2) = 20 Then
-                                        WDown = AddWindow(New PlayExtraWindowClass(Game, OwnBackground, OffSetX, Game.ScreenHeight - 200), OffSetX, Game.ScreenHeight - 200, 1024, 200)
+                                        WDown = AddWindow(New PlayExtraWindowClass2(Game, OwnBackground, OffSetX, Game.ScreenHeight - 200), OffSetX, Game.ScreenHeight - 200, 1024, 200)
                                     End If
                                     If WR.CommandData(i2) = 45 Then
                                         WDown = AddWindow(New PrefsWindowClass(Game, OwnBackground, OffSetX, Game.ScreenHeight - 200), OffSetX, Game.ScreenHeight - 200, 1024, 200)
@@ -794,7 +794,7 @@ Public Class PlayScreenClass
                             End If
 
                             If WR.CommandData(i2) = 20 Then
-                                WDown = AddWindow(New PlayExtraWindowClass(Game, OwnBackground, OffSetX, Game.ScreenHeight - 200), OffSetX, Game.ScreenHeight - 200, 1024, 200)
+                                WDown = AddWindow(New PlayExtraWindowClass2(Game, OwnBackground, OffSetX, Game.ScreenHeight - 200), OffSetX, Game.ScreenHeight - 200, 1024, 200)
                             End If
                             If WR.CommandData(i2) = 45 Then
                                 WDown = AddWindow(New PrefsWindowClass(Game, OwnBackground, OffSetX, Game.ScreenHeight - 200), OffSetX, Game.ScreenHeight - 200, 1024, 200)
