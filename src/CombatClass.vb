@@ -99,7 +99,7 @@ Public Class CombatClass
         TargetY = target.y
         TargetMap = target.map
         CombatKind = kind
-        AttackType = attacktype
+        Me.AttackType = attacktype
         AttList = New UnitList
         DefList = New UnitList
         PartCounter = -1
@@ -177,12 +177,12 @@ Public Class CombatClass
     ''' <summary>
     ''' Fire score of one individual of part p against part t: the type's attack score against the
     ''' target's unit group (AttackPower when attacking, AttackPowerDef when defending, AttackArt for
-    ''' artillery strikes), scaled by readiness, experience, morale, the landscape attack modifier
-    ''' and the counter attack rules 101-104.
+    ''' artillery strikes), scaled by readiness, experience, morale, the landscape attack modifier,
+    ''' a river between attacker and hex and the counter attack rules 101-104.
     ''' </summary>
     Private Function FireScore(ByVal p As Integer, ByVal t As Integer, ByVal lt As Integer) As Single
-        Dim st, tt As Integer
-        Dim s As Single
+        Dim st, tt, d As Integer
+        Dim s, pen As Single
         st = game.Data.SFObj(PartSF(p)).Type
         tt = game.Data.SFObj(PartSF(t)).Type
         If PartAttacker(p) Then
@@ -192,6 +192,21 @@ Public Class CombatClass
                 s = game.Data.SFTypeObj(st).AttackPower(game.Data.SFTypeObj(tt).UnitGroup)
             End If
             s = s * game.Data.SFTypeObj(st).CombatModAtt(lt)
+            ' Attacking across a river on the hex's side costs the river's AttackPenalty for the
+            ' shooter's unit group (as NewAIClass.GetRiverMod reckons it), times RuleVar(5) over a
+            ' bridge.
+            If Not IsStrike() Then
+                d = game.HandyFunctionsObj.HexFacing(TargetX, TargetY, TargetMap, game.Data.UnitObj(PartUnit(p)).X, game.Data.UnitObj(PartUnit(p)).Y, TargetMap)
+                If d > 0 Then
+                    With game.Data.MapObj(TargetMap).HexObj(TargetX, TargetY)
+                        If .RiverType(d - 1) > -1 Then
+                            pen = game.Data.RiverTypeObj(.RiverType(d - 1)).AttackPenalty(game.Data.SFTypeObj(st).UnitGroup)
+                            If .Bridge(d - 1) Then pen = pen * game.Data.RuleVar(5)
+                            s = s * (1 - pen)
+                        End If
+                    End With
+                End If
+            End If
             If game.Data.LandscapeTypeObj(lt).IsSea Or AttackType = 12 Or IsStrike() Then
                 s = s * game.Data.RuleVar(103)
             Else
@@ -387,6 +402,13 @@ Public Class CombatClass
             hx.PowerPointsKilled(DefReg) += ppAtt
         End If
 
+        ' Where each fighting unit stood, for working out recon and ZOC afresh once losses are taken.
+        Dim spots As New SimpleList
+        For p = 0 To PartCounter
+            unr = PartUnit(p)
+            If game.Data.UnitObj(unr).X > -1 Then spots.Add(game.Data.UnitObj(unr).Regime, 0, game.Data.UnitObj(unr).X, game.Data.UnitObj(unr).Y, game.Data.UnitObj(unr).Map, 0, 0, True)
+        Next
+
         ' Sub-formations at Qty 0 go, then units left without any; both from the highest number
         ' down, because removal renumbers everything above.
         For p = 0 To PartCounter
@@ -437,6 +459,12 @@ Public Class CombatClass
                 End If
             End If
         End If
+
+        ' The losses shrank (or ended) the units' recon and ZOC, which removal alone can't take
+        ' off the map once their sub-formations are gone.
+        For i = 0 To spots.Counter
+            game.HandyFunctionsObj.SetHexReconAndZOCAround(spots.Data1(i), spots.Data2(i), spots.Data3(i), spots.Id(i))
+        Next
 
         ' History: one step for the battle hex with the losses and attack directions, plus the
         ' hexes that lost units.

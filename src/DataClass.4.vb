@@ -330,9 +330,9 @@ Partial Public Class DataClass
             ' zeros.
             Dim k(SFTypeCounter, Round + 1), b(SFTypeCounter, Round + 1), bb(SFTypeCounter, Round + 1), V(SFTypeCounter) As Object
             For w = 0 To RegimeCounter
-                ' The old number of types is read from the upper bound of SProd's first dimension,
+                ' The old number of types is read from the upper bound of SKills's first dimension,
                 ' because the statistics arrays are still at their old size here.
-                For z = 0 To RegimeObj(w).SProd.GetUpperBound(0)
+                For z = 0 To RegimeObj(w).SKills.GetUpperBound(0)
                     For x = 0 To Round + 1
                         k(z, x) = RegimeObj(w).SKills(z, x)
                         b(z, x) = RegimeObj(w).SLoss(z, x)

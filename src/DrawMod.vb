@@ -111,10 +111,11 @@ Public Module DrawMod
     End Sub
 
     ''' <summary>
-    ''' Draws the outline of a rectangle with a pen of the given width.
+    ''' Draws the outline of a rectangle with a pen of the given width. Channels above 255 count as
+    ''' 255 (the mini map outlines units in the regime colour doubled).
     ''' </summary>
     Public Sub DrawRectangle(ByVal g As Graphics, ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal h As Integer, ByVal r As Integer, ByVal gg As Integer, ByVal b As Integer, ByVal a As Integer, Optional ByVal thickness As Integer = 1)
-        Using p As New Pen(Color.FromArgb(a, r, gg, b), thickness)
+        Using p As New Pen(Color.FromArgb(a, Math.Min(255, r), Math.Min(255, gg), Math.Min(255, b)), thickness)
             g.DrawRectangle(p, x, y, w, h)
         End Using
     End Sub

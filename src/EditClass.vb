@@ -227,7 +227,8 @@ Public Class EditClass
 
         Zoom = 0
         HexRasterOn = False
-        HideUnit = 0
+        ' DrawHex draws the units only when HideUnit is above 0 (1 counters, 2 NATO symbols).
+        HideUnit = 1
         HideAS = False
         SpreadUnit = True
         PrefShowFOW = True

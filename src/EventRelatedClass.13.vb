@@ -223,8 +223,8 @@ Partial Public Class EventRelatedClass
 
     Public Sub ExecChangeUnitRegime(ByVal dat1 As Integer, ByVal dat2 As Integer, ByVal dat3 As Integer, ByVal dat4 As Integer, ByVal datastring As String)
         'change the owner of a unit
-        Dim nx As Integer = dat2
-        Dim ny As Integer = dat3
+        Dim nx As Integer = game.Data.UnitObj(dat1).X
+        Dim ny As Integer = game.Data.UnitObj(dat1).Y
         Dim unr As Integer = dat1
         Dim oldreg As Integer
         Dim newreg As Integer

@@ -178,10 +178,9 @@ Public Class Form5
         End If
 
         ListBox3.Items.Clear()
-        ' One line per entry up to BestStrategy.Counter, labelled with the group name for index i.
-        ' The record found by FindNr with i as its first key holds the five area steps in
-        ' Data1..Data5, shown by area name.
-        For i = 0 To Game.NewAIObj.BestStrategy.Counter
+        ' One line per group, labelled with the group name for index i. The record found by FindNr
+        ' with i as its first key holds the five area steps in Data1..Data5, shown by area name.
+        For i = 0 To Game.NewAIObj.GroupCounter
             oldturn = Game.Data.Turn
             Game.Data.Turn = Game.EditObj.TempAIRegime
             EnemySignt = Game.NewAIObj.BestStrategy.FindNr(i, -1, -1, -1, -1, -1)

@@ -8,8 +8,8 @@ Imports System.IO
 Public Class GameClass
     Public Enum TheaterEnum
         Ground = 0
-        Air = 1
-        Water = 2
+        Water = 1
+        Air = 2
     End Enum
 
     Public Data As DataClass

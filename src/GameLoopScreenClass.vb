@@ -232,6 +232,8 @@ Public Class GameLoopScreenClass
                 .SLoss = GrowStat(.SLoss, Game.Data.SFTypeCounter)
                 .SPresent = GrowStat(.SPresent, Game.Data.SFTypeCounter)
                 .ExtraStat = GrowStat(.ExtraStat, 2)
+                ' Per type, not per round; AddSFType copies SASKilled with SKills's rows.
+                If .SASKilled.GetUpperBound(0) < Game.Data.SFTypeCounter Then ReDim Preserve .SASKilled(Game.Data.SFTypeCounter)
             End With
         Next
     End Sub

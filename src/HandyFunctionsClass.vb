@@ -1241,7 +1241,7 @@ Partial Public Class HandyFunctionsClass
     ''' <summary>
     ''' The cheapest-path search behind every prediction (see the section note). Hexes cost more than
     ''' maxap, further than maxdist steps, marked in blocked, or impassable are not reached. With
-    ''' stopatenemy hexes holding non-allied units can't be entered (not by air); with friendlyonly
+    ''' stopatenemy hexes holding seen non-allied units can't be entered (not by air); with friendlyonly
     ''' only own or allied hexes and unowned sea; with zocstops the path ends on a hex in enemy ZOC
     ''' unless friendly units stand there. With prognosis enemy units and ZOC are ignored. The search
     ''' ends early once the target hex is reached. Returns the reached hexes.
@@ -1357,7 +1357,9 @@ Partial Public Class HandyFunctionsClass
             End If
         End If
         If stopatenemy And theater <> 2 Then
-            If VisibleEnemyUnitsInHex(x, y, map, regnr, True, True, False) Then Return False
+            ' Only the enemies regnr can see: a move into unseen ones is stopped (ambushed) in
+            ' ProcessingClass.ExecuteMovement.
+            If VisibleEnemyUnitsInHex(x, y, map, regnr, False, True, False) Then Return False
         End If
         Return True
     End Function
@@ -1459,7 +1461,7 @@ Partial Public Class HandyFunctionsClass
 
     ''' <summary>
     ''' Predicts the reach of one move type for regnr from (x, y, map) within maxap: theater 0 land,
-    ''' 1 navy, 2 air, 99 supply. stopatenemy: hexes with non-allied units can't be entered;
+    ''' 1 navy, 2 air, 99 supply. stopatenemy: hexes with seen non-allied units can't be entered;
     ''' friendlyonly: only own and allied hexes (and unowned sea); zocstops: a path ends on a hex in
     ''' enemy ZOC without friendly units; noterritorycost: no APPenalty for entering foreign land;
     ''' moveredux: percent off every step; prognosis: enemy units and ZOC are ignored; the target
@@ -1690,6 +1692,8 @@ Partial Public Class HandyFunctionsClass
                 .SupplyKilled(r) += CInt(supplylost * share)
                 .PowerPointsKilled(r) += CInt(pp * share)
             End With
+            ' AddSFType grows SASKilled only after round 0, so it can be short of the types.
+            If game.Data.RegimeObj(r).SASKilled.GetUpperBound(0) < game.Data.SFTypeCounter Then ReDim Preserve game.Data.RegimeObj(r).SASKilled(game.Data.SFTypeCounter)
             game.Data.RegimeObj(r).SASKilled(game.Data.SFObj(lst.Data1(i)).Type) += CInt((supplylost + qty) * share)
         Next
         If friendreg > -1 Then

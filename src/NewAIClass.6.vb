@@ -510,7 +510,7 @@ Public Function GetGroupHQ(grp As Integer) As Integer
         For s = 0 To game.Data.UnitCounter
             If game.Data.UnitObj(s).PreDef = -1 Then
                 If game.Data.UnitObj(s).X > -1 And GetRegime(game.Data.UnitObj(s).Regime) = GetGameDataTurn Then
-                    If game.Data.UnitObj(s).Historical > -1 And (game.Data.HistoricalUnitObj(game.Data.UnitObj(s).Historical).TempAttack > -1 Or game.Data.HistoricalUnitObj(game.Data.UnitObj(s).Historical).TempDefend > -1) Then
+                    If game.Data.UnitObj(s).Historical > -1 AndAlso (game.Data.HistoricalUnitObj(game.Data.UnitObj(s).Historical).TempAttack > -1 Or game.Data.HistoricalUnitObj(game.Data.UnitObj(s).Historical).TempDefend > -1) Then
                         If game.Data.UnitObj(s).AIGroup = grp Then
                             Return s
                         End If

@@ -116,6 +116,8 @@ Partial Public Class ProcessingClass
         r.OK = True
 
         qty2 = 0
+        ' Priced before RemoveTroops can take sfnr out of the list.
+        Dim x As Integer = game.HandyFunctionsObj.CanUpgradeCost(sfnr, unr, qty)
         'began AddTroops2
         ug = game.Data.SFTypeObj(game.Data.SFObj(sfnr).Type).UpgradeToo
         ' The upgraded troops copy experience, readiness, morale, entrenchment, modifiers and move
@@ -145,7 +147,6 @@ Partial Public Class ProcessingClass
             qty, _
             game.Data.SFObj(sfnr).MoveType)
         'ended RemoveTroops
-        Dim x As Integer = game.HandyFunctionsObj.CanUpgradeCost(sfnr, unr, qty)
         ' With hq at -1, no supply is deducted.
         If hq > -1 Then game.Data.UnitObj(hq).Supply -= x
         Return r

@@ -267,7 +267,7 @@ Partial Public Class ProcessingClass
                         End If
 
                         If game.Data.UnitObj(ek).X >= 0 Then
-                            ' Air types (Theater 1) and SFs on a sea hex get at least RuleVar(44)
+                            ' Navy types (Theater 1) and SFs on a sea hex get at least RuleVar(44)
                             ' AP; SetAPToZero then overrides this with 0.
                             If (game.Data.SFTypeObj(game.Data.SFObj(z).Type).Theater = 1 Or game.Data.LandscapeTypeObj(game.Data.MapObj(game.Data.UnitObj(ek).Map).HexObj(game.Data.UnitObj(ek).X, game.Data.UnitObj(ek).Y).LandscapeType).IsSea) And game.Data.RuleVar(44) > game.Data.SFObj(z).Ap Then
                                 'if aircraft

@@ -250,7 +250,7 @@ Partial Public Class ProcessingClass
                                         x2 = Math.Ceiling(x2 * (1 - reduct))
                                         ShowEvent = (xp2 * (1 - reduct)) Mod 1
                                         If ShowEvent > 0 Then
-                                            If DrawMod.RandyNumber.Next / 100 > ShowEvent Then x2 = x2 - 1
+                                            If DrawMod.RandyNumber.Next(0, 100) / 100 > ShowEvent Then x2 = x2 - 1
                                         End If
                                         If 0 > x2 Then x2 = 0
                                         game.Data.SFObj(SFnr).Xp = x2

@@ -218,8 +218,12 @@ Public Class RegimeClass
         ReDim RegimeRel(regcounter)
         ReDim RegimeOffer(regcounter)
         ReDim ResField(rescounter)
-        ReDim SProd(data.ItemTypeCounter, data.Round + 1)
-        ReDim SASProdLost(data.ItemTypeCounter)
+        ' DataClass's constructor makes regime 0 before it sets ItemTypeCounter to -1; SProd's
+        ' item rows must match ItemTypeCounter, as AddItemType can only ReDim Preserve its rounds.
+        Dim items As Integer = data.ItemTypeCounter
+        If items > -1 AndAlso IsNothing(data.ItemTypeObj(items)) Then items = -1
+        ReDim SProd(items, data.Round + 1)
+        ReDim SASProdLost(items)
         ReDim SKills(data.SFTypeCounter, data.Round + 1)
         ReDim SLoss(data.SFTypeCounter, data.Round + 1)
         ReDim SPresent(data.SFTypeCounter, data.Round + 1)

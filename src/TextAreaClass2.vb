@@ -48,7 +48,8 @@ Public Class TextAreaClass2
     Private Function WrapText(ByVal g As Graphics) As String()
         Dim result(-1) As String
         Dim cnt As Integer = -1
-        Dim paragraphs() As String = Replace(OwnText, vbCrLf, vbLf).Split(vbLf)
+        ' String.Replace, not VB's Replace, which gives Nothing for an empty text.
+        Dim paragraphs() As String = ("" & OwnText).Replace(vbCrLf, vbLf).Split(vbLf)
         For Each para As String In paragraphs
             Dim words() As String = para.Split(" "c)
             Dim cur As String = ""
