@@ -46,8 +46,9 @@ End Sub
     Public Sub DoCheckSpecificEvent(ByVal enr As Integer, Optional ByVal tv0 As Integer = -1, Optional ByVal tv1 As Integer = -1, _
     Optional ByVal tv2 As Integer = -1, Optional ByVal tv3 As Integer = -1, Optional ByVal tv9 As Integer = -1, _
     Optional ByVal tv7 As Integer = -1, Optional ByVal tv8 As Integer = -1, Optional ByVal tv10 As Integer = -1)
-        ' Does nothing if enr is -1 or the event has no commands.
-        If enr = -1 Then Exit Sub
+        ' Does nothing if there is no event enr (-1, or past EventCounter as rule 843's default 1 is
+        ' in a scenario without event 1) or the event has no commands.
+        If enr < 0 Or enr > game.Data.EventCounter Then Exit Sub
         If game.Data.EventObj(enr).CommandCounter = -1 Then Exit Sub
 
         Dim oldNumber As Integer

@@ -8,17 +8,13 @@ Public Class InfoWindowClass
 
     Public Sub New(ByRef tgame As GameClass)
         MyBase.New(tgame, tgame.ScreenWidth - 220, 20)
-        dostuff()
-    End Sub
-
-    Public Overrides Sub DoRefresh()
-        dostuff()
+        DoRefresh()
     End Sub
 
     ''' <summary>
     ''' Writes hex coordinates, name, landscape, owner and location of the hex on the bar.
     ''' </summary>
-    Private Sub dostuff()
+    Public Overrides Sub DoRefresh()
         NewBackGroundAndClearAll(OwnBitmap.Width, OwnBitmap.Height)
         Dim m As Integer = game.EditObj.MapSelected
         Dim hx As Integer = game.EditObj.MouseOverX

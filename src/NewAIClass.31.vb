@@ -7,8 +7,9 @@ Partial Public Class NewAIClass
     ''' each plan entry with Weight 1 or more then puts the unit of slot Data1 on hex Data3, Data4
     ''' (TempX, TempY) with marker Data2. The plan is worth the hex occupation and HQ score, the
     ''' attack score (with prognosis), the entrenchment score, the moving-in score and the reconquest
-    ''' score, less the enemy counter attack score. Attacks are scored before entrenchment, because
-    ''' entrenchment reads the TempAttacked flags the attack scorer sets.
+    ''' score, less the enemy counter attack score. Attacks are scored first, as the counter attack
+    ''' and entrenchment scorers read the TempAttacked flags the attack scorer sets, and counter
+    ''' attacks before entrenchment, which reads the CounterAttackPossible grid they fill.
     ''' </summary>
     Public Function GetMoveScore(ByRef TempMove As SimpleList, ByVal makelog As Boolean) As Integer
         Dim i, slot, unr As Integer
@@ -39,15 +40,15 @@ Partial Public Class NewAIClass
         part = GetScoreForAttacks(True, makelog)
         If makelog Then AddLog("MOVESCORE: attacks = " & Str(part))
         pts = pts + part
+        part = GetCounterAttackScore(TempMove, makelog)
+        If makelog Then AddLog("MOVESCORE: enemy counter attacks = -" & Str(part))
+        pts = pts - part
         part = GetScoreForEntrench(TempMove, makelog)
         If makelog Then AddLog("MOVESCORE: entrench = " & Str(part))
         pts = pts + part
         part = GetScoreForMovingIn(TempMove, makelog)
         If makelog Then AddLog("MOVESCORE: moving in = " & Str(part))
         pts = pts + part
-        part = GetCounterAttackScore(TempMove, makelog)
-        If makelog Then AddLog("MOVESCORE: enemy counter attacks = -" & Str(part))
-        pts = pts - part
         part = GetScoreForReconquestOfImportance()
         If makelog Then AddLog("MOVESCORE: reconquest = " & Str(part))
         pts = pts + part

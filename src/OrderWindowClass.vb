@@ -7,14 +7,10 @@ Public Class OrderWindowClass
 
     Public Sub New(ByRef tgame As GameClass)
         MyBase.New(tgame, tgame.ScreenWidth, 40, -1, -1, True, 120)
-        dostuff()
+        DoRefresh()
     End Sub
 
     Public Overrides Sub DoRefresh()
-        dostuff()
-    End Sub
-
-    Private Sub dostuff()
         NewBackGroundAndClearAll(OwnBitmap.Width, OwnBitmap.Height)
         Dim g As Graphics = Graphics.FromImage(OwnBitmap)
         Dim f As New Font("Arial", 13, FontStyle.Bold, GraphicsUnit.Pixel)

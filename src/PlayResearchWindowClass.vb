@@ -4,26 +4,19 @@
 ''' closes it and the unit panel comes back.
 ''' </summary>
 Public Class PlayResearchWindowClass
-    Inherits WindowClass
+    Inherits PlainPanelWindowClass
 
     Public Sub New(ByRef tgame As GameClass)
-        MyBase.New(tgame, 1024, 768, 200, -1, True, 160, True, "Research")
-        dostuff()
-    End Sub
-
-    Public Overrides Sub DoRefresh()
-        dostuff()
+        MyBase.New(tgame, "Research", Nothing, -1, -1, 1024, 768, 200, True)
     End Sub
 
     ''' <summary>
     ''' Research fields in two columns of up to 40 lines; fields that do not fit are left out.
     ''' </summary>
-    Private Sub dostuff()
-        NewBackGroundAndClearAll(OwnBitmap.Width, OwnBitmap.Height)
-        Dim g As Graphics = Graphics.FromImage(OwnBitmap)
+    Protected Overrides Sub DrawLines(ByVal g As Graphics, ByRef ty As Integer)
         Dim f As New Font("Arial", 13, FontStyle.Regular, GraphicsUnit.Pixel)
         Dim reg As Integer = game.Data.Turn
-        DrawMod.DrawTextColoured(g, "Research points: " & Trim(Str(game.Data.RegimeObj(reg).ResPts)), f, 20, 45, Color.White)
+        DrawLine(g, "Research points: " & Trim(Str(game.Data.RegimeObj(reg).ResPts)), ty)
         For i As Integer = 0 To Math.Min(game.Data.ResearchCounter, 79)
             Dim col As Color = Color.Gray
             Dim s As String = game.Data.ResearchObj(i).Name
@@ -33,17 +26,5 @@ Public Class PlayResearchWindowClass
             End If
             DrawMod.DrawTextColoured(g, s, f, 20 + (i \ 40) * 500, 75 + (i Mod 40) * 16, col)
         Next
-        g.Dispose()
     End Sub
-
-    ''' <summary>
-    ''' Any click closes the window (1, 5) and brings back the unit panel (2, 20).
-    ''' </summary>
-    Public Overrides Function HandleMouseClick(ByVal x As Integer, ByVal y As Integer, ByVal b As Integer) As WindowReturnClass
-        Dim tempreturn As New WindowReturnClass
-        tempreturn.AddCommand(1, 5)
-        tempreturn.AddCommand(2, 20)
-        tempreturn.SetFlag(True)
-        Return tempreturn
-    End Function
 End Class

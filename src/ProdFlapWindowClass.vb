@@ -3,7 +3,7 @@
 ''' production lines. A click closes it and puts the map and the main menu back.
 ''' </summary>
 Public Class ProdFlapWindowClass
-    Inherits WindowClass
+    Inherits PlainPanelWindowClass
 
     ''' <summary>
     ''' The window is full width and the screen height less tbottom; screenbitmap at sx,sy is the
@@ -11,23 +11,14 @@ Public Class ProdFlapWindowClass
     ''' none); this plain overview has no lists to put them in.
     ''' </summary>
     Public Sub New(ByRef tgame As GameClass, ByVal tbottom As Integer, ByVal screenbitmap As Bitmap, ByVal sx As Integer, ByVal sy As Integer, ByVal tlist1 As Integer, ByVal tlist2 As Integer, ByVal tlist3 As Integer)
-        MyBase.New(tgame, tgame.ScreenWidth, tgame.ScreenHeight - tbottom, 150, -1, True, 160, True, "Production", False, screenbitmap, sx, sy)
-        dostuff()
-    End Sub
-
-    Public Overrides Sub DoRefresh()
-        dostuff()
+        MyBase.New(tgame, "Production", screenbitmap, sx, sy, tgame.ScreenWidth, tgame.ScreenHeight - tbottom)
     End Sub
 
     ''' <summary>
     ''' One line per location owned by the regime: name, then each production line with its
     ''' percentage; lines that do not fit are left out.
     ''' </summary>
-    Private Sub dostuff()
-        NewBackGroundAndClearAll(OwnBitmap.Width, OwnBitmap.Height)
-        Dim g As Graphics = Graphics.FromImage(OwnBitmap)
-        Dim f As New Font("Arial", 13, FontStyle.Regular, GraphicsUnit.Pixel)
-        Dim ty As Integer = 45
+    Protected Overrides Sub DrawLines(ByVal g As Graphics, ByRef ty As Integer)
         For i As Integer = 0 To game.Data.LocCounter
             If ty > OwnBitmap.Height - 16 Then Exit For
             With game.Data.LocObj(i)
@@ -36,12 +27,10 @@ Public Class ProdFlapWindowClass
                     For k As Integer = 0 To 3
                         If .Production(k) > -1 Then s = s & "  " & game.Data.ItemTypeObj(.Production(k)).Name & " " & Trim(Str(.ProdPercent(k))) & "%"
                     Next
-                    DrawMod.DrawTextColoured(g, s, f, 20, ty, Color.White)
-                    ty = ty + 16
+                    DrawLine(g, s, ty)
                 End If
             End With
         Next
-        g.Dispose()
     End Sub
 
     ''' <summary>

@@ -7,14 +7,10 @@ Public Class ResourceWindowClass
 
     Public Sub New(ByRef tgame As GameClass)
         MyBase.New(tgame, tgame.ScreenWidth - 220, 20)
-        dostuff()
+        DoRefresh()
     End Sub
 
     Public Overrides Sub DoRefresh()
-        dostuff()
-    End Sub
-
-    Private Sub dostuff()
         NewBackGroundAndClearAll(OwnBitmap.Width, OwnBitmap.Height)
         If game.Data.Turn < 0 Or game.Data.Turn > game.Data.RegimeCounter Then Exit Sub
         Dim s As String = game.Data.RegimeObj(game.Data.Turn).Name & "   Round " & Trim(Str(game.Data.Round)) & "   Production points: " & Trim(Str(game.Data.RegimeObj(game.Data.Turn).ResPts))
