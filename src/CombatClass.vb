@@ -444,7 +444,12 @@ Public Class CombatClass
                 If game.Data.UnitObj(hx.UnitList(i)).Regime <> AttReg AndAlso game.Data.RegimeObj(AttReg).RegimeRel(game.Data.UnitObj(hx.UnitList(i)).Regime) = 0 Then Conquered = False
             Next
             If Conquered Then
-                If game.Data.RegimeObj(AttReg).UberRegime > -1 Then
+                ' As in ProcessingClass.ExecuteMovement: with RuleVar(840) the hex goes back to its
+                ' first owner when that is the attacker or an ally.
+                If game.Data.RuleVar(840) = 1 And hx.OrigOwner > -1 AndAlso game.HandyFunctionsObj.IsAlliedOrSelf(AttReg, hx.OrigOwner, False) Then
+                    If hx.Regime > -1 Then hx.LastReg(hx.Regime) = hx.OrigOwner
+                    hx.Regime = hx.OrigOwner
+                ElseIf game.Data.RegimeObj(AttReg).UberRegime > -1 Then
                     hx.Regime = game.Data.RegimeObj(AttReg).UberRegime
                 Else
                     hx.Regime = AttReg
@@ -456,6 +461,14 @@ Public Class CombatClass
                         game.Data.LocObj(hx.Location).ProdPercent(i) = 0
                         game.Data.LocObj(hx.Location).ProdPointRemainder(i) = 0
                     Next
+                    ' As a town taken by moving in (ProcessingClass.ExecuteMovement): its type's
+                    ' AutoProd starts again at 100%.
+                    If game.Data.LocTypeObj(game.Data.LocObj(hx.Location).Type).AutoProd > -1 Then
+                        game.Data.LocObj(hx.Location).Production(0) = game.Data.LocTypeObj(game.Data.LocObj(hx.Location).Type).AutoProd
+                        game.Data.LocObj(hx.Location).ProdPercent(0) = 100
+                        game.HandyFunctionsObj.UpgradeProduction(hx.Location)
+                    End If
+                    game.ProcessingObj.LocationProductionPrognosis()
                 End If
             End If
         End If

@@ -84,6 +84,9 @@ Public Class GameLoopScreenClass
             sr.flag = True
             Return sr
         End If
+        ' A human plays with no order picked: the history screen's timer leaves its replay order
+        ' (26) behind when it hands a watched AI turn back.
+        Game.EditObj.OrderType = 0
         sr.NewScreen = 3
         Return sr
     End Function

@@ -1102,7 +1102,21 @@ Partial Public Class HandyFunctionsClass
                 If IsAlliedOrSelf(regnr, .OrigOwner, False) Then newowner = .OrigOwner
             End If
             .Regime = newowner
-            If .Location > -1 Then game.Data.LocObj(.Location).HQ = -1
+            If .Location > -1 Then
+                ' As a town taken by moving in (ProcessingClass.ExecuteMovement): no HQ, production
+                ' cleared and its type's AutoProd started again.
+                With game.Data.LocObj(.Location)
+                    .HQ = -1
+                    For i = 0 To 3
+                        .Production(i) = -1 : .ProdPercent(i) = 0 : .ProdPointRemainder(i) = 0
+                    Next
+                    If game.Data.LocTypeObj(.Type).AutoProd > -1 Then
+                        .Production(0) = game.Data.LocTypeObj(.Type).AutoProd
+                        .ProdPercent(0) = 100
+                    End If
+                End With
+                UpgradeProduction(.Location)
+            End If
         End With
         game.HandyFunctionsObj.HistoryAddHex(x, y, map, newowner, -1, -1, -1, Nothing, -1, "", -1)
     End Sub

@@ -966,6 +966,8 @@ Partial Public Class NewAIClass
 				End If
 			Next CurrentAreaGroup
 		Loop 
+		' On a map without areas no area group was searched and no plan found: it stays empty.
+		If IsNothing(BestStrategy) Then BestStrategy = New SimpleList
 		
 		AddLog("START SYSTEMATICAL CORTEX")
 		

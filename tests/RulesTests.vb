@@ -28,11 +28,11 @@ Public Class RulesTests
     End Function
 
     ''' <summary>
-    ''' Units on plain land hide from less than 20 recon points above the minimum, so a unit of 10
+    ''' Units on plain land hide from less than 100 recon points above the minimum, so a unit of 40
     ''' men sees none of the enemy next to it.
     ''' </summary>
     Private Sub HideUnits(ByVal game As GameClass)
-        game.Data.LandscapeTypeObj(0).HidePts = 20
+        game.Data.LandscapeTypeObj(0).HidePts = 100
     End Sub
 
     ''' <summary>Lets units attack hex (x, y) as the AI does and returns the battle.</summary>
@@ -86,6 +86,29 @@ Public Class RulesTests
         Assert.Equal(1, hexes.HexObj(5, 5).SeeNow(0))
         Assert.Equal(0, hexes.HexObj(4, 1).ReconPts(0))
         Assert.True(data.RegimeObj(0).HistoryStepCounter > steps)
+    End Sub
+
+    <Fact>
+    Public Sub AlliesShareTheMoversReconUnderRule328()
+        Dim game As GameClass = MoveScenario()
+        Dim data As DataClass = game.Data
+        data.RuleVar(328) = 1
+        data.AddRegime()
+        game.ProcessingObj.MakeAlliance(0, 2, True)
+        data.SFObj(0).Qty = 40
+        game.ProcessingObj.SetInitialReconAndZOC(0)
+        game.ProcessingObj.SetInitialReconAndZOC(2)
+        Dim hexes As MapClass = data.MapObj(0)
+        Assert.Equal(10, hexes.HexObj(4, 1).ReconPts(2))
+        Assert.Equal(0, hexes.HexObj(5, 5).SeeNow(2))
+
+        MoveTo(game, 0, 2, 5)
+
+        Assert.Equal(0, hexes.HexObj(4, 1).ReconPts(2))
+        Assert.Equal(2, hexes.HexObj(5, 5).ReconPts(2))
+        Assert.Equal(1, hexes.HexObj(5, 5).SeeNow(2))
+        ' Zones of control stay the mover's own.
+        Assert.Equal(0, hexes.HexObj(2, 5).ZOCPts(2))
     End Sub
 
     <Fact>
@@ -299,6 +322,8 @@ Public Class RulesTests
         Dim game As GameClass = MoveScenario()
         Dim data As DataClass = game.Data
         HideUnits(game)
+        ' 40 men: 10 shots a round can't wipe them out before they break off at half.
+        data.SFObj(0).Qty = 40
         Dim hidden As Integer = TestGame.AddInfantry(data, 2, 3, 1, 10)
         game.ProcessingObj.SetInitialReconAndZOC(0)
         Assert.Equal(0, game.HandyFunctionsObj.CanWeSeeUnit(hidden, 0))
@@ -377,5 +402,47 @@ Public Class RulesTests
         Assert.Equal(1, data.UnitCounter)
         Assert.Equal(10, data.SFObj(data.UnitObj(1).SFList(0)).Qty)
         Assert.Equal(1, data.MapObj(0).HexObj(3, 2).Regime)
+
+        ' Over a bridge only half the penalty (rule 5) is taken.
+        data.MapObj(0).HexObj(3, 2).Bridge(5) = True
+        data.MapObj(0).HexObj(2, 2).Bridge(2) = True
+        data.SFObj(0).Rdn = 100
+        Attack(game, 3, 2, 2, 0)
+        Assert.True(data.UnitCounter = 0 OrElse data.SFObj(data.UnitObj(1).SFList(0)).Qty < 10)
+    End Sub
+
+    <Fact>
+    Public Sub HexTakenInBattleIsCapturedAsByMovingIn()
+        Dim game As GameClass = MoveScenario()
+        Dim data As DataClass = game.Data
+        data.SFTypeObj(0).HitPointsDef(0) = 1
+        data.SFObj(0).Qty = 30
+        data.SFObj(1).Qty = 3
+        data.AddRegime()
+        game.ProcessingObj.MakeAlliance(0, 2, True)
+        ' Rule 840 (on by default): the hex first belonged to the ally.
+        data.MapObj(0).HexObj(3, 2).OrigOwner = 2
+        data.AddItemType()
+        data.AddItemType()
+        data.AddLocType()
+        data.LocTypeObj(0).AutoProd = 0
+        data.AddLoc(3, 2, 0)
+        data.MapObj(0).HexObj(3, 2).Location = 0
+        data.LocObj(0).HQ = 1
+        data.LocObj(0).Production(0) = 0
+        data.LocObj(0).Production(1) = 1
+        data.LocObj(0).ProdPercent(0) = 40
+        data.LocObj(0).ProdPercent(1) = 60
+
+        Dim battle As CombatClass = Attack(game, 3, 2, 2, 0)
+
+        Assert.True(battle.Conquered)
+        Assert.Equal(2, data.MapObj(0).HexObj(3, 2).Regime)
+        ' The town loses its HQ and production; its type's AutoProd starts again.
+        Assert.Equal(-1, data.LocObj(0).HQ)
+        Assert.Equal(0, data.LocObj(0).Production(0))
+        Assert.Equal(100, data.LocObj(0).ProdPercent(0))
+        Assert.Equal(-1, data.LocObj(0).Production(1))
+        Assert.Equal(0, data.LocObj(0).ProdPercent(1))
     End Sub
 End Class

@@ -1,0 +1,357 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+
+''' <summary>
+''' The program's start: the real program run as a process (mod prompt, GameClass, licence check),
+''' and behind the licence check Form1 with the first screen, driven through its own handlers.
+''' </summary>
+Public Class StartTests
+
+    ''' <summary>
+    ''' Form1 with its protected event raisers opened, so a test sends the events Windows would.
+    ''' </summary>
+    Private Class TestForm
+        Inherits Form1
+        Public Sub MouseDownAt(ByVal x As Integer, ByVal y As Integer)
+            OnMouseDown(New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
+        End Sub
+        Public Sub MouseUpAt(ByVal x As Integer, ByVal y As Integer)
+            OnMouseUp(New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
+        End Sub
+        Public Sub MouseMoveTo(ByVal x As Integer, ByVal y As Integer)
+            OnMouseMove(New MouseEventArgs(MouseButtons.None, 0, x, y, 0))
+        End Sub
+        Public Sub KeyDownOf(ByVal k As Keys)
+            OnKeyDown(New KeyEventArgs(k))
+        End Sub
+    End Class
+
+    Private Shared Sub SetPrivate(ByVal f As Form1, ByVal name As String, ByVal value As Object)
+        GetType(Form1).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(f, value)
+    End Sub
+
+    Private Shared Function GetGame(ByVal f As Form1) As GameClass
+        Return CType(GetType(Form1).GetField("Game", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), GameClass)
+    End Function
+
+    ''' <summary>
+    ''' A Form1 set up as FinishUp leaves it once the licence check has let it go on. Its first
+    ''' tick is taken as done (StartupPhase 1, as Timer1_Tick sets it before Startup) so no tick runs
+    ''' Startup and its licence check here; the rest are FinishUp's own steps past the check.
+    ''' </summary>
+    Private Shared Function StartedForm() As TestForm
+        Dim f As New TestForm()
+        SetPrivate(f, "StartupPhase", 1)
+        DrawMod.ModFile = "defaultmod.txt"
+        Dim game As New GameClass(f)
+        SetPrivate(f, "Game", game)
+        Dim g As Graphics = Graphics.FromHwnd(f.Handle)
+        DrawMod.DPIx = g.DpiX
+        DrawMod.DPIy = g.DpiY
+        game.EditorBlock = True
+        game.EditObj.ShownWelcome = False
+        game.FormRef = f
+        DrawMod.TGame = game
+        f.Location = New Point(0, 0)
+        f.Bounds = Screen.PrimaryScreen.Bounds
+        f.BackColor = Color.Black
+        f.Visible = True
+        f.Label1.Dispose()
+        f.FullScreen = True
+        game.ScreenHeight = f.Height
+        game.ScreenWidth = f.Width
+        SoundMod.InitSound(f)
+        f.Screeny = New FirstScreenClass(game, f)
+        DrawMod.DrawSimple(g, f.Screeny.Paint(), 0, 0)
+        f.Timer1.Enabled = True
+        SetPrivate(f, "StartupPhase", 2)
+        g.Dispose()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    ''' <summary>
+    ''' Lets the form's message loop run (its timer ticks every 50 ms) until done says so.
+    ''' </summary>
+    Private Shared Function PumpUntil(ByVal done As Func(Of Boolean), Optional ByVal seconds As Integer = 20) As Boolean
+        Dim t As Date = Now.AddSeconds(seconds)
+        Do While Now < t
+            Application.DoEvents()
+            If done() Then Return True
+            Threading.Thread.Sleep(10)
+        Loop
+        Return done()
+    End Function
+
+    ''' <summary>
+    ''' Screen position of the centre of a FirstScreenClass menu button (the buttons sit at 50,55,
+    ''' 50,110 and 50,165 in the 300 by 225 menu window, each 200 by 35).
+    ''' </summary>
+    Private Shared Function MenuButton(ByVal s As ScreenClass, ByVal nr As Integer) As Point
+        Dim w As WindowClass = s.WindowList(0)
+        Return New Point(s.WindowX(0) + w.SubPartX(nr) + 100, s.WindowY(0) + w.SubPartY(nr) + 17)
+    End Function
+
+    <Fact>
+    Public Sub FirstScreenIsPaintedAndStartClickGoesThroughTheTurnLoopToPlay()
+        Dim f As TestForm = StartedForm()
+        Try
+            Assert.IsType(Of FirstScreenClass)(f.Screeny)
+            ' Form1 paints the screen: the menu window's grey frame is on the display.
+            f.Refresh()
+            Application.DoEvents()
+            Dim s As ScreenClass = f.Screeny
+            Using shot As New Bitmap(1, 1)
+                Using g As Graphics = Graphics.FromImage(shot)
+                    g.CopyFromScreen(f.PointToScreen(New Point(s.WindowX(0), s.WindowY(0))), Point.Empty, New Size(1, 1))
+                End Using
+                Assert.Equal(200, CInt(shot.GetPixel(0, 0).R))
+            End Using
+            ' Resting on Start: the timer puts up the button's tip where the pointer is.
+            Dim p As Point = MenuButton(s, 0)
+            f.MouseMoveTo(p.X, p.Y)
+            Assert.True(PumpUntil(Function() GetGame(f).EditObj.TipText = "Play the current scenario [S]"))
+            Assert.Equal(p.X, f.LastTipX)
+            ' A click on Start: Form1 hands it to the screen and switches to the turn loop.
+            f.MouseDownAt(p.X, p.Y)
+            Assert.IsType(Of GameLoopScreenClass)(f.Screeny)
+            f.MouseUpAt(p.X, p.Y)
+            ' The loop works on the form's timer and hands the human regime 0 the play screen.
+            Assert.True(PumpUntil(Function() TypeOf f.Screeny Is PlayScreenClass))
+            Assert.Equal(1, GetGame(f).Data.Round)
+            Assert.Equal(0, GetGame(f).Data.Turn)
+        Finally
+            f.Timer1.Enabled = False
+            f.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Runs xdotool with the arguments and returns what it printed ("" when it found nothing).
+    ''' </summary>
+    Private Shared Function XDo(ByVal args As String) As String
+        Dim psi As New ProcessStartInfo("xdotool", args)
+        psi.UseShellExecute = False
+        psi.RedirectStandardOutput = True
+        psi.RedirectStandardError = True
+        Using p As Process = Process.Start(psi)
+            Dim o As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return o.Trim()
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The first X window whose name matches the pattern, waiting up to the given seconds; "" if none.
+    ''' </summary>
+    Private Shared Function WaitWindow(ByVal pattern As String, Optional ByVal seconds As Integer = 30) As String
+        Dim t As Date = Now.AddSeconds(seconds)
+        Do
+            Dim ids As String = XDo("search --name """ & pattern & """")
+            If ids <> "" Then Return ids.Split(ControlChars.Lf)(0).Trim()
+            Threading.Thread.Sleep(200)
+        Loop While Now < t
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' Answers the next Open dialog on another thread: types text (if any) and presses key. If the
+    ''' dialog is still up after that, whatever it shows is cancelled, so the test fails and does not hang.
+    ''' </summary>
+    Private Shared Function AnswerOpen(ByVal key As String, Optional ByVal text As String = "") As Threading.Thread
+        Dim t As New Threading.Thread(Sub()
+                                          Dim w As String = WaitWindow("^Open$")
+                                          If w = "" Then Exit Sub
+                                          Threading.Thread.Sleep(500)
+                                          If text <> "" Then XDo("type --window " & w & " """ & text & """")
+                                          XDo("key --window " & w & " " & key)
+                                          For i As Integer = 1 To 30
+                                              If XDo("search --name ""^Open$""") = "" Then Exit Sub
+                                              Threading.Thread.Sleep(200)
+                                          Next
+                                          For i As Integer = 1 To 5
+                                              If XDo("search --name ""^Open$""") = "" Then Exit Sub
+                                              For Each o As String In XDo("search --name ""^(OK|Open)$""").Split(ControlChars.Lf)
+                                                  XDo("key --window " & o.Trim() & " Escape")
+                                              Next
+                                              Threading.Thread.Sleep(1000)
+                                          Next
+                                      End Sub)
+        t.Start()
+        Return t
+    End Function
+
+    <Fact>
+    Public Sub LoadKeyReadsTheChosenScenarioAndPlaysIt()
+        Dim file As String = Path.Combine(Path.GetTempPath(), "wa1startload.dc1")
+        Dim scen As GameClass = TestGame.TwoRegimes()
+        scen.Data.RegimeObj(1).Name = "Loaded Red"
+        scen.Data.serialize(file)
+        Dim f As TestForm = StartedForm()
+        Try
+            ' The file dialog is modal: another thread answers it as a player would. Cancelled,
+            ' the menu stays; given the file, the game plays it.
+            Dim answer As Threading.Thread = AnswerOpen("Escape")
+            f.KeyDownOf(Keys.L)
+            answer.Join()
+            Assert.IsType(Of FirstScreenClass)(f.Screeny)
+            answer = AnswerOpen("Return", file)
+            f.KeyDownOf(Keys.L)
+            answer.Join()
+            Assert.Equal("Loaded Red", GetGame(f).Data.RegimeObj(1).Name)
+            Assert.IsType(Of GameLoopScreenClass)(f.Screeny)
+            Assert.True(PumpUntil(Function() TypeOf f.Screeny Is PlayScreenClass))
+            Assert.Equal(0, GetGame(f).Data.Turn)
+        Finally
+            f.Timer1.Enabled = False
+            f.Dispose()
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Starts the program as a player does, on the test's display, from a copy of the program folder
+    ''' (with the mods given as file name and first line; none: no mods folder). Mono's trace of
+    ''' File.Exists and of GameClass's constructor shows which mod file GameClass read (tracing needs
+    ''' the JIT, hence -O=-aot); the licence stand-in writes to the same output.
+    ''' </summary>
+    Private Shared Function StartProgram(ByVal dir As String, ByVal output As Text.StringBuilder, ByVal ParamArray mods() As String) As Process
+        Directory.CreateDirectory(dir)
+        For Each src As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory)
+            If Not Path.GetFileName(src).StartsWith("xunit") Then File.Copy(src, Path.Combine(dir, Path.GetFileName(src)))
+        Next
+        If mods.Length > 0 Then Directory.CreateDirectory(Path.Combine(dir, "mods"))
+        For i As Integer = 0 To mods.Length - 1 Step 2
+            File.WriteAllText(Path.Combine(dir, "mods/" & mods(i)), mods(i + 1) & vbLf & "0" & vbLf)
+        Next
+        Dim psi As New ProcessStartInfo("mono", "-O=-aot --trace=M:System.IO.File:Exists,M:WindowsApplication1.GameClass:.ctor WindowsApplication1.exe")
+        psi.WorkingDirectory = dir
+        psi.UseShellExecute = False
+        psi.RedirectStandardOutput = True
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        Dim prog As Process = Process.Start(psi)
+        AddHandler prog.OutputDataReceived, Sub(sender, e)
+                                                 SyncLock output
+                                                     If Not IsNothing(e.Data) Then output.AppendLine(e.Data)
+                                                 End SyncLock
+                                             End Sub
+        prog.BeginOutputReadLine()
+        Return prog
+    End Function
+
+    ''' <summary>
+    ''' Closes the licence message (which must come) and lets the program end; asserts that GameClass
+    ''' was built reading the mod file modfile before the licence stand-in refused.
+    ''' </summary>
+    Private Shared Sub AssertRefusedAndEnded(ByVal prog As Process, ByVal output As Text.StringBuilder, ByVal modfile As String)
+        Dim msg As String = WaitWindow("^License Check$")
+        Assert.NotEqual("", msg)
+        XDo("key --window " & msg & " Return")
+        Assert.True(prog.WaitForExit(30000))
+        prog.WaitForExit()
+        Dim out As String
+        SyncLock output
+            out = output.ToString()
+        End SyncLock
+        Dim built As Integer = out.IndexOf("ENTER: WindowsApplication1.GameClass:.ctor")
+        Dim modread As Integer = out.IndexOf("/" & modfile & "]", built)
+        Dim done As Integer = out.IndexOf("LEAVE: WindowsApplication1.GameClass:.ctor")
+        Dim refused As Integer = out.IndexOf("Licence check stand-in: no serial service here, the licence is refused.")
+        Assert.True(built > -1 And built < modread And modread < done And done < refused, out.Substring(Math.Max(0, out.Length - 2000)))
+    End Sub
+
+    <Fact>
+    Public Sub ProgramAsStartedListsModsBuildsGameAndEndsOnLicenceRefusal()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "wa1start" & Guid.NewGuid().ToString("N"))
+        Dim output As New Text.StringBuilder
+        Dim prog As Process = StartProgram(dir, output, "alpha.txt", "Alpha mod", "beta.txt", "Beta mod")
+        Try
+            ' The mod prompt: the default mod as 0, then each mod by the first line of its file.
+            Dim box As String = WaitWindow("Select Mod")
+            Assert.NotEqual("", box)
+            Dim lines() As String = XDo("getwindowname " & WaitWindow("^0\] ")).Split(ControlChars.Lf)
+            Assert.Equal("0] Standard game", lines(0).Trim())
+            Assert.Equal(3, lines.Length)
+            Dim beta As String = Array.Find(lines, Function(l) l.Contains("] Beta mod"))
+            Assert.NotNull(Array.Find(lines, Function(l) l.Contains("] Alpha mod")))
+            XDo("type --window " & box & " " & beta.Substring(0, 1))
+            XDo("key --window " & box & " Return")
+            ' The licence stand-in refuses: the program says so and ends when the message is closed.
+            AssertRefusedAndEnded(prog, output, "mods/beta.txt")
+            Assert.DoesNotContain("mods/alpha.txt]", output.ToString())
+        Finally
+            If Not prog.HasExited Then prog.Kill()
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WithoutModsFolderNoPromptAndTheDefaultModIsRead()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "wa1start" & Guid.NewGuid().ToString("N"))
+        Dim output As New Text.StringBuilder
+        Dim prog As Process = StartProgram(dir, output)
+        Try
+            ' Nobody answers a prompt: the licence message comes all the same.
+            AssertRefusedAndEnded(prog, output, "defaultmod.txt")
+        Finally
+            If Not prog.HasExited Then prog.Kill()
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Screen point of the centre of hex x,y on the play screen's map (found with the map's own ClickMap).
+    ''' </summary>
+    Private Shared Function HexPoint(ByVal s As ScreenClass, ByVal hx As Integer, ByVal hy As Integer) As Point
+        For i As Integer = 0 To s.WindowCounter
+            If TypeOf s.WindowList(i) Is MapWindowClass Then
+                Dim part As SubPartClass = s.WindowList(i).SubPartList(0)
+                For y As Integer = 0 To part.OwnBitmap.Height - 1 Step 4
+                    For x As Integer = 0 To part.OwnBitmap.Width - 1 Step 4
+                        Dim c As Coordinate = part.ClickMap(x, y)
+                        If c.onmap And c.x = hx And c.y = hy Then Return New Point(s.WindowX(i) + x + 8, s.WindowY(i) + y + 8)
+                    Next
+                Next
+            End If
+        Next
+        Return New Point(-1, -1)
+    End Function
+
+    <Fact>
+    Public Sub TroopsClickOpensAPopUpOverThePlayScreenAndItsButtonClosesIt()
+        Dim f As TestForm = StartedForm()
+        Try
+            Dim game As GameClass = GetGame(f)
+            game.Data = TestGame.TwoRegimes().Data
+            DrawMod.TGame = game
+            Dim p As Point = MenuButton(f.Screeny, 0)
+            f.MouseDownAt(p.X, p.Y)
+            f.MouseUpAt(p.X, p.Y)
+            Assert.True(PumpUntil(Function() TypeOf f.Screeny Is PlayScreenClass))
+            Dim play As ScreenClass = f.Screeny
+            ' A click on regime 0's unit at 2,2 selects it and the lower panel lists its troops.
+            p = HexPoint(play, 2, 2)
+            f.MouseDownAt(p.X, p.Y)
+            f.MouseUpAt(p.X, p.Y)
+            Assert.Equal(0, game.EditObj.UnitSelected)
+            Dim nr As Integer = Array.FindIndex(play.WindowList, Function(w) TypeOf w Is PlayExtraWindowClass2)
+            Dim extra As WindowClass = play.WindowList(nr)
+            Dim m As Integer = Array.FindIndex(extra.MouseData, Function(d) d >= 99000)
+            Assert.True(m > -1 And m <= extra.MouseCounter)
+            ' The troops open the pop-up over the play screen, which Form1 keeps.
+            Dim r As Rectangle = extra.MouseRect(m)
+            f.MouseDownAt(play.WindowX(nr) + r.X + r.Width \ 2, play.WindowY(nr) + r.Y + r.Height \ 2)
+            Assert.IsType(Of MessagePopUpScreenClass)(f.Screeny)
+            Assert.Same(play, f.StoredScreeny)
+            ' Its button closes it: the play screen is back and painted whole.
+            Dim pop As ScreenClass = f.Screeny
+            f.MouseDownAt(pop.WindowX(0) + 305 + 100, pop.WindowY(0) + 540 + 17)
+            Assert.Same(play, f.Screeny)
+            Assert.Null(f.StoredScreeny)
+        Finally
+            f.Timer1.Enabled = False
+            f.Dispose()
+        End Try
+    End Sub
+End Class
