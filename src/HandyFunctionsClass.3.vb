@@ -656,9 +656,10 @@ Partial Public Class HandyFunctionsClass
                 st.His = -1
                 st.Depth = 0
             End If
+            ' The counter grows last: the history screen reads up to it while the AI thread records.
+            ReDim Preserve game.Data.RegimeObj(r).HistoryStep(game.Data.RegimeObj(r).HistoryStepCounter + 1)
+            game.Data.RegimeObj(r).HistoryStep(game.Data.RegimeObj(r).HistoryStepCounter + 1) = st
             game.Data.RegimeObj(r).HistoryStepCounter += 1
-            ReDim Preserve game.Data.RegimeObj(r).HistoryStep(game.Data.RegimeObj(r).HistoryStepCounter)
-            game.Data.RegimeObj(r).HistoryStep(game.Data.RegimeObj(r).HistoryStepCounter) = st
         Next
     End Sub
 

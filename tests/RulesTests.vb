@@ -52,6 +52,17 @@ Public Class RulesTests
         Return battle
     End Function
 
+    Private Function LastMessage(ByVal data As DataClass, ByVal regnr As Integer) As String
+        Return data.RegimeObj(regnr).MessString(data.RegimeObj(regnr).MessCounter)
+    End Function
+
+    Private Sub AssertRelation(ByVal data As DataClass, ByVal rel As Integer, ByVal r1 As Integer, ByVal r2 As Integer)
+        Assert.Equal(rel, data.RegimeObj(r1).RegimeRel(r2))
+        Assert.Equal(rel, data.RegimeObj(r2).RegimeRel(r1))
+    End Sub
+
+    ' ---- Movement ----
+
     <Fact>
     Public Sub MoveFollowsReachPaysApAndCarriesReconAndZoc()
         Dim game As GameClass = MoveScenario()
@@ -89,6 +100,95 @@ Public Class RulesTests
     End Sub
 
     <Fact>
+    Public Sub MoveRunsIntoHiddenEnemyAndTheAiFightsIt()
+        Dim game As GameClass = MoveScenario()
+        Dim data As DataClass = game.Data
+        HideUnits(game)
+        ' 40 men: 10 shots a round can't wipe them out before they break off at half.
+        data.SFObj(0).Qty = 40
+        Dim hidden As Integer = TestGame.AddInfantry(data, 2, 3, 1, 10)
+        game.ProcessingObj.SetInitialReconAndZOC(0)
+        Assert.Equal(0, game.HandyFunctionsObj.CanWeSeeUnit(hidden, 0))
+
+        ' The reach leads straight through the unseen unit; the mover stops in front of it, pays
+        ' nothing, and the hex is revealed.
+        Dim res As OrderResult = MoveTo(game, 0, 2, 4)
+        Assert.Equal(2, data.UnitObj(0).X)
+        Assert.Equal(2, data.UnitObj(0).Y)
+        Assert.Equal(100, data.SFObj(0).Ap)
+        Assert.Equal(0, res.BattleUnit)
+        Assert.Equal(2, res.BattleX)
+        Assert.Equal(3, res.BattleY)
+        Assert.Equal(999, data.MapObj(0).HexObj(2, 3).MaxRecon)
+        Assert.False(data.UnitObj(0).DidAttack)
+
+        ' The AI's unit attacks at once.
+        data.RegimeObj(0).AI = True
+        MoveTo(game, 0, 2, 4)
+        Assert.Equal(2, data.UnitObj(0).Y)
+        Assert.True(data.UnitObj(0).DidAttack)
+        Dim st As HistoryStepClass = data.RegimeObj(0).HistoryStep(data.RegimeObj(0).HistoryStepCounter)
+        Assert.Equal(1, st.AttackOtherType)
+        Assert.Equal(2, st.X)
+        Assert.Equal(3, st.Y)
+    End Sub
+
+    <Fact>
+    Public Sub MoveTakesEnemyHexesOnTheWayButNotThoseOfRegimesAtPeace()
+        Dim game As GameClass = MoveScenario()
+        Dim data As DataClass = game.Data
+        Dim hexes As MapClass = data.MapObj(0)
+        ' No hex is taken by ZOC here, only by entering it.
+        data.RuleVar(307) = 1000
+        Dim raider As Integer = TestGame.AddInfantry(data, 4, 0, 0, 10)
+        data.AddLocType()
+        data.AddLoc(4, 2, 0)
+        hexes.HexObj(4, 2).Location = 0
+        data.LocObj(0).HQ = 1
+        data.LocObj(0).ProdPercent(0) = 50
+
+        MoveTo(game, raider, 4, 3)
+        Assert.Equal(3, data.UnitObj(raider).Y)
+        Assert.Equal(0, hexes.HexObj(4, 1).Regime)
+        Assert.Equal(0, hexes.HexObj(4, 2).Regime)
+        ' The town on the way is taken: no HQ, nothing in production.
+        Assert.Equal(-1, data.LocObj(0).HQ)
+        Assert.Equal(0, data.LocObj(0).ProdPercent(0))
+        Assert.Equal(0, hexes.HexObj(4, 3).Regime)
+        Assert.Equal(1, hexes.HexObj(5, 2).Regime)
+        Assert.Equal(1, hexes.HexObj(4, 4).Regime)
+
+        game.ProcessingObj.MakePeace(0, 1, True)
+        data.SFObj(data.UnitObj(raider).SFList(0)).Ap = 100
+        MoveTo(game, raider, 4, 6)
+        Assert.Equal(6, data.UnitObj(raider).Y)
+        Assert.Equal(1, hexes.HexObj(4, 4).Regime)
+        Assert.Equal(1, hexes.HexObj(4, 6).Regime)
+    End Sub
+
+    <Fact>
+    Public Sub ZocTakesAnEmptyEnemyTownAsMovingInWould()
+        Dim game As GameClass = MoveScenario()
+        Dim data As DataClass = game.Data
+        data.SFObj(0).Qty = 40
+        game.ProcessingObj.SetInitialReconAndZOC(0)
+        data.AddItemType()
+        data.AddLocType()
+        data.AddLoc(3, 5, 0)
+        data.MapObj(0).HexObj(3, 5).Location = 0
+        data.LocObj(0).HQ = 1
+        data.LocObj(0).Production(0) = 0
+        data.LocObj(0).ProdPercent(0) = 40
+
+        MoveTo(game, 0, 2, 5)
+
+        Assert.Equal(0, data.MapObj(0).HexObj(3, 5).Regime)
+        Assert.Equal(-1, data.LocObj(0).HQ)
+        Assert.Equal(-1, data.LocObj(0).Production(0))
+        Assert.Equal(0, data.LocObj(0).ProdPercent(0))
+    End Sub
+
+    <Fact>
     Public Sub AlliesShareTheMoversReconUnderRule328()
         Dim game As GameClass = MoveScenario()
         Dim data As DataClass = game.Data
@@ -110,6 +210,8 @@ Public Class RulesTests
         ' Zones of control stay the mover's own.
         Assert.Equal(0, hexes.HexObj(2, 5).ZOCPts(2))
     End Sub
+
+    ' ---- Battles ----
 
     <Fact>
     Public Sub LandAttackKillsOnBothSidesTakesHexAndIsWrittenForReplay()
@@ -184,6 +286,41 @@ Public Class RulesTests
     End Sub
 
     <Fact>
+    Public Sub HexTakenInBattleIsCapturedAsByMovingIn()
+        Dim game As GameClass = MoveScenario()
+        Dim data As DataClass = game.Data
+        data.SFTypeObj(0).HitPointsDef(0) = 1
+        data.SFObj(0).Qty = 30
+        data.SFObj(1).Qty = 3
+        data.AddRegime()
+        game.ProcessingObj.MakeAlliance(0, 2, True)
+        ' Rule 840 (on by default): the hex first belonged to the ally.
+        data.MapObj(0).HexObj(3, 2).OrigOwner = 2
+        data.AddItemType()
+        data.AddItemType()
+        data.AddLocType()
+        data.LocTypeObj(0).AutoProd = 0
+        data.AddLoc(3, 2, 0)
+        data.MapObj(0).HexObj(3, 2).Location = 0
+        data.LocObj(0).HQ = 1
+        data.LocObj(0).Production(0) = 0
+        data.LocObj(0).Production(1) = 1
+        data.LocObj(0).ProdPercent(0) = 40
+        data.LocObj(0).ProdPercent(1) = 60
+
+        Dim battle As CombatClass = Attack(game, 3, 2, 2, 0)
+
+        Assert.True(battle.Conquered)
+        Assert.Equal(2, data.MapObj(0).HexObj(3, 2).Regime)
+        ' The town loses its HQ and production; its type's AutoProd starts again.
+        Assert.Equal(-1, data.LocObj(0).HQ)
+        Assert.Equal(0, data.LocObj(0).Production(0))
+        Assert.Equal(100, data.LocObj(0).ProdPercent(0))
+        Assert.Equal(-1, data.LocObj(0).Production(1))
+        Assert.Equal(0, data.LocObj(0).ProdPercent(1))
+    End Sub
+
+    <Fact>
     Public Sub ArtilleryStrikeIsOneRoundWithoutReturnFireAndNeverTakesTheHex()
         Dim game As GameClass = MoveScenario()
         Dim data As DataClass = game.Data
@@ -215,14 +352,34 @@ Public Class RulesTests
         Assert.Equal(11, data.RegimeObj(1).HistoryStep(data.RegimeObj(1).HistoryStepCounter).AttackOtherType)
     End Sub
 
-    Private Function LastMessage(ByVal data As DataClass, ByVal regnr As Integer) As String
-        Return data.RegimeObj(regnr).MessString(data.RegimeObj(regnr).MessCounter)
-    End Function
+    <Fact>
+    Public Sub AttackAcrossRiverLosesTheRiversPenalty()
+        Dim game As GameClass = MoveScenario()
+        Dim data As DataClass = game.Data
+        data.AddRiverType()
+        Dim river As Integer = data.RiverTypeCounter
+        ' This river takes all the attack power of unit group 0.
+        data.RiverTypeObj(river).AttackPenalty(0) = 1
+        data.MapObj(0).HexObj(3, 2).RiverType(5) = river
+        data.MapObj(0).HexObj(2, 2).RiverType(2) = river
+        data.SFTypeObj(0).HitPointsDef(0) = 1
+        data.SFObj(0).Qty = 30
 
-    Private Sub AssertRelation(ByVal data As DataClass, ByVal rel As Integer, ByVal r1 As Integer, ByVal r2 As Integer)
-        Assert.Equal(rel, data.RegimeObj(r1).RegimeRel(r2))
-        Assert.Equal(rel, data.RegimeObj(r2).RegimeRel(r1))
+        Attack(game, 3, 2, 2, 0)
+
+        Assert.Equal(1, data.UnitCounter)
+        Assert.Equal(10, data.SFObj(data.UnitObj(1).SFList(0)).Qty)
+        Assert.Equal(1, data.MapObj(0).HexObj(3, 2).Regime)
+
+        ' Over a bridge only half the penalty (rule 5) is taken.
+        data.MapObj(0).HexObj(3, 2).Bridge(5) = True
+        data.MapObj(0).HexObj(2, 2).Bridge(2) = True
+        data.SFObj(0).Rdn = 100
+        Attack(game, 3, 2, 2, 0)
+        Assert.True(data.UnitCounter = 0 OrElse data.SFObj(data.UnitObj(1).SFList(0)).Qty < 10)
     End Sub
+
+    ' ---- Diplomacy ----
 
     <Fact>
     Public Sub WarPeaceAndAllianceChangeRelationsBothWays()
@@ -289,8 +446,8 @@ Public Class RulesTests
         data.RegimeObj(0).RegimeRel(1) = 1
         data.RegimeObj(1).RegimeRel(0) = 1
         data.SFTypeObj(0).HitPointsDef(0) = 1
-        Dim guest As Integer = TestGame.AddInfantry(data, 5, 5, 0, 10)
-        Dim strong As Integer = TestGame.AddInfantry(data, 7, 7, 0, 30)
+        TestGame.AddInfantry(data, 5, 5, 0, 10)
+        TestGame.AddInfantry(data, 7, 7, 0, 30)
         TestGame.AddInfantry(data, 7, 7, 1, 3)
         TestGame.AddInfantry(data, 0, 8, 1, 10)
         game.ProcessingObj.SetInitialReconAndZOC(0)
@@ -315,134 +472,5 @@ Public Class RulesTests
             End With
         Next
         Assert.Equal(1, battles)
-    End Sub
-
-    <Fact>
-    Public Sub MoveRunsIntoHiddenEnemyAndTheAiFightsIt()
-        Dim game As GameClass = MoveScenario()
-        Dim data As DataClass = game.Data
-        HideUnits(game)
-        ' 40 men: 10 shots a round can't wipe them out before they break off at half.
-        data.SFObj(0).Qty = 40
-        Dim hidden As Integer = TestGame.AddInfantry(data, 2, 3, 1, 10)
-        game.ProcessingObj.SetInitialReconAndZOC(0)
-        Assert.Equal(0, game.HandyFunctionsObj.CanWeSeeUnit(hidden, 0))
-
-        ' The reach leads straight through the unseen unit; the mover stops in front of it, pays
-        ' nothing, and the hex is revealed.
-        Dim res As OrderResult = MoveTo(game, 0, 2, 4)
-        Assert.Equal(2, data.UnitObj(0).X)
-        Assert.Equal(2, data.UnitObj(0).Y)
-        Assert.Equal(100, data.SFObj(0).Ap)
-        Assert.Equal(0, res.BattleUnit)
-        Assert.Equal(2, res.BattleX)
-        Assert.Equal(3, res.BattleY)
-        Assert.Equal(999, data.MapObj(0).HexObj(2, 3).MaxRecon)
-        Assert.False(data.UnitObj(0).DidAttack)
-
-        ' The AI's unit attacks at once.
-        data.RegimeObj(0).AI = True
-        MoveTo(game, 0, 2, 4)
-        Assert.Equal(2, data.UnitObj(0).Y)
-        Assert.True(data.UnitObj(0).DidAttack)
-        Dim st As HistoryStepClass = data.RegimeObj(0).HistoryStep(data.RegimeObj(0).HistoryStepCounter)
-        Assert.Equal(1, st.AttackOtherType)
-        Assert.Equal(2, st.X)
-        Assert.Equal(3, st.Y)
-    End Sub
-
-    <Fact>
-    Public Sub MoveTakesEnemyHexesOnTheWayButNotThoseOfRegimesAtPeace()
-        Dim game As GameClass = MoveScenario()
-        Dim data As DataClass = game.Data
-        Dim hexes As MapClass = data.MapObj(0)
-        ' No hex is taken by ZOC here, only by entering it.
-        data.RuleVar(307) = 1000
-        Dim raider As Integer = TestGame.AddInfantry(data, 4, 0, 0, 10)
-        data.AddLocType()
-        data.AddLoc(4, 2, 0)
-        hexes.HexObj(4, 2).Location = 0
-        data.LocObj(0).HQ = 1
-        data.LocObj(0).ProdPercent(0) = 50
-
-        MoveTo(game, raider, 4, 3)
-        Assert.Equal(3, data.UnitObj(raider).Y)
-        Assert.Equal(0, hexes.HexObj(4, 1).Regime)
-        Assert.Equal(0, hexes.HexObj(4, 2).Regime)
-        ' The town on the way is taken: no HQ, nothing in production.
-        Assert.Equal(-1, data.LocObj(0).HQ)
-        Assert.Equal(0, data.LocObj(0).ProdPercent(0))
-        Assert.Equal(0, hexes.HexObj(4, 3).Regime)
-        Assert.Equal(1, hexes.HexObj(5, 2).Regime)
-        Assert.Equal(1, hexes.HexObj(4, 4).Regime)
-
-        game.ProcessingObj.MakePeace(0, 1, True)
-        data.SFObj(data.UnitObj(raider).SFList(0)).Ap = 100
-        MoveTo(game, raider, 4, 6)
-        Assert.Equal(6, data.UnitObj(raider).Y)
-        Assert.Equal(1, hexes.HexObj(4, 4).Regime)
-        Assert.Equal(1, hexes.HexObj(4, 6).Regime)
-    End Sub
-
-    <Fact>
-    Public Sub AttackAcrossRiverLosesTheRiversPenalty()
-        Dim game As GameClass = MoveScenario()
-        Dim data As DataClass = game.Data
-        data.AddRiverType()
-        Dim river As Integer = data.RiverTypeCounter
-        ' This river takes all the attack power of unit group 0.
-        data.RiverTypeObj(river).AttackPenalty(0) = 1
-        data.MapObj(0).HexObj(3, 2).RiverType(5) = river
-        data.MapObj(0).HexObj(2, 2).RiverType(2) = river
-        data.SFTypeObj(0).HitPointsDef(0) = 1
-        data.SFObj(0).Qty = 30
-
-        Attack(game, 3, 2, 2, 0)
-
-        Assert.Equal(1, data.UnitCounter)
-        Assert.Equal(10, data.SFObj(data.UnitObj(1).SFList(0)).Qty)
-        Assert.Equal(1, data.MapObj(0).HexObj(3, 2).Regime)
-
-        ' Over a bridge only half the penalty (rule 5) is taken.
-        data.MapObj(0).HexObj(3, 2).Bridge(5) = True
-        data.MapObj(0).HexObj(2, 2).Bridge(2) = True
-        data.SFObj(0).Rdn = 100
-        Attack(game, 3, 2, 2, 0)
-        Assert.True(data.UnitCounter = 0 OrElse data.SFObj(data.UnitObj(1).SFList(0)).Qty < 10)
-    End Sub
-
-    <Fact>
-    Public Sub HexTakenInBattleIsCapturedAsByMovingIn()
-        Dim game As GameClass = MoveScenario()
-        Dim data As DataClass = game.Data
-        data.SFTypeObj(0).HitPointsDef(0) = 1
-        data.SFObj(0).Qty = 30
-        data.SFObj(1).Qty = 3
-        data.AddRegime()
-        game.ProcessingObj.MakeAlliance(0, 2, True)
-        ' Rule 840 (on by default): the hex first belonged to the ally.
-        data.MapObj(0).HexObj(3, 2).OrigOwner = 2
-        data.AddItemType()
-        data.AddItemType()
-        data.AddLocType()
-        data.LocTypeObj(0).AutoProd = 0
-        data.AddLoc(3, 2, 0)
-        data.MapObj(0).HexObj(3, 2).Location = 0
-        data.LocObj(0).HQ = 1
-        data.LocObj(0).Production(0) = 0
-        data.LocObj(0).Production(1) = 1
-        data.LocObj(0).ProdPercent(0) = 40
-        data.LocObj(0).ProdPercent(1) = 60
-
-        Dim battle As CombatClass = Attack(game, 3, 2, 2, 0)
-
-        Assert.True(battle.Conquered)
-        Assert.Equal(2, data.MapObj(0).HexObj(3, 2).Regime)
-        ' The town loses its HQ and production; its type's AutoProd starts again.
-        Assert.Equal(-1, data.LocObj(0).HQ)
-        Assert.Equal(0, data.LocObj(0).Production(0))
-        Assert.Equal(100, data.LocObj(0).ProdPercent(0))
-        Assert.Equal(-1, data.LocObj(0).Production(1))
-        Assert.Equal(0, data.LocObj(0).ProdPercent(1))
     End Sub
 End Class

@@ -1,5 +1,8 @@
 Imports System.IO
 
+' The tests share the game's global state (DrawMod.TGame, BitmapStore), so they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Builds the game the way Form1.FinishUp does once the licence check has let it go on, and the
 ''' small scenarios the tests play on, with DataClass's own methods.

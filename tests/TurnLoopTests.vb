@@ -194,6 +194,9 @@ Public Class TurnLoopTests
         Assert.IsType(Of PlayScreenClass)(Screen(game, form, nr))
         Assert.Equal(2, data.Round)
         Assert.Equal(0, data.Turn)
+        ' No order left from the replay (26 draws the map from it and blocks the play screen's
+        ' order-free actions).
+        Assert.Equal(0, game.EditObj.OrderType)
     End Sub
 
     ''' <summary>
@@ -472,5 +475,27 @@ Public Class TurnLoopTests
         Assert.Equal(4, nr)
         Assert.Equal(3, Screen(game, form, nr).HandleTimer().NewScreen)
         Assert.Equal(2, data.Round)
+    End Sub
+
+    ''' <summary>
+    ''' While the AI thread records its steps (HistoryAddHex, 2000 of them here) the history
+    ''' screen's timer counts them (GetRegimeHistoryTotSteps) from the UI thread: every count it
+    ''' reads is whole.
+    ''' </summary>
+    <Fact>
+    Public Sub HistoryCanBeCountedWhileTheAIRecordsIt()
+        Dim game As GameClass = TestGame.TwoRegimes()
+        Dim data As DataClass = game.Data
+        Dim recorder As New Thread(Sub()
+                                       For i As Integer = 1 To 2000
+                                           data.StepNr += 1
+                                           game.HandyFunctionsObj.HistoryAddHex(2, 2, 0, 0, -1, -1, -1, Nothing, -1, "", -1)
+                                       Next
+                                   End Sub)
+        recorder.Start()
+        Do While recorder.IsAlive
+            game.HandyFunctionsObj.GetRegimeHistoryTotSteps(0)
+        Loop
+        Assert.Equal(2000, game.HandyFunctionsObj.GetRegimeHistoryTotSteps(0))
     End Sub
 End Class
