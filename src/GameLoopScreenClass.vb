@@ -195,30 +195,30 @@ Public Class GameLoopScreenClass
     End Sub
 
     ''' <summary>
-    ''' Starts the AI turn of regime Data.Turn on Game.AIThread, with AIRunning and AIThreadRunning
-    ''' set until it ends. Every group plays (TempAIGroup -1; the AI test form may have left one
-    ''' group picked).
+    ''' Starts the AI turn of regime Data.Turn: InitAI plans it here, and ExecuteAI carries it out on
+    ''' Game.AIThread, with AIRunning and AIThreadRunning set until it ends. InitAI clears AIRunning
+    ''' when it ends, which the history window's timer takes (with AIThreadRunning still set) for an
+    ''' AI thread that is done, and aborts; so InitAI runs before the thread starts. Every group
+    ''' plays (TempAIGroup -1; the AI test form may have left one group picked).
     ''' </summary>
     Private Sub StartAI()
         Game.EditObj.TempAIGroup = -1
+        Game.NewAIObj.InitAI()
         Game.AIRunning = True
         Game.AIThreadRunning = True
         Game.AIThread = New System.Threading.Thread(AddressOf RunAI)
+        ' A background thread: an AI turn still running does not keep the program alive once it ends.
+        Game.AIThread.IsBackground = True
         Game.AIThread.Start()
     End Sub
 
     ''' <summary>
-    ''' The AI thread: InitAI plans the turn and ExecuteAI carries it out. InitAI clears AIRunning
-    ''' when it ends, so it is set again for ExecuteAI; when InitAI stopped before planning (the
-    ''' regime is played through its UberRegime) LastRegime is not this regime and nothing is
-    ''' executed.
+    ''' The AI thread: ExecuteAI carries out the turn InitAI planned; when InitAI stopped before
+    ''' planning (the regime is played through its UberRegime) LastRegime is not this regime and
+    ''' nothing is executed.
     ''' </summary>
     Private Sub RunAI()
-        Game.NewAIObj.InitAI()
-        If Game.NewAIObj.LastRegime = Game.Data.Turn Then
-            Game.AIRunning = True
-            Game.NewAIObj.ExecuteAI()
-        End If
+        If Game.NewAIObj.LastRegime = Game.Data.Turn Then Game.NewAIObj.ExecuteAI()
         Game.AIRunning = False
         Game.AIThreadRunning = False
     End Sub

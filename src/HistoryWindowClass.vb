@@ -804,8 +804,10 @@ Public Class HistoryWindowClass
                 showtime = Now
                 ' A step is taken while steps remain, when EndStep is -1, or once the AI has
                 ' finished and the replay has caught up. In that last case Curstep moves past
-                ' EndStep, which leads to the turn-ending branch below.
-                If Curstep < EndStep Or EndStep = -1 Or (game.EditObj.AIMoving = True And game.AIRunning = False And game.AIThreadRunning = False And Curstep >= EndStep) Then
+                ' EndStep, which leads to the turn-ending branch below. While the AI runs the
+                ' newest step is left alone: the AI thread may still be recording it, and Forward
+                ' would take it again next time as one more step.
+                If Curstep < EndStep - 1 Or (Curstep < EndStep And game.AIRunning = False And game.AIThreadRunning = False) Or EndStep = -1 Or (game.EditObj.AIMoving = True And game.AIRunning = False And game.AIThreadRunning = False And Curstep >= EndStep) Then
 
 
                     ' TempCoordList is cleared before each step, so only the hexes of the newest

@@ -104,13 +104,19 @@ Public Class PlayScreenTests
 
     ''' <summary>
     ''' Answers the next message box the program shows (it runs its own modal loop, which the
-    ''' timer's ticks reach) and returns a list that receives its text.
+    ''' timer's ticks reach) and returns a list that receives its text. The timer stops after 30
+    ''' seconds, so a box that never came leaves no timer to answer another test's dialog.
     ''' </summary>
     Private Shared Function AnswerMessageBox(ByVal answer As DialogResult) As List(Of String)
         Dim seen As New List(Of String)
         Dim t As New Timer()
+        Dim until As Date = Now.AddSeconds(30)
         t.Interval = 100
         AddHandler t.Tick, Sub()
+                               If Now > until Then
+                                   t.Stop()
+                                   Exit Sub
+                               End If
                                For Each f As Form In Application.OpenForms
                                    If f.Modal AndAlso Not TypeOf f Is Form1 Then
                                        t.Stop()

@@ -156,8 +156,24 @@ Public Class StartTests
     End Function
 
     ''' <summary>
-    ''' Answers the next Open dialog on another thread: types text (if any) and presses key. If the
-    ''' dialog is still up after that, whatever it shows is cancelled, so the test fails and does not hang.
+    ''' Presses key on X window w (as a player would) until no window matches pattern any more,
+    ''' trying again every second for up to the given seconds: a key that comes before the window
+    ''' takes input, or a Return that only closes the file name's completion list, is not the last.
+    ''' </summary>
+    Private Shared Sub PressUntilGone(ByVal w As String, ByVal key As String, ByVal pattern As String, Optional ByVal seconds As Integer = 20)
+        Dim t As Date = Now.AddSeconds(seconds)
+        Do
+            XDo("key --window " & w & " " & key)
+            For i As Integer = 1 To 5
+                Threading.Thread.Sleep(200)
+                If XDo("search --name """ & pattern & """") = "" Then Exit Sub
+            Next
+        Loop While Now < t
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next Open dialog on another thread: types text (if any) and presses key until
+    ''' the dialog is gone.
     ''' </summary>
     Private Shared Function AnswerOpen(ByVal key As String, Optional ByVal text As String = "") As Threading.Thread
         Dim t As New Threading.Thread(Sub()
@@ -165,45 +181,84 @@ Public Class StartTests
                                           If w = "" Then Exit Sub
                                           Threading.Thread.Sleep(500)
                                           If text <> "" Then XDo("type --window " & w & " """ & text & """")
-                                          XDo("key --window " & w & " " & key)
-                                          For i As Integer = 1 To 30
-                                              If XDo("search --name ""^Open$""") = "" Then Exit Sub
-                                              Threading.Thread.Sleep(200)
-                                          Next
-                                          For i As Integer = 1 To 5
-                                              If XDo("search --name ""^Open$""") = "" Then Exit Sub
-                                              For Each o As String In XDo("search --name ""^(OK|Open)$""").Split(ControlChars.Lf)
-                                                  XDo("key --window " & o.Trim() & " Escape")
-                                              Next
-                                              Threading.Thread.Sleep(1000)
-                                          Next
+                                          PressUntilGone(w, key, "^Open$")
                                       End Sub)
+        t.IsBackground = True
         t.Start()
         Return t
     End Function
 
+    ''' <summary>
+    ''' Bounds the modal dialogs a test opens on the form's thread: a timer there (its ticks run in
+    ''' the dialog's own modal loop) cancels every modal form still up after the given seconds and
+    ''' lists what it cancelled, so a dialog nobody answered fails the test instead of hanging it.
+    ''' </summary>
+    Private Class DialogBound
+        Implements IDisposable
+        Public ReadOnly Cancelled As New List(Of String)
+        Private ReadOnly t As New Timer()
+
+        Public Sub New(ByVal seconds As Integer)
+            Dim until As Date = Now.AddSeconds(seconds)
+            t.Interval = 250
+            AddHandler t.Tick, Sub()
+                                   If Now < until Then Exit Sub
+                                   Dim forms As New List(Of Form)
+                                   For Each f As Form In Application.OpenForms
+                                       forms.Add(f)
+                                   Next
+                                   For Each f As Form In forms
+                                       If f.Modal AndAlso Not TypeOf f Is Form1 Then
+                                           Cancelled.Add(f.Text & ": " & Texts(f))
+                                           f.DialogResult = DialogResult.Cancel
+                                       End If
+                                   Next
+                               End Sub
+            t.Start()
+        End Sub
+
+        ''' <summary>The texts of the controls in c, for the failure message.</summary>
+        Private Shared Function Texts(ByVal c As Control) As String
+            Dim s As String = ""
+            For Each k As Control In c.Controls
+                s &= "[" & k.Text & "]" & Texts(k)
+            Next
+            Return s
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            t.Stop()
+            t.Dispose()
+        End Sub
+    End Class
+
     <Fact>
     Public Sub LoadKeyReadsTheChosenScenarioAndPlaysIt()
-        Dim file As String = Path.Combine(Path.GetTempPath(), "wa1startload.dc1")
+        ' A name no other file starts with, so the dialog's completion list holds only this file.
+        Dim file As String = Path.Combine(Path.GetTempPath(), "wa1load" & Guid.NewGuid().ToString("N") & ".dc1")
         Dim scen As GameClass = TestGame.TwoRegimes()
         scen.Data.RegimeObj(1).Name = "Loaded Red"
         scen.Data.serialize(file)
         Dim f As TestForm = StartedForm()
+        Dim bound As New DialogBound(60)
         Try
             ' The file dialog is modal: another thread answers it as a player would. Cancelled,
             ' the menu stays; given the file, the game plays it.
             Dim answer As Threading.Thread = AnswerOpen("Escape")
             f.KeyDownOf(Keys.L)
             answer.Join()
+            Assert.Empty(bound.Cancelled)
             Assert.IsType(Of FirstScreenClass)(f.Screeny)
             answer = AnswerOpen("Return", file)
             f.KeyDownOf(Keys.L)
             answer.Join()
+            Assert.Empty(bound.Cancelled)
             Assert.Equal("Loaded Red", GetGame(f).Data.RegimeObj(1).Name)
             Assert.IsType(Of GameLoopScreenClass)(f.Screeny)
             Assert.True(PumpUntil(Function() TypeOf f.Screeny Is PlayScreenClass))
             Assert.Equal(0, GetGame(f).Data.Turn)
         Finally
+            bound.Dispose()
             f.Timer1.Enabled = False
             f.Dispose()
             IO.File.Delete(file)
@@ -247,7 +302,7 @@ Public Class StartTests
     Private Shared Sub AssertRefusedAndEnded(ByVal prog As Process, ByVal output As Text.StringBuilder, ByVal modfile As String)
         Dim msg As String = WaitWindow("^License Check$")
         Assert.NotEqual("", msg)
-        XDo("key --window " & msg & " Return")
+        PressUntilGone(msg, "Return", "^License Check$")
         Assert.True(prog.WaitForExit(30000))
         prog.WaitForExit()
         Dim out As String
@@ -276,7 +331,7 @@ Public Class StartTests
             Dim beta As String = Array.Find(lines, Function(l) l.Contains("] Beta mod"))
             Assert.NotNull(Array.Find(lines, Function(l) l.Contains("] Alpha mod")))
             XDo("type --window " & box & " " & beta.Substring(0, 1))
-            XDo("key --window " & box & " Return")
+            PressUntilGone(box, "Return", "Select Mod")
             ' The licence stand-in refuses: the program says so and ends when the message is closed.
             AssertRefusedAndEnded(prog, output, "mods/beta.txt")
             Assert.DoesNotContain("mods/alpha.txt]", output.ToString())

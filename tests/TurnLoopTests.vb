@@ -346,7 +346,7 @@ Public Class TurnLoopTests
         Assert.Equal(1, data.Round)
         Assert.False(first.IsAlive)
         Assert.NotSame(first, game.AIThread)
-        game.AIThread.Join()
+        Assert.True(game.AIThread.Join(60000))
     End Sub
 
     ''' <summary>
@@ -410,7 +410,9 @@ Public Class TurnLoopTests
         Assert.Equal(6, nr)
         Assert.Equal(2, data.Turn)
         Dim s As ScreenClass = Screen(game, form, nr)
-        Assert.Equal(-1, game.EditObj.LastHistoryStep)
+        ' The kept step is taken (a step 0, when red's AI ended before the first replay step,
+        ' leaves nothing to replay).
+        If kept > 0 Then Assert.Equal(-1, game.EditObj.LastHistoryStep)
         For x As Integer = 0 To 9
             For y As Integer = 0 To 9
                 Assert.Equal(owner.Value(x, y), game.EditObj.HisOwner(0).Value(x, y))
