@@ -1255,12 +1255,13 @@ Partial Public Class HandyFunctionsClass
     ''' <summary>
     ''' The cheapest-path search behind every prediction (see the section note). Hexes cost more than
     ''' maxap, further than maxdist steps, marked in blocked, or impassable are not reached. With
-    ''' stopatenemy hexes holding seen non-allied units can't be entered (not by air); with friendlyonly
-    ''' only own or allied hexes and unowned sea; with zocstops the path ends on a hex in enemy ZOC
-    ''' unless friendly units stand there. With prognosis enemy units and ZOC are ignored. The search
-    ''' ends early once the target hex is reached. Returns the reached hexes.
+    ''' stopatenemy hexes holding seen non-allied units can't be entered (not by air), except the
+    ''' target hex, or any such hex with enemyends, which may end a path but is not passed through;
+    ''' with friendlyonly only own or allied hexes and unowned sea; with zocstops the path ends on a
+    ''' hex in enemy ZOC unless friendly units stand there. With prognosis enemy units and ZOC are
+    ''' ignored. The search ends early once the target hex is reached. Returns the reached hexes.
     ''' </summary>
-    Private Function Predict(ByVal regnr As Integer, ByRef movetypes() As Integer, ByRef redux() As Integer, ByVal ntypes As Integer, ByVal theater As Integer, ByVal maxap As Integer, ByVal x As Integer, ByVal y As Integer, ByVal map As Integer, ByVal stopatenemy As Boolean, ByVal friendlyonly As Boolean, ByVal zocstops As Boolean, ByVal noterritorycost As Boolean, ByVal prognosis As Boolean, ByVal blocked As MapMatrix2Boolean, ByVal targetx As Integer, ByVal targety As Integer, ByVal targetmap As Integer, ByVal maxdist As Integer) As CoordList
+    Private Function Predict(ByVal regnr As Integer, ByRef movetypes() As Integer, ByRef redux() As Integer, ByVal ntypes As Integer, ByVal theater As Integer, ByVal maxap As Integer, ByVal x As Integer, ByVal y As Integer, ByVal map As Integer, ByVal stopatenemy As Boolean, ByVal friendlyonly As Boolean, ByVal zocstops As Boolean, ByVal noterritorycost As Boolean, ByVal prognosis As Boolean, ByVal enemyends As Boolean, ByVal blocked As MapMatrix2Boolean, ByVal targetx As Integer, ByVal targety As Integer, ByVal targetmap As Integer, ByVal maxdist As Integer) As CoordList
         Dim result As New CoordList
         Dim done(,) As Boolean
         Dim hcost(), hx(), hy() As Integer
@@ -1310,6 +1311,9 @@ Partial Public Class HandyFunctionsClass
                 If zocstops And th <> 2 And Not (cx = x And cy = y) Then
                     If InEnemyZOC(cx, cy, map, regnr) And Not HasFriendlyUnits(cx, cy, map, regnr) Then expand = False
                 End If
+                If stopatenemy And enemyends And th <> 2 And Not (cx = x And cy = y) Then
+                    If VisibleEnemyUnitsInHex(cx, cy, map, regnr, False, True, False) Then expand = False
+                End If
                 If expand Then
                     fromc = New Coordinate
                     fromc.x = cx : fromc.y = cy : fromc.map = map : fromc.onmap = True
@@ -1317,7 +1321,7 @@ Partial Public Class HandyFunctionsClass
                         n = HexNeighbourSameMap(cx, cy, map, d)
                         If n.onmap Then
                             If Not done(n.x, n.y) Then
-                                If CanEnterHex(regnr, th, n.x, n.y, map, stopatenemy, friendlyonly, blocked) Then
+                                If CanEnterHex(regnr, th, n.x, n.y, map, stopatenemy And Not (enemyends Or (n.x = targetx And n.y = targety And map = targetmap)), friendlyonly, blocked) Then
                                     If maxdist >= 9999 OrElse Distance(x, y, map, n.x, n.y, map, maxdist) <= maxdist Then
                                         st = GroupStepCost(regnr, movetypes, redux, ntypes, th, cx, cy, n.x, n.y, map, d, noterritorycost, prognosis)
                                         If st < 9999 Then
@@ -1470,7 +1474,7 @@ Partial Public Class HandyFunctionsClass
             budget = LowestApOfTheater(unr, th)
         End If
         budget += extraap
-        Return Predict(game.Data.UnitObj(unr).Regime, movetypes, redux, ntypes, th, budget, x, y, map, stopatenemy, friendlyonly, zocstops, noterritorycost, False, blocked, -1, -1, -1, maxdist)
+        Return Predict(game.Data.UnitObj(unr).Regime, movetypes, redux, ntypes, th, budget, x, y, map, stopatenemy, friendlyonly, zocstops, noterritorycost, False, False, blocked, -1, -1, -1, maxdist)
     End Function
 
     ''' <summary>
@@ -1478,13 +1482,15 @@ Partial Public Class HandyFunctionsClass
     ''' 1 navy, 2 air, 99 supply. stopatenemy: hexes with seen non-allied units can't be entered;
     ''' friendlyonly: only own and allied hexes (and unowned sea); zocstops: a path ends on a hex in
     ''' enemy ZOC without friendly units; noterritorycost: no APPenalty for entering foreign land;
-    ''' moveredux: percent off every step; prognosis: enemy units and ZOC are ignored; the target
-    ''' hex (targetx, targety, targetmap; -1 = none) ends the search once reached; maxdist limits the
-    ''' hex steps from the start; with sftype (-1 = none) the fuel the regime holds for qty of that
-    ''' type (FuelForMove per 10 AP) limits the reach. Arguments 12 to 18, 21 to 24 and 28 are not
-    ''' used. Returns the reached hexes.
+    ''' moveredux: percent off every step; prognosis: enemy units and ZOC are ignored; enemyends:
+    ''' with stopatenemy a hex with seen enemy units may still end a path (NewAIClass reads the
+    ''' distance to enemy-held area centres), it is only not passed through; the target hex
+    ''' (targetx, targety, targetmap; -1 = none) ends the search once reached and may be entered
+    ''' so even when enemy units hold it; maxdist limits the hex steps from the start; with sftype
+    ''' (-1 = none) the fuel the regime holds for qty of that type (FuelForMove per 10 AP) limits the
+    ''' reach. Arguments 12 to 18, 22 to 24 and 28 are not used. Returns the reached hexes.
     ''' </summary>
-    Public Function MakeMovePrediction2(ByVal regnr As Integer, ByVal movetype As Integer, ByVal theater As Integer, ByVal maxap As Integer, ByVal x As Integer, ByVal y As Integer, ByVal map As Integer, ByVal stopatenemy As Boolean, ByVal friendlyonly As Boolean, ByVal zocstops As Boolean, ByVal noterritorycost As Boolean, ByVal flag12 As Boolean, ByVal flag13 As Boolean, ByVal flag14 As Boolean, ByVal flag15 As Boolean, ByVal flag16 As Boolean, ByVal flag17 As Boolean, ByVal flag18 As Boolean, ByVal moveredux As Integer, ByVal prognosis As Boolean, ByVal flag21 As Boolean, ByVal flag22 As Boolean, ByVal flag23 As Boolean, ByVal int24 As Integer, ByVal targetx As Integer, ByVal targety As Integer, ByVal targetmap As Integer, ByVal int28 As Integer, ByVal maxdist As Integer, ByVal sftype As Integer, ByVal qty As Integer) As CoordList
+    Public Function MakeMovePrediction2(ByVal regnr As Integer, ByVal movetype As Integer, ByVal theater As Integer, ByVal maxap As Integer, ByVal x As Integer, ByVal y As Integer, ByVal map As Integer, ByVal stopatenemy As Boolean, ByVal friendlyonly As Boolean, ByVal zocstops As Boolean, ByVal noterritorycost As Boolean, ByVal flag12 As Boolean, ByVal flag13 As Boolean, ByVal flag14 As Boolean, ByVal flag15 As Boolean, ByVal flag16 As Boolean, ByVal flag17 As Boolean, ByVal flag18 As Boolean, ByVal moveredux As Integer, ByVal prognosis As Boolean, ByVal enemyends As Boolean, ByVal flag22 As Boolean, ByVal flag23 As Boolean, ByVal int24 As Integer, ByVal targetx As Integer, ByVal targety As Integer, ByVal targetmap As Integer, ByVal int28 As Integer, ByVal maxdist As Integer, ByVal sftype As Integer, ByVal qty As Integer) As CoordList
         Dim movetypes(0), redux(0) As Integer
         Dim fuel, fuelap As Integer
         movetypes(0) = movetype
@@ -1500,7 +1506,7 @@ Partial Public Class HandyFunctionsClass
                 End If
             End If
         End If
-        Return Predict(regnr, movetypes, redux, 0, theater, maxap, x, y, map, stopatenemy, friendlyonly, zocstops, noterritorycost, prognosis, Nothing, targetx, targety, targetmap, maxdist)
+        Return Predict(regnr, movetypes, redux, 0, theater, maxap, x, y, map, stopatenemy, friendlyonly, zocstops, noterritorycost, prognosis, enemyends, Nothing, targetx, targety, targetmap, maxdist)
     End Function
 
     ''' <summary>

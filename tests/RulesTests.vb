@@ -188,6 +188,35 @@ Public Class RulesTests
         Assert.Equal(0, data.LocObj(0).ProdPercent(0))
     End Sub
 
+    ''' <summary>
+    ''' The AI's route predictions stop at seen enemies: an enemy-held hex is out of reach, but it
+    ''' may end a path when it is the target (NewAIClass.MakeAdvanceAxisMatrix) or with argument 21
+    ''' (NewAIClass's distances to area centres), and no path goes on through it.
+    ''' </summary>
+    <Fact>
+    Public Sub AiRoutePredictionEndsAtTheEnemyButNeverPassesIt()
+        Dim game As GameClass = MoveScenario()
+        Dim hf As HandyFunctionsClass = game.HandyFunctionsObj
+        Dim tv As MapMatrix2
+        hf.MakeMovePrediction2(0, 0, 0, 600, 2, 2, 0, True, False, False, True, False, False, False, False, False, False, False, 0, False, False, False, False, -1, -1, -1, -1, 0, 9999, -1, 0)
+        Assert.Equal(9999, game.EditObj.TempValue(0).Value(3, 2))
+
+        hf.MakeMovePrediction2(0, 0, 0, 600, 2, 2, 0, True, False, False, True, False, False, False, False, False, False, False, 0, False, True, False, False, -1, -1, -1, -1, 0, 9999, -1, 0)
+        tv = game.EditObj.TempValue(0)
+        Assert.True(tv.Value(3, 2) < 9999)
+        Assert.True(tv.Value(4, 2) < 9999)
+        For x As Integer = 0 To 9
+            For y As Integer = 0 To 9
+                Dim c As Coordinate = game.EditObj.TempCameFrom(0).Value(x, y)
+                Assert.False(c.onmap And c.x = 3 And c.y = 2)
+            Next
+        Next
+
+        hf.MakeMovePrediction2(0, 0, 0, 600, 0, 2, 0, True, False, False, True, True, True, False, False, False, False, False, 0, False, False, False, False, -1, 3, 2, 0, 0, 9999, -1, 0)
+        Assert.True(game.EditObj.TempValue(0).Value(3, 2) < 9999)
+        Assert.Equal(2, game.EditObj.TempCameFrom(0).Value(3, 2).x)
+    End Sub
+
     <Fact>
     Public Sub AlliesShareTheMoversReconUnderRule328()
         Dim game As GameClass = MoveScenario()
