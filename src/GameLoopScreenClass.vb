@@ -103,7 +103,7 @@ Public Class GameLoopScreenClass
             Dim r As Integer = NextAwakeRegime(Game.Data.Turn)
             If r <= Game.Data.Turn Then
                 Game.Data.Round = Game.Data.Round + 1
-                GrowStatistics()
+                GrowStatistics(Game.Data)
             End If
             Game.Data.Turn = r
         End If
@@ -141,7 +141,7 @@ Public Class GameLoopScreenClass
             ResetHistory(r)
         Next
         Game.Data.Round = 1
-        GrowStatistics()
+        GrowStatistics(Game.Data)
         Game.Data.Turn = NextAwakeRegime(Game.Data.RegimeCounter)
     End Sub
 
@@ -227,26 +227,25 @@ Public Class GameLoopScreenClass
     ''' Grows every regime's per-round statistics to Round + 1 (and to the current item and
     ''' subformation type counts) where they are smaller, keeping what they hold.
     ''' </summary>
-    Private Sub GrowStatistics()
-        For r As Integer = 0 To Game.Data.RegimeCounter
-            With Game.Data.RegimeObj(r)
-                .SProd = GrowStat(.SProd, Game.Data.ItemTypeCounter)
-                .SKills = GrowStat(.SKills, Game.Data.SFTypeCounter)
-                .SLoss = GrowStat(.SLoss, Game.Data.SFTypeCounter)
-                .SPresent = GrowStat(.SPresent, Game.Data.SFTypeCounter)
-                .ExtraStat = GrowStat(.ExtraStat, 2)
+    Friend Shared Sub GrowStatistics(ByVal data As DataClass)
+        For r As Integer = 0 To data.RegimeCounter
+            With data.RegimeObj(r)
+                .SProd = GrowStat(.SProd, data.ItemTypeCounter, data.Round + 1)
+                .SKills = GrowStat(.SKills, data.SFTypeCounter, data.Round + 1)
+                .SLoss = GrowStat(.SLoss, data.SFTypeCounter, data.Round + 1)
+                .SPresent = GrowStat(.SPresent, data.SFTypeCounter, data.Round + 1)
+                .ExtraStat = GrowStat(.ExtraStat, 2, data.Round + 1)
                 ' Per type, not per round; AddSFType copies SASKilled with SKills's rows.
-                If .SASKilled.GetUpperBound(0) < Game.Data.SFTypeCounter Then ReDim Preserve .SASKilled(Game.Data.SFTypeCounter)
+                If .SASKilled.GetUpperBound(0) < data.SFTypeCounter Then ReDim Preserve .SASKilled(data.SFTypeCounter)
             End With
         Next
     End Sub
 
     ''' <summary>
-    ''' The table a (row, round) with at least rows + 1 rows and Round + 2 rounds, a itself when it
+    ''' The table a (row, round) with at least rows + 1 rows and rounds + 1 rounds, a itself when it
     ''' is big enough.
     ''' </summary>
-    Private Function GrowStat(ByVal a As Integer(,), ByVal rows As Integer) As Integer(,)
-        Dim rounds As Integer = Game.Data.Round + 1
+    Private Shared Function GrowStat(ByVal a As Integer(,), ByVal rows As Integer, ByVal rounds As Integer) As Integer(,)
         If a.GetUpperBound(0) >= rows And a.GetUpperBound(1) >= rounds Then Return a
         Dim b(Math.Max(rows, a.GetUpperBound(0)), Math.Max(rounds, a.GetUpperBound(1))) As Integer
         For i As Integer = 0 To a.GetUpperBound(0)

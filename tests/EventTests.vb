@@ -74,20 +74,6 @@ Public Class EventTests
         Return c
     End Function
 
-    ''' <summary>A predefined (template) unit of qty infantry, off the map, with PreDef nr.</summary>
-    Private Function AddPredef(ByVal data As DataClass, ByVal nr As Integer, ByVal qty As Integer) As Integer
-        Dim unr As Integer = data.AddUnit(-1, -1, 0)
-        data.UnitObj(unr).PreDef = nr
-        data.UnitObj(unr).Name = "Template"
-        Dim sf As Integer = data.AddSF(unr)
-        data.SFObj(sf).Type = 0
-        data.SFObj(sf).Qty = qty
-        data.SFObj(sf).Rdn = 100
-        data.SFObj(sf).Mor = 100
-        data.SFObj(sf).Xp = 50
-        Return unr
-    End Function
-
     ''' <summary>TestGame.TwoRegimes with no event called after moves and battles (rule 843 off).</summary>
     Private Function Scenario() As GameClass
         Dim game As GameClass = TestGame.TwoRegimes()
@@ -100,7 +86,7 @@ Public Class EventTests
     Public Sub EventRunsItsExecutesOnlyWhenItsChecksHold()
         Dim game As GameClass = Scenario()
         Dim data As DataClass = game.Data
-        AddPredef(data, 0, 5)
+        TestGame.AddTemplate(data, 0, 5)
         data.RegimeObj(0).RegimeSlot(5) = 7
         For e As Integer = 0 To 1
             data.AddEvent()
@@ -212,7 +198,7 @@ Public Class EventTests
     Public Sub UnitAddedOnEnemyHexFightsThroughCombat()
         Dim game As GameClass = Scenario()
         Dim data As DataClass = game.Data
-        AddPredef(data, 0, 40)
+        TestGame.AddTemplate(data, 0, 40)
         data.SFObj(data.UnitObj(1).SFList(0)).Qty = 1
         data.AddEvent()
         Exec(data, 0, 6, 0, 3, 2, 0).DataString = "Storm"
@@ -241,8 +227,8 @@ Public Class EventTests
     Public Sub HistoricalUnitIsAddedAndRemovedByEvents()
         Dim game As GameClass = Scenario()
         Dim data As DataClass = game.Data
-        AddPredef(data, 0, 6)
-        AddPredef(data, 1, 3)
+        TestGame.AddTemplate(data, 0, 6)
+        TestGame.AddTemplate(data, 1, 3)
         data.AddHistoricalUnit()
         With data.HistoricalUnitObj(0)
             .Name = "Rifle Division"

@@ -76,6 +76,20 @@ Module TestGame
         Return unr
     End Function
 
+    ''' <summary>A predefined (template) unit of qty infantry, off the map, with PreDef nr.</summary>
+    Public Function AddTemplate(ByVal data As DataClass, ByVal nr As Integer, ByVal qty As Integer) As Integer
+        Dim unr As Integer = data.AddUnit(-1, -1, 0)
+        data.UnitObj(unr).PreDef = nr
+        data.UnitObj(unr).Name = "Template"
+        Dim sf As Integer = data.AddSF(unr)
+        data.SFObj(sf).Type = 0
+        data.SFObj(sf).Qty = qty
+        data.SFObj(sf).Rdn = 100
+        data.SFObj(sf).Mor = 100
+        data.SFObj(sf).Xp = 50
+        Return unr
+    End Function
+
     Public Function TempFile(ByVal name As String) As String
         Return Path.Combine(Path.GetTempPath(), "wa1test_" & name)
     End Function

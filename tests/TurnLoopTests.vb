@@ -90,19 +90,6 @@ Public Class TurnLoopTests
         Line(data, e, 2)
     End Sub
 
-    ''' <summary>A template (PreDef nr) of qty infantry off the map.</summary>
-    Private Sub AddTemplate(ByVal data As DataClass, ByVal nr As Integer, ByVal qty As Integer)
-        Dim unr As Integer = data.AddUnit(-1, -1, 0)
-        data.UnitObj(unr).PreDef = nr
-        data.UnitObj(unr).Name = "Template"
-        Dim sf As Integer = data.AddSF(unr)
-        data.SFObj(sf).Type = 0
-        data.SFObj(sf).Qty = qty
-        data.SFObj(sf).Rdn = 100
-        data.SFObj(sf).Mor = 100
-        data.SFObj(sf).Xp = 50
-    End Sub
-
     ''' <summary>
     ''' A Form1 with its timer off (its first tick would run the startup and the licence check).
     ''' </summary>
@@ -211,7 +198,7 @@ Public Class TurnLoopTests
     Public Sub HistoryReplaysTheAITurnWithItsBattleAndExitsToPlay()
         Dim game As GameClass = LoopScenario()
         Dim data As DataClass = game.Data
-        AddTemplate(data, 0, 30)
+        TestGame.AddTemplate(data, 0, 30)
         AddTurnEvent(data, 1, 1, 6, 0, 2, 2, 1)
         Dim form As Form1 = NewForm()
         Dim s As ScreenClass = EndBluesFirstTurn(game, form)
@@ -360,7 +347,7 @@ Public Class TurnLoopTests
             Dim game As GameClass = TestGame.TwoRegimes()
             Dim data As DataClass = game.Data
             Assert.Equal(1, data.RuleVar(843))
-            AddTemplate(data, 0, 40)
+            TestGame.AddTemplate(data, 0, 40)
             AddTurnEvent(data, 3, 0, 6, 0, 3, 2, 0)
             If withEvent1 = 1 Then AddTurnEvent(data, 3, 0, 114, 1, 3, 42)
 

@@ -27,31 +27,13 @@ Public Class TurnRoutineTests
     End Function
 
     ''' <summary>
-    ''' The next round, with every regime's per-round statistics grown to it and to the type counts,
-    ''' as the turn loop does when a round begins.
+    ''' The next round, with every regime's per-round statistics grown to it as the turn loop does
+    ''' when a round begins.
     ''' </summary>
     Private Shared Sub NextRound(ByVal data As DataClass)
         data.Round += 1
-        For r As Integer = 0 To data.RegimeCounter
-            With data.RegimeObj(r)
-                .SProd = Grown(.SProd, data.ItemTypeCounter, data.Round + 1)
-                .SKills = Grown(.SKills, data.SFTypeCounter, data.Round + 1)
-                .SLoss = Grown(.SLoss, data.SFTypeCounter, data.Round + 1)
-                .SPresent = Grown(.SPresent, data.SFTypeCounter, data.Round + 1)
-                If .SASKilled.GetUpperBound(0) < data.SFTypeCounter Then ReDim Preserve .SASKilled(data.SFTypeCounter)
-            End With
-        Next
+        GameLoopScreenClass.GrowStatistics(data)
     End Sub
-
-    Private Shared Function Grown(ByVal a As Integer(,), ByVal rows As Integer, ByVal cols As Integer) As Integer(,)
-        Dim b(Math.Max(rows, a.GetUpperBound(0)), Math.Max(cols, a.GetUpperBound(1))) As Integer
-        For i As Integer = 0 To a.GetUpperBound(0)
-            For j As Integer = 0 To a.GetUpperBound(1)
-                b(i, j) = a(i, j)
-            Next
-        Next
-        Return b
-    End Function
 
     <Fact>
     Public Sub ProductionFillsTheHQAndSupplyReachesItsUnits()
