@@ -78,15 +78,9 @@ Module TestGame
 
     ''' <summary>A predefined (template) unit of qty infantry, off the map, with PreDef nr.</summary>
     Public Function AddTemplate(ByVal data As DataClass, ByVal nr As Integer, ByVal qty As Integer) As Integer
-        Dim unr As Integer = data.AddUnit(-1, -1, 0)
+        Dim unr As Integer = AddInfantry(data, -1, -1, -1, qty)
         data.UnitObj(unr).PreDef = nr
         data.UnitObj(unr).Name = "Template"
-        Dim sf As Integer = data.AddSF(unr)
-        data.SFObj(sf).Type = 0
-        data.SFObj(sf).Qty = qty
-        data.SFObj(sf).Rdn = 100
-        data.SFObj(sf).Mor = 100
-        data.SFObj(sf).Xp = 50
         Return unr
     End Function
 
