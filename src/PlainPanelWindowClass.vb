@@ -1,10 +1,12 @@
 ''' <summary>
-''' A plain panel: a titled window that shows a few lines of text about the game and closes on any
-''' click, after which the screen puts the unit panel back in its place. Each panel fills DrawLines
-''' with its own lines; the panel is drawn afresh on every refresh.
+''' A plain panel: a titled window with lines of text about the game and a Close button, after
+''' which the screen puts the unit panel back in its place. Each panel fills DrawLines with its own
+''' lines and adds its own controls; the panel is drawn afresh on every refresh.
 ''' </summary>
 Public Class PlainPanelWindowClass
     Inherits WindowClass
+
+    Private CloseId As Integer
 
     ''' <summary>
     ''' By default a lower panel, 1024 by 200 with a shade of 150 and the title ttitle on the left,
@@ -13,6 +15,7 @@ Public Class PlainPanelWindowClass
     ''' </summary>
     Public Sub New(ByRef tgame As GameClass, ByVal ttitle As String, Optional ByVal screenbitmap As Bitmap = Nothing, Optional ByVal sx As Integer = -1, Optional ByVal sy As Integer = -1, Optional ByVal twidth As Integer = 1024, Optional ByVal theight As Integer = 200, Optional ByVal tshade As Integer = 150, Optional ByVal ttitlecenter As Boolean = False)
         MyBase.New(tgame, twidth, theight, tshade, -1, True, 160, True, ttitle, ttitlecenter, screenbitmap, sx, sy)
+        CloseId = AddSubPart(New TextButtonPartClass("Close", 80, "Close this panel", BackBitmap, twidth - 90, 8, False, False, 25), twidth - 90, 8, 80, 25, 1)
         DoRefresh()
     End Sub
 
@@ -74,14 +77,28 @@ Public Class PlainPanelWindowClass
     End Sub
 
     ''' <summary>
-    ''' Any click closes the panel: remove the lower slot (1, 5), then bring back the unit panel
-    ''' (2, 20).
+    ''' Id of the control under x,y, -1 for none.
+    ''' </summary>
+    Protected Function ClickedPart(ByVal x As Integer, ByVal y As Integer) As Integer
+        For i As Integer = 0 To SubPartCounter
+            If x > SubPartX(i) And x < SubPartX(i) + SubPartW(i) And y > SubPartY(i) And y < SubPartY(i) + SubPartH(i) Then Return SubPartID(i)
+        Next
+        Return -1
+    End Function
+
+    ''' <summary>
+    ''' Close removes the lower slot (1, 5) and brings back the unit panel (2, 20); any other click
+    ''' goes to the control under it. A panel that acts on its controls calls this first and acts
+    ''' when no command came back.
     ''' </summary>
     Public Overrides Function HandleMouseClick(ByVal x As Integer, ByVal y As Integer, ByVal b As Integer) As WindowReturnClass
-        Dim tempreturn As New WindowReturnClass
-        tempreturn.AddCommand(1, 5)
-        tempreturn.AddCommand(2, 20)
-        tempreturn.SetFlag(True)
-        Return tempreturn
+        If ClickedPart(x, y) = CloseId Then
+            Dim tempreturn As New WindowReturnClass
+            tempreturn.AddCommand(1, 5)
+            tempreturn.AddCommand(2, 20)
+            tempreturn.SetFlag(True)
+            Return tempreturn
+        End If
+        Return MyBase.HandleMouseClick(x, y, b)
     End Function
 End Class

@@ -24,7 +24,8 @@ Public Class PlayScreenClass
     ''' </summary>
     Dim WDown As Integer
     ''' <summary>
-    ''' Handle of the order bar, 40 pixels tall and full width, starting at ScreenHeight - 245.
+    ''' Handle of the order bar, 23 pixels tall and full width, starting at ScreenHeight - 245, so
+    ''' it ends where the 222 pixels tall bottom bar (PlayExtraWindowClass2) begins.
     ''' </summary>
     Dim WOrder As Integer
     ''' <summary>
@@ -106,9 +107,9 @@ Public Class PlayScreenClass
                 WRes = AddWindow(New ResourceWindowClass(tgame), 0, 0, Game.ScreenWidth - 220, 20)
             End If
 
-            ' At 1024 pixels of height, the order bar spans y=779 to 819 and the lower panel
-            ' starts at 824, leaving a 5-pixel gap between them.
-            WOrder = AddWindow(New OrderWindowClass(tgame), 0, Game.ScreenHeight - 245, Game.ScreenWidth, 40)
+            ' At 1024 pixels of height, the order bar spans y=779 to 802 and the lower panel
+            ' starts at 824, leaving a gap between them.
+            WOrder = AddWindow(New OrderWindowClass(tgame), 0, Game.ScreenHeight - 245, Game.ScreenWidth, 23)
 
             ' CameFrom is reset so that a later rebuild of this screen falls through to the
             ' default layout and doesn't reopen production.
@@ -130,13 +131,13 @@ Public Class PlayScreenClass
                 WRes = AddWindow(New ResourceWindowClass(tgame), 0, 0, Game.ScreenWidth - 220, 20)
             End If
 
-            WOrder = AddWindow(New OrderWindowClass(tgame), 0, Game.ScreenHeight - 245, Game.ScreenWidth, 40)
+            WOrder = AddWindow(New OrderWindowClass(tgame), 0, Game.ScreenHeight - 245, Game.ScreenWidth, 23)
             ' Resetting CameFrom here has the same purpose as in the production branch.
             Game.EditObj.CameFrom = -1
         Else
-            ' Default arrival: the lower slot gets the PlayExtraWindowClass2 panel at full 1024
-            ' width, and CameFrom is left unchanged.
-            WDown = AddWindow(New PlayExtraWindowClass2(tgame, OwnBackground, OffSetX, Game.ScreenHeight - 200), OffSetX, Game.ScreenHeight - 200, 1024, 200)
+            ' Default arrival: the lower slot gets the PlayExtraWindowClass2 panel at the full
+            ' screen width and 222 pixels, the size it draws for, and CameFrom is left unchanged.
+            WDown = AddWindow(New PlayExtraWindowClass2(tgame, OwnBackground, 0, Game.ScreenHeight - 222), 0, Game.ScreenHeight - 222, Game.ScreenWidth, 222)
             WLeft = AddWindow(New PlayMainWindowClass(tgame, 0), Game.ScreenWidth - 220, 0, 220, Game.ScreenHeight - 245)
 
             If Game.Data.RuleVar(808) = 0 Then
@@ -147,7 +148,7 @@ Public Class PlayScreenClass
                 WUp = AddWindow(New InfoWindowClass(tgame), 0, Game.ScreenHeight - 265, Game.ScreenWidth - 220, 20)
                 WRes = AddWindow(New ResourceWindowClass(tgame), 0, 0, Game.ScreenWidth - 220, 20)
             End If
-            WOrder = AddWindow(New OrderWindowClass(tgame), 0, Game.ScreenHeight - 245, Game.ScreenWidth, 40)
+            WOrder = AddWindow(New OrderWindowClass(tgame), 0, Game.ScreenHeight - 245, Game.ScreenWidth, 23)
         End If
     End Sub
 
@@ -379,7 +380,7 @@ Public Class PlayScreenClass
                                     End If
 
                                     If WR.CommandData(i2) = 20 Then
-                                        WDown = AddWindow(New PlayExtraWindowClass2(Game, OwnBackground, OffSetX, Game.ScreenHeight - 200), OffSetX, Game.ScreenHeight - 200, 1024, 200)
+                                        WDown = AddWindow(New PlayExtraWindowClass2(Game, OwnBackground, 0, Game.ScreenHeight - 222), 0, Game.ScreenHeight - 222, Game.ScreenWidth, 222)
                                     End If
                                     If WR.CommandData(i2) = 45 Then
                                         WDown = AddWindow(New PrefsWindowClass(Game, OwnBackground, OffSetX, Game.ScreenHeight - 200), OffSetX, Game.ScreenHeight - 200, 1024, 200)
@@ -794,7 +795,7 @@ Public Class PlayScreenClass
                             End If
 
                             If WR.CommandData(i2) = 20 Then
-                                WDown = AddWindow(New PlayExtraWindowClass2(Game, OwnBackground, OffSetX, Game.ScreenHeight - 200), OffSetX, Game.ScreenHeight - 200, 1024, 200)
+                                WDown = AddWindow(New PlayExtraWindowClass2(Game, OwnBackground, 0, Game.ScreenHeight - 222), 0, Game.ScreenHeight - 222, Game.ScreenWidth, 222)
                             End If
                             If WR.CommandData(i2) = 45 Then
                                 WDown = AddWindow(New PrefsWindowClass(Game, OwnBackground, OffSetX, Game.ScreenHeight - 200), OffSetX, Game.ScreenHeight - 200, 1024, 200)

@@ -173,8 +173,8 @@ Public Class PlayScreenTests
         Dim play As New PlayScreenClass(game, form)
         Dim bar As Integer = WindowOf(Of PlayExtraWindowClass2)(play)
         Dim map As Integer = WindowOf(Of MapWindowClass)(play)
-        Assert.Equal(128, play.WindowX(bar))
-        Assert.Equal(824, play.WindowY(bar))
+        Assert.Equal(0, play.WindowX(bar))
+        Assert.Equal(802, play.WindowY(bar))
         Assert.Equal(1060, play.WindowW(map))
         Assert.True(WindowOf(Of PlayMainWindowClass)(play) > -1)
         Assert.True(WindowOf(Of InfoWindowClass)(play) > -1)
@@ -221,12 +221,12 @@ Public Class PlayScreenTests
         Assert.Equal(2, game.EditObj.MouseOverX)
         Assert.Equal(3, game.EditObj.MouseOverY)
         Assert.True(play.WindowFlag(info))
-        ' A click on the production panel removes it (1,5) and brings the unit panel back (2,20).
+        ' The production panel's Close removes it (1,5) and brings the unit panel back (2,20).
         Dim prod As Integer = WindowOf(Of ProdWindowClass)(play)
-        Assert.True(play.HandleMouseClick(play.WindowX(prod) + 100, play.WindowY(prod) + 100, 1).flag)
+        Assert.True(play.HandleMouseClick(play.WindowX(prod) + play.WindowW(prod) - 50, play.WindowY(prod) + 20, 1).flag)
         Assert.Equal(-1, WindowOf(Of ProdWindowClass)(play))
         Dim bar As Integer = WindowOf(Of PlayExtraWindowClass2)(play)
-        Assert.Equal(400, play.WindowY(bar))
+        Assert.Equal(378, play.WindowY(bar))
         ' The new panel is the lower slot: a refresh for it (4,20) reaches it.
         game.SelectX = 2
         game.SelectY = 2
@@ -587,8 +587,8 @@ Public Class PlayScreenTests
         Dim play As New PlayScreenClass(game, form)
         form.Screeny = play
         Dim menu As Integer = WindowOf(Of PlayMainWindowClass)(play)
-        ' The AI Debug button sits at 20,85 of the menu column.
-        FormClick(form, play.WindowX(menu) + 110, play.WindowY(menu) + 100)
+        ' The AI Debug button sits at 20,70 of the menu column.
+        FormClick(form, play.WindowX(menu) + 110, play.WindowY(menu) + 82)
         Dim ai As Form5 = Nothing
         For Each f As Form In Application.OpenForms
             If TypeOf f Is Form5 Then ai = f

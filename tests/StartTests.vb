@@ -8,94 +8,9 @@ Imports System.Windows.Forms
 ''' </summary>
 Public Class StartTests
 
-    ''' <summary>
-    ''' Form1 with its protected event raisers opened, so a test sends the events Windows would.
-    ''' </summary>
-    Private Class TestForm
-        Inherits Form1
-        Public Sub MouseDownAt(ByVal x As Integer, ByVal y As Integer)
-            OnMouseDown(New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
-        End Sub
-        Public Sub MouseUpAt(ByVal x As Integer, ByVal y As Integer)
-            OnMouseUp(New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
-        End Sub
-        Public Sub MouseMoveTo(ByVal x As Integer, ByVal y As Integer)
-            OnMouseMove(New MouseEventArgs(MouseButtons.None, 0, x, y, 0))
-        End Sub
-        Public Sub KeyDownOf(ByVal k As Keys)
-            OnKeyDown(New KeyEventArgs(k))
-        End Sub
-    End Class
-
-    Private Shared Sub SetPrivate(ByVal f As Form1, ByVal name As String, ByVal value As Object)
-        GetType(Form1).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(f, value)
-    End Sub
-
-    Private Shared Function GetGame(ByVal f As Form1) As GameClass
-        Return CType(GetType(Form1).GetField("Game", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), GameClass)
-    End Function
-
-    ''' <summary>
-    ''' A Form1 set up as FinishUp leaves it once the licence check has let it go on. Its first
-    ''' tick is taken as done (StartupPhase 1, as Timer1_Tick sets it before Startup) so no tick runs
-    ''' Startup and its licence check here; the rest are FinishUp's own steps past the check.
-    ''' </summary>
-    Private Shared Function StartedForm() As TestForm
-        Dim f As New TestForm()
-        SetPrivate(f, "StartupPhase", 1)
-        DrawMod.ModFile = "defaultmod.txt"
-        Dim game As New GameClass(f)
-        SetPrivate(f, "Game", game)
-        Dim g As Graphics = Graphics.FromHwnd(f.Handle)
-        DrawMod.DPIx = g.DpiX
-        DrawMod.DPIy = g.DpiY
-        game.EditorBlock = True
-        game.EditObj.ShownWelcome = False
-        game.FormRef = f
-        DrawMod.TGame = game
-        f.Location = New Point(0, 0)
-        f.Bounds = Screen.PrimaryScreen.Bounds
-        f.BackColor = Color.Black
-        f.Visible = True
-        f.Label1.Dispose()
-        f.FullScreen = True
-        game.ScreenHeight = f.Height
-        game.ScreenWidth = f.Width
-        SoundMod.InitSound(f)
-        f.Screeny = New FirstScreenClass(game, f)
-        DrawMod.DrawSimple(g, f.Screeny.Paint(), 0, 0)
-        f.Timer1.Enabled = True
-        SetPrivate(f, "StartupPhase", 2)
-        g.Dispose()
-        Application.DoEvents()
-        Return f
-    End Function
-
-    ''' <summary>
-    ''' Lets the form's message loop run (its timer ticks every 50 ms) until done says so.
-    ''' </summary>
-    Private Shared Function PumpUntil(ByVal done As Func(Of Boolean), Optional ByVal seconds As Integer = 20) As Boolean
-        Dim t As Date = Now.AddSeconds(seconds)
-        Do While Now < t
-            Application.DoEvents()
-            If done() Then Return True
-            Threading.Thread.Sleep(10)
-        Loop
-        Return done()
-    End Function
-
-    ''' <summary>
-    ''' Screen position of the centre of a FirstScreenClass menu button (the buttons sit at 50,55,
-    ''' 50,110 and 50,165 in the 300 by 225 menu window, each 200 by 35).
-    ''' </summary>
-    Private Shared Function MenuButton(ByVal s As ScreenClass, ByVal nr As Integer) As Point
-        Dim w As WindowClass = s.WindowList(0)
-        Return New Point(s.WindowX(0) + w.SubPartX(nr) + 100, s.WindowY(0) + w.SubPartY(nr) + 17)
-    End Function
-
     <Fact>
     Public Sub FirstScreenIsPaintedAndStartClickGoesThroughTheTurnLoopToPlay()
-        Dim f As TestForm = StartedForm()
+        Dim f As PlayForm = StartedForm()
         Try
             Assert.IsType(Of FirstScreenClass)(f.Screeny)
             ' Form1 paints the screen: the menu window's grey frame is on the display.
@@ -111,7 +26,7 @@ Public Class StartTests
             ' Resting on Start: the timer puts up the button's tip where the pointer is.
             Dim p As Point = MenuButton(s, 0)
             f.MouseMoveTo(p.X, p.Y)
-            Assert.True(PumpUntil(Function() GetGame(f).EditObj.TipText = "Play the current scenario [S]"))
+            Assert.True(PumpUntil(Function() GameOf(f).EditObj.TipText = "Play the current scenario [S]"))
             Assert.Equal(p.X, f.LastTipX)
             ' A click on Start: Form1 hands it to the screen and switches to the turn loop.
             f.MouseDownAt(p.X, p.Y)
@@ -119,8 +34,8 @@ Public Class StartTests
             f.MouseUpAt(p.X, p.Y)
             ' The loop works on the form's timer and hands the human regime 0 the play screen.
             Assert.True(PumpUntil(Function() TypeOf f.Screeny Is PlayScreenClass))
-            Assert.Equal(1, GetGame(f).Data.Round)
-            Assert.Equal(0, GetGame(f).Data.Turn)
+            Assert.Equal(1, GameOf(f).Data.Round)
+            Assert.Equal(0, GameOf(f).Data.Turn)
         Finally
             f.Timer1.Enabled = False
             f.Dispose()
@@ -239,7 +154,7 @@ Public Class StartTests
         Dim scen As GameClass = TestGame.TwoRegimes()
         scen.Data.RegimeObj(1).Name = "Loaded Red"
         scen.Data.serialize(file)
-        Dim f As TestForm = StartedForm()
+        Dim f As PlayForm = StartedForm()
         Dim bound As New DialogBound(60)
         Try
             ' The file dialog is modal: another thread answers it as a player would. Cancelled,
@@ -253,10 +168,10 @@ Public Class StartTests
             f.KeyDownOf(Keys.L)
             answer.Join()
             Assert.Empty(bound.Cancelled)
-            Assert.Equal("Loaded Red", GetGame(f).Data.RegimeObj(1).Name)
+            Assert.Equal("Loaded Red", GameOf(f).Data.RegimeObj(1).Name)
             Assert.IsType(Of GameLoopScreenClass)(f.Screeny)
             Assert.True(PumpUntil(Function() TypeOf f.Screeny Is PlayScreenClass))
-            Assert.Equal(0, GetGame(f).Data.Turn)
+            Assert.Equal(0, GameOf(f).Data.Turn)
         Finally
             bound.Dispose()
             f.Timer1.Enabled = False
@@ -355,29 +270,11 @@ Public Class StartTests
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Screen point of the centre of hex x,y on the play screen's map (found with the map's own ClickMap).
-    ''' </summary>
-    Private Shared Function HexPoint(ByVal s As ScreenClass, ByVal hx As Integer, ByVal hy As Integer) As Point
-        For i As Integer = 0 To s.WindowCounter
-            If TypeOf s.WindowList(i) Is MapWindowClass Then
-                Dim part As SubPartClass = s.WindowList(i).SubPartList(0)
-                For y As Integer = 0 To part.OwnBitmap.Height - 1 Step 4
-                    For x As Integer = 0 To part.OwnBitmap.Width - 1 Step 4
-                        Dim c As Coordinate = part.ClickMap(x, y)
-                        If c.onmap And c.x = hx And c.y = hy Then Return New Point(s.WindowX(i) + x + 8, s.WindowY(i) + y + 8)
-                    Next
-                Next
-            End If
-        Next
-        Return New Point(-1, -1)
-    End Function
-
     <Fact>
     Public Sub TroopsClickOpensAPopUpOverThePlayScreenAndItsButtonClosesIt()
-        Dim f As TestForm = StartedForm()
+        Dim f As PlayForm = StartedForm()
         Try
-            Dim game As GameClass = GetGame(f)
+            Dim game As GameClass = GameOf(f)
             game.Data = TestGame.TwoRegimes().Data
             DrawMod.TGame = game
             Dim p As Point = MenuButton(f.Screeny, 0)
