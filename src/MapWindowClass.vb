@@ -92,37 +92,142 @@ Public Class MapWindowClass
     End Sub
 
     ''' <summary>
-    ''' A left click on a hex selects it and, of the units there that the regime whose turn it is
-    ''' can see, the last in the hex's list (the one drawn on top), or no unit. The lower panel
-    ''' (4, 20), the order bar (4, 44) and the info bar (4, 29) are refreshed.
+    ''' A right click drops a pending order. A left click on a hex carries out the pending order
+    ''' (see DoOrder) or, with none, selects the hex and, of the units there that the regime whose
+    ''' turn it is can see, the last in the hex's list (the one drawn on top), or no unit. The lower
+    ''' panel (4, 20), the order bar (4, 44) and the info bar (4, 29) are refreshed.
     ''' </summary>
     Public Overrides Function HandleMouseClick(ByVal x As Integer, ByVal y As Integer, ByVal b As Integer) As WindowReturnClass
         Dim tempreturn As New WindowReturnClass
         Dim i, unr As Integer
+        If b = 2 And game.EditObj.OrderType <> 0 Then
+            OrderWindowClass.ClearOrder(game)
+            game.EditObj.FeedBackString = ""
+            PaintMap()
+            tempreturn.AddCommand(4, 20)
+            tempreturn.AddCommand(4, 44)
+            tempreturn.AddCommand(4, 29)
+            tempreturn.SetFlag(True)
+            Return tempreturn
+        End If
         If b <> 1 Then Return tempreturn
         Dim nr As Integer = SubpartNr(mapid)
         Dim c As Coordinate = SubPartList(nr).ClickMap(x - SubPartX(nr), y - SubPartY(nr))
         If Not c.onmap Then Return tempreturn
-        Dim ox As Integer = game.SelectX
-        Dim oy As Integer = game.SelectY
-        game.SelectX = c.x
-        game.SelectY = c.y
-        game.EditObj.UnitSelected = -1
-        With game.Data.MapObj(c.map).HexObj(c.x, c.y)
-            For i = 0 To .UnitCounter
-                unr = .UnitList(i)
-                If game.HandyFunctionsObj.CanWeSeeUnit(unr, game.Data.Turn) > 0 Then game.EditObj.UnitSelected = unr
-            Next
-        End With
-        SubPartList(nr).PaintCoordinate(Nothing, ox, oy)
-        SubPartList(nr).PaintCoordinate(Nothing, c.x, c.y)
-        PaintCurrentBitmap(mapid)
-        RecordView()
+        game.EditObj.FeedBackString = ""
+        If game.EditObj.OrderType <> 0 Then
+            DoOrder(c)
+            PaintMap()
+        Else
+            Dim ox As Integer = game.SelectX
+            Dim oy As Integer = game.SelectY
+            game.SelectX = c.x
+            game.SelectY = c.y
+            game.EditObj.UnitSelected = -1
+            With game.Data.MapObj(c.map).HexObj(c.x, c.y)
+                For i = 0 To .UnitCounter
+                    unr = .UnitList(i)
+                    If game.HandyFunctionsObj.CanWeSeeUnit(unr, game.Data.Turn) > 0 Then game.EditObj.UnitSelected = unr
+                Next
+            End With
+            SubPartList(nr).PaintCoordinate(Nothing, ox, oy)
+            SubPartList(nr).PaintCoordinate(Nothing, c.x, c.y)
+            PaintCurrentBitmap(mapid)
+            RecordView()
+        End If
         tempreturn.AddCommand(4, 20)
         tempreturn.AddCommand(4, 44)
         tempreturn.AddCommand(4, 29)
         tempreturn.SetFlag(True)
         Return tempreturn
+    End Function
+
+    ''' <summary>
+    ''' Carries out the pending order on hex c. A move (1) goes there through ExecuteMovement, as
+    ''' the AI moves, when MakeMovePrediction reached the hex within the unit's AP; the unit and hex
+    ''' stay selected and the order ends. An attack (2, 11, 12, 14) takes the first clicked hex with
+    ''' visible enemies as its target with the ordering unit as first attacker and shows the combat
+    ''' tab; later clicks add an own unit of the clicked hex that can reach the target. A refusal
+    ''' leaves the game as it was and puts the reason in EditObj.FeedBackString for the info bar.
+    ''' </summary>
+    Private Sub DoOrder(ByVal c As Coordinate)
+        Dim i, unr As Integer
+        Dim reason As String
+        unr = game.EditObj.OrderUnit
+        If game.EditObj.OrderType = 1 Then
+            With game.Data.UnitObj(unr)
+                If c.x = .X And c.y = .Y Then Exit Sub
+                If game.EditObj.TempValue(c.map).Value(c.x, c.y) >= 9999 Then
+                    game.EditObj.FeedBackString = "Hex " & Trim(Str(c.x)) & "," & Trim(Str(c.y)) & " is out of the reach of " & .Name & " (" & Trim(Str(game.HandyFunctionsObj.GetLowestAp(unr, False))) & " AP left)."
+                    Exit Sub
+                End If
+                game.ProcessingObj.ExecuteMovement(unr, .X, .Y, .Map, c.x, c.y, c.map)
+                game.SelectX = .X
+                game.SelectY = .Y
+            End With
+            OrderWindowClass.ClearOrder(game)
+            Exit Sub
+        End If
+        If game.EditObj.TargetX = -1 Then
+            If Not game.HandyFunctionsObj.VisibleEnemyUnitsInHex(c.x, c.y, c.map, game.Data.UnitObj(unr).Regime, False, False, False) Then
+                game.EditObj.FeedBackString = "No enemy to attack on hex " & Trim(Str(c.x)) & "," & Trim(Str(c.y)) & "."
+                Exit Sub
+            End If
+            reason = AttackReach(unr, c)
+            If Len(reason) > 0 Then
+                game.EditObj.FeedBackString = reason
+                Exit Sub
+            End If
+            game.EditObj.TargetX = c.x
+            game.EditObj.TargetY = c.y
+            game.EditObj.TempUnitList.add(unr, -1)
+            game.EditObj.SetViewMode = 2
+            Exit Sub
+        End If
+        Dim target As New Coordinate
+        target.x = game.EditObj.TargetX
+        target.y = game.EditObj.TargetY
+        target.map = c.map
+        target.onmap = True
+        reason = "No unit of yours on hex " & Trim(Str(c.x)) & "," & Trim(Str(c.y)) & " can join the attack."
+        With game.Data.MapObj(c.map).HexObj(c.x, c.y)
+            For i = .UnitCounter To 0 Step -1
+                unr = .UnitList(i)
+                If game.Data.UnitObj(unr).Regime = game.Data.Turn And Not game.EditObj.TempUnitList.CheckIfPresent(unr) Then
+                    reason = AttackReach(unr, target)
+                    If Len(reason) = 0 Then
+                        game.EditObj.TempUnitList.add(unr, -1)
+                        Exit For
+                    End If
+                End If
+            Next
+        End With
+        game.EditObj.FeedBackString = reason
+        game.EditObj.SetViewMode = 2
+    End Sub
+
+    ''' <summary>
+    ''' Why unit unr can't make the pending attack on target, "" when it can: land and naval
+    ''' attackers stand next to it with the AP for the step in, as the AI joins them; artillery must
+    ''' have it in range (CanDoArtAttack); aircraft need the AP to fly there.
+    ''' </summary>
+    Private Function AttackReach(ByVal unr As Integer, ByVal target As Coordinate) As String
+        Dim ok As Boolean
+        With game.Data.UnitObj(unr)
+            Dim dist As Integer = game.HandyFunctionsObj.Distance(.X, .Y, .Map, target.x, target.y, target.map, 9999)
+            Select Case game.EditObj.OrderType
+                Case 11
+                    ok = game.HandyFunctionsObj.CanDoArtAttack(unr, target, False)
+                Case 14
+                    ok = game.HandyFunctionsObj.HasUnitAirSF(unr) And game.HandyFunctionsObj.GetLowestAirAp(unr) >= dist * game.NewAIObj.GetSlowestAirSpeed(unr)
+                Case 12
+                    ok = dist = 1 And game.HandyFunctionsObj.HasUnitNavySF(unr) And game.HandyFunctionsObj.GetLowestAp(unr, False) >= game.HandyFunctionsObj.MoveApCostPreview(unr, .X, .Y, .Map, target.x, target.y, target.map, True, False, False, False, False, False, False, False, -1, 0)
+                Case Else
+                    ok = dist = 1 And game.HandyFunctionsObj.HasUnitlandSF(unr) And game.HandyFunctionsObj.GetLowestAp(unr, False) >= game.HandyFunctionsObj.MoveApCostPreview(unr, .X, .Y, .Map, target.x, target.y, target.map, True, False, False, False, False, False, False, False, -1, 0)
+            End Select
+            If ok Then Return ""
+            Return .Name & " can't reach hex " & Trim(Str(target.x)) & "," & Trim(Str(target.y)) & " for this attack."
+        End With
     End Function
 
     ''' <summary>

@@ -534,6 +534,25 @@ Public Class PlayScreenTests
         Assert.Equal(-1, MouseFor(bar, 500))
     End Sub
 
+    <Fact>
+    Public Sub PlayCardButtonIsReachedAtFullScreenWidthAndPlaysACardWithoutTarget()
+        Dim data As DataClass = CardScenario().Data
+        data.ActionCardObj(0).AreaSlot = -1
+        Dim f As PlayForm = Playing(data)
+        Try
+            Dim game As GameClass = GameOf(f)
+            f.ClickAt(HexPoint(f.Screeny, 1, 1))
+            Dim pp As Integer = game.Data.RegimeObj(0).ResPts
+            Dim hand As Integer = game.Data.HistoricalUnitObj(0).HandCardCounter
+            Dim button As Point = PlayButton(f.Screeny)
+            f.ClickAt(button)
+            Assert.Equal(pp - 10, game.Data.RegimeObj(0).ResPts)
+            Assert.Equal(hand - 1, game.Data.HistoricalUnitObj(0).HandCardCounter)
+        Finally
+            Finish(f)
+        End Try
+    End Sub
+
     ' ---------------------------------------------------------------- 4. the title bar
 
     <Fact>
