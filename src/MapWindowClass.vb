@@ -116,7 +116,7 @@ Public Class MapWindowClass
         If Not c.onmap Then Return tempreturn
         game.EditObj.FeedBackString = ""
         If game.EditObj.OrderType <> 0 Then
-            DoOrder(c)
+            DoOrder(c, tempreturn)
             PaintMap()
         Else
             Dim ox As Integer = game.SelectX
@@ -147,10 +147,11 @@ Public Class MapWindowClass
     ''' the AI moves, when MakeMovePrediction reached the hex within the unit's AP; the unit and hex
     ''' stay selected and the order ends. An attack (2, 11, 12, 14) takes the first clicked hex with
     ''' visible enemies as its target with the ordering unit as first attacker and shows the combat
-    ''' tab; later clicks add an own unit of the clicked hex that can reach the target. A refusal
-    ''' leaves the game as it was and puts the reason in EditObj.FeedBackString for the info bar.
+    ''' tab; later clicks add an own unit of the clicked hex that can reach the target. The other
+    ''' orders take their unit or hex (see OtherOrder). A refusal leaves the game as it was and puts
+    ''' the reason in EditObj.FeedBackString for the info bar; the order stays pending.
     ''' </summary>
-    Private Sub DoOrder(ByVal c As Coordinate)
+    Private Sub DoOrder(ByVal c As Coordinate, ByVal tempreturn As WindowReturnClass)
         Dim i, unr As Integer
         Dim reason As String
         unr = game.EditObj.OrderUnit
@@ -166,6 +167,10 @@ Public Class MapWindowClass
                 game.SelectY = .Y
             End With
             OrderWindowClass.ClearOrder(game)
+            Exit Sub
+        End If
+        If game.EditObj.OrderType <> 2 And game.EditObj.OrderType <> 11 And game.EditObj.OrderType <> 12 And game.EditObj.OrderType <> 14 Then
+            OtherOrder(c, unr, tempreturn)
             Exit Sub
         End If
         If game.EditObj.TargetX = -1 Then
@@ -204,6 +209,94 @@ Public Class MapWindowClass
         End With
         game.EditObj.FeedBackString = reason
         game.EditObj.SetViewMode = 2
+    End Sub
+
+    ''' <summary>
+    ''' The orders that take a unit or hex on the map, as the order bar marked it: a transfer (9)
+    ''' takes an own unit of the hex as receiver and a strategic transfer (35) a hex its HQ
+    ''' reaches, each then opening its panel (TransferWindowClass 2, 30; StrategicWindowClass 2,
+    ''' 35); a paradrop (19) drops the unit there with its aircraft (OrderTarget); unloading (33)
+    ''' puts the last unit the transport took aboard there; a new HQ (3) is an own HQ of the hex;
+    ''' a road (48) is built towards the neighbour hex and a bridge (49) on its side is blown.
+    ''' </summary>
+    Private Sub OtherOrder(ByVal c As Coordinate, ByVal unr As Integer, ByVal tempreturn As WindowReturnClass)
+        Dim i, t As Integer
+        Dim r As OrderResult
+        Dim hexname As String = "hex " & Trim(Str(c.x)) & "," & Trim(Str(c.y))
+        Dim marked As Integer = 99999
+        If game.EditObj.OrderType <> 9 And game.EditObj.OrderType <> 3 Then marked = game.EditObj.TempValue(c.map).Value(c.x, c.y)
+        Dim u As UnitClass = game.Data.UnitObj(unr)
+        t = -1
+        Select Case game.EditObj.OrderType
+            Case 9, 3
+                With game.Data.MapObj(c.map).HexObj(c.x, c.y)
+                    For i = 0 To .UnitCounter
+                        If .UnitList(i) <> unr And game.Data.UnitObj(.UnitList(i)).Regime = u.Regime And (game.EditObj.OrderType = 9 Or game.Data.UnitObj(.UnitList(i)).IsHQ) Then t = .UnitList(i)
+                    Next
+                End With
+                If t = -1 And game.EditObj.OrderType = 9 Then
+                    game.EditObj.FeedBackString = "No unit of yours on " & hexname & " to receive the transfer."
+                ElseIf t = -1 Then
+                    game.EditObj.FeedBackString = "No HQ of yours on " & hexname & "."
+                ElseIf game.EditObj.OrderType = 9 Then
+                    game.EditObj.OrderTarget = t
+                    tempreturn.AddCommand(1, 5)
+                    tempreturn.AddCommand(2, 30)
+                    tempreturn.AddCommand(4, 12)
+                Else
+                    game.ProcessingObj.SetUnitHq(unr, t)
+                    game.EditObj.FeedBackString = u.Name & " is under " & game.Data.UnitObj(t).Name & " now."
+                    OrderWindowClass.ClearOrder(game)
+                End If
+            Case 35
+                If marked >= 9999 Then
+                    game.EditObj.FeedBackString = hexname & " is out of the reach of the strategic transfer."
+                Else
+                    game.EditObj.TargetX = c.x
+                    game.EditObj.TargetY = c.y
+                    game.EditObj.TargetMap = c.map
+                    tempreturn.AddCommand(1, 5)
+                    tempreturn.AddCommand(2, 35)
+                    tempreturn.AddCommand(4, 12)
+                End If
+            Case 19
+                game.EditObj.OrderMap = c.map
+                r = game.ProcessingObj.paradropUnit(unr, game.EditObj.OrderTarget, c.x, c.y, c.map)
+                If r.OK Then
+                    game.SelectX = c.x
+                    game.SelectY = c.y
+                    OrderWindowClass.ClearOrder(game)
+                Else
+                    game.EditObj.FeedBackString = "Paradrop on " & hexname & " refused: " & r.ErrorString
+                End If
+            Case 33, 48
+                If marked >= 9999 Then
+                    game.EditObj.FeedBackString = "Pick the unit's hex or a hex next to it."
+                ElseIf game.EditObj.OrderType = 33 Then
+                    t = u.PassengerList(u.PassengerCounter)
+                    game.ProcessingObj.unLoadUnit(t, unr, c.x, c.y, c.map)
+                    game.EditObj.FeedBackString = game.Data.UnitObj(t).Name & " is unloaded on " & hexname & "."
+                    game.EditObj.UnitSelected = t
+                    game.SelectX = c.x
+                    game.SelectY = c.y
+                    OrderWindowClass.ClearOrder(game)
+                ElseIf game.HandyFunctionsObj.MoveApCostPreview(unr, u.X, u.Y, u.Map, c.x, c.y, c.map, False, False, False, False, False, False, False, False, -1, 0) > game.HandyFunctionsObj.GetLowestAp(unr, False) Then
+                    game.EditObj.FeedBackString = u.Name & " has not the AP to build a road to " & hexname & "."
+                Else
+                    game.ProcessingObj.BuildInfra(unr, u.X, u.Y, u.Map, game.HandyFunctionsObj.HexFacing(u.X, u.Y, u.Map, c.x, c.y, c.map) - 1)
+                    If Len(game.EditObj.FeedBackString) = 0 Then game.EditObj.FeedBackString = "Road built to " & hexname & "."
+                    game.SelectX = c.x
+                    game.SelectY = c.y
+                    OrderWindowClass.ClearOrder(game)
+                End If
+            Case 49
+                If marked >= 99990 Then
+                    game.EditObj.FeedBackString = "No bridge between the unit and " & hexname & "."
+                Else
+                    game.ProcessingObj.BlowBridge(unr, u.X, u.Y, u.Map, game.HandyFunctionsObj.HexFacing(u.X, u.Y, u.Map, c.x, c.y, c.map) - 1)
+                    OrderWindowClass.ClearOrder(game)
+                End If
+        End Select
     End Sub
 
     ''' <summary>
