@@ -2,7 +2,8 @@
 ''' The turn loop (screen 4). On its first timer tick it ends the turn of the regime whose turn it
 ''' is, moves Data.Turn to the next regime that does not sleep (a new Round when it wraps; round 1
 ''' with the first awake regime on a game not yet begun), runs that regime's start-of-turn routines
-''' and hands the turn on: a human regime goes to the play screen (3); for an AI regime the AI runs
+''' and hands the turn on: a human regime goes to the play screen (3), through the event screen (7)
+''' when the start routines gave it messages; for an AI regime the AI runs
 ''' on Game.AIThread and the history screen (6) watches it and comes back here (command 3, 4) when
 ''' it is done. Data.InTurn is True from the start routines of a turn to its end, so a game loaded
 ''' between turns (InTurn False, as the autosave writes it) starts the turn of Data.Turn without
@@ -16,6 +17,11 @@ Public Class GameLoopScreenClass
     ''' one human regime); the timer then waits here until the AI is done and goes on with the loop.
     ''' </summary>
     Private WaitForAI As Boolean
+    ''' <summary>
+    ''' The message number the turn regime's next message gets (MessCounter + 1) when StartTurn
+    ''' began: the messages from it on are the ones the start routines gave.
+    ''' </summary>
+    Private FirstMessage As Integer
 
     Public Sub New(ByRef tgame As GameClass, ByVal tformref As Form1)
         MyBase.New(tgame, -1, tformref)
@@ -41,7 +47,8 @@ Public Class GameLoopScreenClass
     End Sub
 
     ''' <summary>
-    ''' Does the loop's work: see the class summary. Returns NewScreen 3 for a human regime, 6 for
+    ''' Does the loop's work: see the class summary. Returns NewScreen 3 for a human regime (7, with
+    ''' EditObj.FromMessage the first of them, when its start routines gave it messages), 6 for
     ''' an AI regime watched from the history screen, 1 when an event asked to quit the game, and
     ''' nothing (a repaint) while it waits for an unwatched AI.
     ''' </summary>
@@ -88,6 +95,10 @@ Public Class GameLoopScreenClass
         ' (26) behind when it hands a watched AI turn back.
         Game.EditObj.OrderType = 0
         sr.NewScreen = 3
+        If Game.Data.RegimeObj(Game.Data.Turn).MessCounter >= FirstMessage Then
+            Game.EditObj.FromMessage = FirstMessage
+            sr.NewScreen = 7
+        End If
         Return sr
     End Function
 
@@ -167,6 +178,7 @@ Public Class GameLoopScreenClass
     ''' </summary>
     Private Sub StartTurn()
         Dim r As Integer = Game.Data.Turn
+        FirstMessage = Game.Data.RegimeObj(r).MessCounter + 1
         With Game.ProcessingObj
             .SetInitialReconAndZOC(r)
             .IntialZOCConquestCheck(r)
