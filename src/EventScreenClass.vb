@@ -47,6 +47,7 @@ Public Class EventScreenClass
                 Dim pic As Integer = .MessBackPic(MessNr)
                 If pic > -1 And pic <= Game.Data.EventPicCounter Then
                     DrawMod.DrawScaled(g, BitmapStore.GetBitmap(Game.Data.EventPicNr(pic), 0), 40, 60, 730, 200, True)
+                    DrawMod.DrawRectangle(g, 40, 60, 730, 200, 120, 120, 120, 255, 1)
                     ty = 275
                 End If
                 pic = .MessFrontPic(MessNr)
@@ -55,6 +56,7 @@ Public Class EventScreenClass
                     tw = 510
                 ElseIf pic > -1 And pic <= Game.Data.EventPicCounter Then
                     DrawMod.DrawScaled(g, BitmapStore.GetBitmap(Game.Data.EventPicNr(pic), 0), 580, ty, 190, 250, True)
+                    DrawMod.DrawRectangle(g, 580, ty, 190, 250, 120, 120, 120, 255, 1)
                     tw = 510
                 End If
                 If Len(.MessWav(MessNr)) > 0 Then SoundMod.PlayEventBackground(Game.AppPath & "sound/" & .MessWav(MessNr), Game.EditObj)

@@ -204,6 +204,27 @@ Public Class MessagePopUpScreenClass
         End Sub
 
         ''' <summary>
+        ''' Empties the production lines of the turn regime's locations that it can no longer
+        ''' produce, and says how many.
+        ''' </summary>
+        Private Sub CancelLostProduction()
+            Dim f As Integer
+            For l As Integer = 0 To game.Data.LocCounter
+                If game.Data.MapObj(game.EditObj.MapSelected).HexObj(game.Data.LocObj(l).X, game.Data.LocObj(l).Y).Regime = game.Data.Turn Then
+                    For p As Integer = 0 To 3
+                        If game.Data.LocObj(l).Production(p) > -1 AndAlso game.HandyFunctionsObj.CanProduceItem(l, game.Data.Turn, game.Data.LocObj(l).Production(p), -1, False, True).result = False Then
+                            f += 1
+                            game.Data.LocObj(l).Production(p) = -1
+                            game.Data.LocObj(l).ProdPointRemainder(p) = 0
+                            game.Data.LocObj(l).ProdPercent(p) = 0
+                        End If
+                    Next
+                End If
+            Next
+            If f > 0 Then MsgBox(Str(f) & " production lines have been cancelled due to this action card being played.", MsgBoxStyle.OkOnly, "Decisive Campaigns: The Blitzkrieg From Warsaw To Paris")
+        End Sub
+
+        ''' <summary>
         ''' A hex on the map picks its first marked unit (none when it has none); a line of the list
         ''' picks that unit and shows its hex; Select and Cancel close the pop-up (command 6) or hand
         ''' over to the messages the card gave (command 5, 10).
@@ -241,6 +262,18 @@ Public Class MessagePopUpScreenClass
                             game.ProcessingObj.PlayCardByUnit(Holder, game.EditObj.HandCard)
                             game.EditObj.HandCard = -1
                             PutBack()
+                            ' As the other ways of playing a card: a card that loads a game has it
+                            ' loaded now, and production lines it made impossible are cancelled.
+                            If Len(game.Data.LoadGame) > 0 Then
+                                game.FormRef.Cursor = Cursors.WaitCursor
+                                Dim tempform As Form = game.FormRef
+                                game.HandyFunctionsObj.LoadGameNow()
+                                game.FormRef = tempform
+                                game.FormRef.Cursor = Cursors.Default
+                                tempreturn.AddCommand(3, 4)
+                                Return tempreturn
+                            End If
+                            CancelLostProduction()
                             If game.Data.RegimeObj(game.Data.Turn).MessCounter > fromsave Then
                                 game.EditObj.PopupValue = 0
                                 game.EditObj.FromMessage = fromsave + 1
