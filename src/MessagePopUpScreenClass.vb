@@ -4,8 +4,9 @@
 ''' (MapSelectWindowClass); 0 shows the messages of the regime whose turn it is from
 ''' EditObj.FromMessage on; 2 shows the card EditObj.HandCard, 3 plays that card of the selected
 ''' unit on a unit picked from those its pre-event marked (UnitSelectWindowClass), 4 shows the
-''' officer of the selected unit and 6 the troops EditObj.SFSelected of the selected unit. The windows close the pop-up
-''' with command 6; Form1 then calls EditObj.MyDelegate so the opener can refresh.
+''' officer of the selected unit and 6 the troops EditObj.SFSelected of the selected unit. The
+''' windows close the pop-up with command 6; Form1 then calls EditObj.MyDelegate so the opener can
+''' refresh.
 ''' </summary>
 Public Class MessagePopUpScreenClass
     Inherits ScreenClass
