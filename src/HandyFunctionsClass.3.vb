@@ -284,7 +284,8 @@ Partial Public Class HandyFunctionsClass
     End Function
 
     ''' <summary>
-    ''' People of the unit: that of its strongest subformation by power points, -1 when empty.
+    ''' People of the unit: that of its strongest subformation by power points; a unit without
+    ''' troops (as NewUnit makes it) has its regime's people, -1 when it has no regime.
     ''' </summary>
     Public Function GetUnitPeople(ByVal unr As Integer) As Integer
         Dim i, sf, best, pow, ppl As Integer
@@ -299,6 +300,7 @@ Partial Public Class HandyFunctionsClass
                 ppl = game.Data.SFObj(sf).People
             End If
         Next
+        If ppl = -1 And game.Data.UnitObj(unr).Regime > -1 Then ppl = game.Data.RegimeObj(game.Data.UnitObj(unr).Regime).People
         Return ppl
     End Function
 

@@ -147,8 +147,8 @@ Partial Public Class ProcessingClass
             Next q
             ' The cost's share of the pool: EPCost 20 against 80 EP gives 0.25, so a
             ' subformation with 40 EP drops to 30. The cap at 1 means a cost larger than the
-            ' pool empties every subformation's EP and takes no more.
-            DammageModifier = EPCost / EPCounter
+            ' pool empties every subformation's EP and takes no more; without EP it stays 0.
+            If EPCounter > 0 Then DammageModifier = EPCost / EPCounter
             If DammageModifier > 1 Then DammageModifier = 1
             '---------------------------------------------
             'Reduce EPs
