@@ -370,4 +370,51 @@ Public Class PanelTests
             Finish(f)
         End Try
     End Sub
+
+    Private Function Msg(Of T As WindowClass)(ByVal f As PlayForm) As String
+        Return GetType(T).GetField("Msg", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Panel(Of T)(f))
+    End Function
+
+    ''' <summary>
+    ''' Refusals change nothing and say why: with 5 PP the town (10 PP) is not built and no new
+    ''' model (10 PP) is designed; no unit is made on an enemy hex; an item whose research blue
+    ''' lacks is not offered for production.
+    ''' </summary>
+    <Fact>
+    Public Sub RefusalsAreShownAndChangeNothing()
+        Dim data As DataClass = Scenario()
+        data.RegimeObj(0).ResPts = 5
+        data.ItemTypeObj(1).ResFieldNeeded(0) = 2
+        Dim f As PlayForm = Playing(data)
+        Try
+            f.ClickAt(HexPoint(f.Screeny, 2, 2))
+            Menu(f, "Build a location with the selected unit")
+            Press(Of BuildWindowClass)(f, "Build the chosen location type here")
+            Assert.Equal("Not enough PP (10).", Msg(Of BuildWindowClass)(f))
+            Assert.Equal(-1, data.MapObj(0).HexObj(2, 2).Location)
+
+            Menu(f, "Design new models of a troop type")
+            Dim types As Integer = data.SFTypeCounter
+            Press(Of SFDesignWindowClass)(f, "A new model of the chosen base type")
+            Assert.Equal("Not enough PP.", Msg(Of SFDesignWindowClass)(f))
+            Assert.Equal(types, data.SFTypeCounter)
+            Assert.Equal(5, data.RegimeObj(0).ResPts)
+
+            f.ClickAt(HexPoint(f.Screeny, 3, 2))
+            Menu(f, "A new unit or HQ on the selected hex")
+            Dim units As Integer = data.UnitCounter
+            Press(Of NewUnitWindowClass)(f, "Make a new unit on the selected hex")
+            Assert.Equal("Select a hex of your own.", Msg(Of NewUnitWindowClass)(f))
+            Assert.Equal(units, data.UnitCounter)
+
+            f.ClickAt(HexPoint(f.Screeny, 1, 1))
+            Menu(f, "Production of the selected location")
+            PickRow(Of ProdWindowClass)(f, "Items this location can produce", 1)
+            Press(Of ProdWindowClass)(f, "Produce the chosen item on the chosen line")
+            Assert.Equal(0, data.LocObj(0).Production(0))
+            Assert.Equal(100, data.LocObj(0).ProdPercent(0))
+        Finally
+            Finish(f)
+        End Try
+    End Sub
 End Class
