@@ -123,7 +123,7 @@ Public Class ProdWindowClass
 
     ''' <summary>
     ''' Set line, Clear line and Set HQ change the location, then the prognosis and the panel are
-    ''' made afresh.
+    ''' made afresh, and the production overview with them when it is over the map.
     ''' </summary>
     Public Overrides Function HandleMouseClick(ByVal x As Integer, ByVal y As Integer, ByVal b As Integer) As WindowReturnClass
         Dim tempreturn As WindowReturnClass = MyBase.HandleMouseClick(x, y, b)
@@ -155,6 +155,7 @@ Public Class ProdWindowClass
         ShareLines(l)
         game.ProcessingObj.LocationProductionPrognosis()
         DoRefresh()
+        If game.EditObj.ProdFlap Then tempreturn.AddCommand(4, 52)
         tempreturn.AddCommand(4, 44)
         tempreturn.SetFlag(True)
         Return tempreturn
