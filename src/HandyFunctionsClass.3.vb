@@ -284,8 +284,8 @@ Partial Public Class HandyFunctionsClass
     End Function
 
     ''' <summary>
-    ''' People of the unit: that of its strongest subformation by power points; for a unit without
-    ''' troops its regime's people (the counter drawing reads it), -1 when it has no regime either.
+    ''' People of the unit: that of its strongest subformation by power points; a unit without
+    ''' troops (as NewUnit makes it) has its regime's people, -1 when it has no regime.
     ''' </summary>
     Public Function GetUnitPeople(ByVal unr As Integer) As Integer
         Dim i, sf, best, pow, ppl As Integer
