@@ -12,6 +12,8 @@ Public Class BigMiniMapWindowClass
     ''' </summary>
     Public Sub New(ByRef tgame As GameClass, ByVal tbottom As Integer, ByVal tright As Integer)
         MyBase.New(tgame, tgame.ScreenWidth - tright, tgame.ScreenHeight - tbottom)
+        ' The picture kept from an earlier opening may show old owners: it is made afresh.
+        game.EditObj.MiniMap = Nothing
         Dim w As Integer = OwnBitmap.Width - 20
         Dim h As Integer = OwnBitmap.Height - 20
         MiniMapId = AddSubPart(New MiniMapPartClass(game, True, w, h, False, True, game.ScreenWidth - 220, game.ScreenHeight - 265, game.EditObj.Zoom, -1), 10, 10, w, h, 0)

@@ -247,6 +247,22 @@ Public Class EditClass
     End Sub
 
     ''' <summary>
+    ''' Writes the preferences back to the settings file in the order the constructor reads them,
+    ''' flags as 1/0.
+    ''' </summary>
+    Public Sub SavePrefs(ByVal filename As String)
+        Dim sw As StreamWriter = File.CreateText(filename)
+        sw.WriteLine(Trim(Str(Zoom)))
+        sw.WriteLine(IIf(HexRasterOn, "1", "0"))
+        sw.WriteLine(Trim(Str(HideUnit)))
+        sw.WriteLine(IIf(HideAS, "1", "0"))
+        sw.WriteLine(IIf(SpreadUnit, "1", "0"))
+        sw.WriteLine(IIf(PrefShowFOW, "1", "0"))
+        sw.WriteLine(IIf(IntroSoundOn, "1", "0"))
+        sw.Close()
+    End Sub
+
+    ''' <summary>
     ''' Reads 1/0 or True/False; an absent line keeps the default.
     ''' </summary>
     Private Function ReadBool(ByVal s As String, ByVal def As Boolean) As Boolean
