@@ -39,7 +39,7 @@ Public Class AirSupplyWindowClass
         End If
         With game.Data.UnitObj(unr)
             Reach = game.HandyFunctionsObj.MakeMovePrediction2(game.Data.Turn, mt, 2, CInt(game.Data.RuleVar(858)), .X, .Y, .Map, False, False, False, True, False, False, False, False, False, False, False, 0, False, False, False, False, 0, -1, -1, -1, 0, 9999, -1, 0)
-            DrawLine(g, "HQ " & .Name & " at " & Trim(Str(.X)) & "," & Trim(Str(.Y)) & " reaches " & Trim(Str(Reach.counter + 1)) & " hexes by air.", ty)
+            DrawLine(g, "HQ " & .Name & " at " & Trim(Str(.X)) & "," & Trim(Str(.Y)) & " reaches " & Trim(Str(Reach.counter + 1)) & " hexes by air; it holds " & Trim(Str(.Supply)) & " supply.", ty)
         End With
         Dim inreach As String = ""
         Dim outreach As String = ""

@@ -338,6 +338,35 @@ Public Class InfoPanelTests
     End Sub
 
     ''' <summary>
+    ''' Rule 650 names regime variable 5 as an extra statistic, named by string 700; the turn loop
+    ''' records it in round 1 and the screen shows it under that name. With fog of war and rule 313
+    ''' off another regime's figures are hidden; rule 313 shows them.
+    ''' </summary>
+    <Fact>
+    Public Sub StatisticsShowExtraStatsAndHideOthersInTheFog()
+        Dim data As DataClass = TestGame.TwoRegimes().Data
+        data.RuleVar(650) = 5
+        data.TempString(700) = "Morale"
+        data.RegimeObj(0).RegimeSlot(5) = 42
+        data.FOWOn = True
+        Dim f As PlayForm = PlayDriver.Playing(data)
+        Try
+            f.ClickAt(Menu(f, "The statistics of every regime"))
+            Assert.True(PumpUntil(Function() TypeOf f.Screeny Is StatsScreenClass))
+            Dim stats As StatsWindowClass = Panel(Of StatsWindowClass)(f)
+            f.ClickAt(PartPoint(Of StatsWindowClass)(f.Screeny, "Show morale by round"))
+            Assert.Equal(New String() {"Morale", "42", "42"}, stats.Table(1))
+            f.ClickAt(ListRow(Of StatsWindowClass)(f.Screeny, 1))
+            Assert.Equal(0, stats.Table.Count)
+            data.RuleVar(313) = 1
+            f.ClickAt(ListRow(Of StatsWindowClass)(f.Screeny, 1))
+            Assert.Equal(New String() {"Morale", "0", "0"}, stats.Table(1))
+        Finally
+            PlayDriver.Finish(f)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Air supply flies with movement type rule 857 over rule 858's AP: at 3 AP a hex and 9 AP the
     ''' HQ at 1,2 reaches the hexes up to 3 steps away, its unit 4 steps away lies out of reach.
     ''' Rule 516 disables it.
