@@ -20,8 +20,8 @@ Public Class BigMiniMapWindowClass
     End Sub
 
     ''' <summary>
-    ''' Centres the view on the clicked hex, then removes this window (1, 3) and puts the map back
-    ''' (2, 12).
+    ''' Centres the view on the clicked hex, then removes this window (1, 3), puts the map back
+    ''' (2, 12) and refreshes the menu (4, 18), whose Mini Map button then opens it again.
     ''' </summary>
     Public Overrides Function HandleMouseClick(ByVal x As Integer, ByVal y As Integer, ByVal b As Integer) As WindowReturnClass
         Dim tempreturn As New WindowReturnClass
@@ -31,6 +31,7 @@ Public Class BigMiniMapWindowClass
         End If
         tempreturn.AddCommand(1, 3)
         tempreturn.AddCommand(2, 12)
+        tempreturn.AddCommand(4, 18)
         tempreturn.SetFlag(True)
         Return tempreturn
     End Function

@@ -50,6 +50,15 @@ Public Class PlayMainWindowClass
     End Sub
 
     ''' <summary>
+    ''' The map slot shows the map again, or the production flap while EditObj.ProdFlap is set,
+    ''' when the menu is refreshed (4, 18), as the mini map has it after giving the map back.
+    ''' </summary>
+    Public Overrides Sub DoRefresh()
+        If game.EditObj.ProdFlap Then MapSlot = 52 Else MapSlot = 12
+        MyBase.DoRefresh()
+    End Sub
+
+    ''' <summary>
     ''' End Turn returns command 3 with data 4 (the turn loop screen). The AI button opens Form5
     ''' for game.Data.Turn; Form5 keeps the main form disabled until it is closed. A panel button
     ''' takes the lower slot back (1, 5) and opens its panel there (2, nr); the mini map and the

@@ -199,6 +199,9 @@ Public Class InfoPanelTests
             Assert.Equal(3, game.CornerY)
             Assert.Equal(-1, WindowOf(Of BigMiniMapWindowClass)(f.Screeny))
             Assert.True(WindowOf(Of MapWindowClass)(f.Screeny) > -1)
+            ' One more press opens it again.
+            f.ClickAt(Menu(f, "The whole map, over the map"))
+            Assert.True(WindowOf(Of BigMiniMapWindowClass)(f.Screeny) > -1)
         Finally
             PlayDriver.Finish(f)
         End Try
