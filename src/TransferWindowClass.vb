@@ -22,7 +22,7 @@ Public Class TransferWindowClass
             Giver = game.EditObj.OrderUnit
             Receiver = game.EditObj.OrderTarget
         End If
-        ListId = AddSubPart(New ListSubPartClass(Lines(), 6, 300, -1, game, False, "Troops", True, True, 0, True, 60, True, OwnBitmap, 400, 30), 400, 30, 300, 144, 0)
+        ListId = AddSubPart(New ListSubPartClass(Lines(), 5, 300, -1, game, False, "Troops", True, True, 0, True, 60, True, OwnBitmap, 400, 30), 400, 30, 300, 128, 0)
         TransferId = AddSubPart(New TextButtonPartClass("Transfer", 120, "Give the quantity of the picked line to the receiving unit", OwnBitmap, 730, 130), 730, 130, 120, 35, 1)
         NewSlider()
         DoRefresh()
@@ -58,7 +58,7 @@ Public Class TransferWindowClass
     Private Sub NewSlider()
         If SliderId > 0 Then RemoveSubPart(SliderId)
         Qty = 0
-        SliderId = AddSubPart(New NumberSliderSubPartClass2(game, "Quantity: ", "", 300, 0, Math.Max(1, Available()), 0, False, 1, OwnBitmap, 400, 150), 400, 150, 300, 40, 0)
+        SliderId = AddSubPart(New NumberSliderSubPartClass2(game, "Quantity: ", "", 300, 0, Math.Max(1, Available()), 0, False, 1, OwnBitmap, 400, 158), 400, 158, 300, 40, 0)
     End Sub
 
     Protected Overrides Sub DrawLines(ByVal g As Graphics, ByRef ty As Integer)

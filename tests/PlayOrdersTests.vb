@@ -98,6 +98,34 @@ Public Class PlayOrdersTests
     End Sub
 
     <Fact>
+    Public Sub AttackRefusesAHexWithoutEnemiesAndUnitsOutOfReachAndCancelDropsIt()
+        Dim data As DataClass = Scenario()
+        Dim far As Integer = TestGame.AddInfantry(data, 0, 2, 0, 10)
+        Dim f As PlayForm = Playing(data)
+        Try
+            Dim game As GameClass = GameOf(f)
+            f.ClickAt(HexPoint(f.Screeny, 2, 2))
+            f.ClickAt(Order(f, "Land attack"))
+            ' An own hex is no target; the enemy hex is.
+            f.ClickAt(HexPoint(f.Screeny, 2, 4))
+            Assert.Equal(-1, game.EditObj.TargetX)
+            Assert.Contains("No enemy", game.EditObj.FeedBackString)
+            f.ClickAt(HexPoint(f.Screeny, 3, 2))
+            Assert.Equal(3, game.EditObj.TargetX)
+            ' A unit two hexes away can't join the land attack.
+            f.ClickAt(HexPoint(f.Screeny, 0, 2))
+            Assert.False(game.EditObj.TempUnitList.CheckIfPresent(far))
+            Assert.Contains("can't reach", game.EditObj.FeedBackString)
+            f.ClickAt(Order(f, "Cancel"))
+            Assert.Equal(0, game.EditObj.OrderType)
+            Assert.Equal(-1, game.EditObj.TempUnitList.counter)
+            Assert.Equal(10, game.Data.SFObj(game.Data.UnitObj(1).SFList(0)).Qty)
+        Finally
+            Finish(f)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ArtilleryStrikeKillsOnTheTargetAndNeverTakesTheHex()
         Dim data As DataClass = Scenario(1)
         data.AddSFType()
