@@ -92,8 +92,9 @@ Public Class GameLoopScreenClass
             Return sr
         End If
         ' A human plays with no order picked: the history screen's timer leaves its replay order
-        ' (26) behind when it hands a watched AI turn back.
-        Game.EditObj.OrderType = 0
+        ' (26) behind when it hands a watched AI turn back, and an order left pending at the end
+        ' of the last turn leaves its target and attackers.
+        OrderWindowClass.ClearOrder(Game)
         sr.NewScreen = 3
         If Game.Data.RegimeObj(Game.Data.Turn).MessCounter >= FirstMessage Then
             Game.EditObj.FromMessage = FirstMessage
