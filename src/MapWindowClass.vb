@@ -270,7 +270,9 @@ Public Class MapWindowClass
                     game.EditObj.FeedBackString = "Paradrop on " & hexname & " refused: " & r.ErrorString
                 End If
             Case 33, 48
-                If marked >= 9999 Then
+                If marked >= 9999 And game.EditObj.OrderType = 48 Then
+                    game.EditObj.FeedBackString = u.Name & " can't build a road to " & hexname & "."
+                ElseIf marked >= 9999 Then
                     game.EditObj.FeedBackString = "Pick the unit's hex or a hex next to it."
                 ElseIf game.EditObj.OrderType = 33 Then
                     t = u.PassengerList(u.PassengerCounter)

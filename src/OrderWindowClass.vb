@@ -178,9 +178,10 @@ Public Class OrderWindowClass
     ''' An order button. Move predicts the unit's reach (its hexes and attack marks show on the
     ''' map), an attack starts an empty attacker list for the map to fill, and the other orders
     ''' that pick their target on the map mark the hexes they may pick: the strategic transfer the
-    ''' hexes its HQ reaches, the paradrop those its aircraft reach, unloading and roads the unit's
-    ''' hex and neighbours, bridge blowing the neighbours across a bridge. Details shows the bottom
-    ''' bar's details tab, Cancel drops the order, Attack fights the battle as the AI does and goes
+    ''' hexes its HQ reaches, the paradrop those its aircraft reach, unloading the unit's hex and
+    ''' neighbours, roads the neighbours the unit may build to (InfraHexHighlight), bridge blowing
+    ''' the neighbours across a bridge. Details shows the bottom bar's details tab, or the usual
+    ''' tabs again when it shows, Cancel drops the order, Attack fights the battle as the AI does and goes
     ''' to the combat screen (5), and loading, making an HQ, disbanding and blowing or repairing the
     ''' location are carried out at once through their ProcessingClass routines, their answer going
     ''' to EditObj.FeedBackString. The map (4, 12), this bar (4, 44), the bottom bar (4, 20) and the
@@ -197,7 +198,13 @@ Public Class OrderWindowClass
                 game.EditObj.FeedBackString = ""
                 Select Case code
                     Case DETAILS
-                        game.EditObj.SetViewMode = 1
+                        ' Details again gives the bottom bar its usual tabs back, as when it is built.
+                        If game.EditObj.SetViewMode = 1 Then
+                            game.EditObj.SetViewMode = 0
+                            game.EditObj.SetViewMode3 = False
+                        Else
+                            game.EditObj.SetViewMode = 1
+                        End If
                     Case CANCEL
                         ClearOrder(game)
                     Case ATTACK
@@ -249,13 +256,17 @@ Public Class OrderWindowClass
                                     game.HandyFunctionsObj.MakeMovePrediction(unr, .X, .Y, .Map, True, False, False, False, False, 0, False, True, False, False, False, False, False, -1)
                                 Case 35
                                     game.EditObj.OrderTarget = .HQ
-                                    game.HandyFunctionsObj.MakeMovePrediction2(.Regime, game.Data.RuleVar(0), 0, game.Data.RuleVar(78), .X, .Y, .Map, True, True, False, True, False, False, False, False, False, False, False, 0, False, False, False, False, -1, -1, -1, -1, 0, 9999, -1, 0)
+                                    ' From where DoStrategicTransfer predicts: the HQ in its old style (RuleVar 350 at 0), else the unit.
+                                    Dim origin As UnitClass = game.Data.UnitObj(If(game.Data.RuleVar(350) = 0, .HQ, unr))
+                                    game.HandyFunctionsObj.MakeMovePrediction2(.Regime, game.Data.RuleVar(0), 0, game.Data.RuleVar(78), origin.X, origin.Y, origin.Map, True, True, False, True, False, False, False, False, False, False, False, 0, False, False, False, False, -1, -1, -1, -1, 0, 9999, -1, 0)
                                 Case 19
                                     game.EditObj.OrderTarget = Transport(unr, 2)
                                     With game.Data.UnitObj(game.EditObj.OrderTarget)
                                         game.HandyFunctionsObj.MakeMovePrediction(game.EditObj.OrderTarget, .X, .Y, .Map, False, False, True, True, False, 0, False, False, False, False, False, False, False, -1)
                                     End With
-                                Case 33, 48, 49
+                                Case 48
+                                    game.HandyFunctionsObj.InfraHexHighlight(.X, .Y, .Map, unr)
+                                Case 33, 49
                                     game.HandyFunctionsObj.RedimTempValue(99999)
                                     If code = 33 Then game.EditObj.TempValue(.Map).Value(.X, .Y) = 0
                                     For d = 1 To 6

@@ -24,12 +24,17 @@ Public Class StrategicWindowClass
     End Function
 
     ''' <summary>
-    ''' The capacity the move takes from the HQ, as the AI reckons it: the cost the order's
-    ''' prediction left at the target plus RuleVar(351), times the unit's weight.
+    ''' The capacity the move takes from the HQ, as DoStrategicTransfer charges it: the cost the
+    ''' order's prediction left at the target, in the old style (RuleVar 350 at 0) plus that at the
+    ''' unit's hex, plus RuleVar(351), times the unit's weight.
     ''' </summary>
     Private Function Cost() As Integer
         Dim c As Integer = game.EditObj.TempValue(game.EditObj.TargetMap).Value(game.EditObj.TargetX, game.EditObj.TargetY)
-        Return CInt(Int((c + game.Data.RuleVar(351)) * game.HandyFunctionsObj.GetUnitWeight(game.EditObj.OrderUnit, True)))
+        With game.Data.UnitObj(game.EditObj.OrderUnit)
+            If game.Data.RuleVar(350) = 0 Then c += game.EditObj.TempValue(.Map).Value(.X, .Y)
+        End With
+        c = CInt(c + game.Data.RuleVar(351))
+        Return CInt(Int(c * game.HandyFunctionsObj.GetUnitWeight(game.EditObj.OrderUnit, True)))
     End Function
 
     Protected Overrides Sub DrawLines(ByVal g As Graphics, ByRef ty As Integer)

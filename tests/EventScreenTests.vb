@@ -153,6 +153,10 @@ Public Class EventScreenTests
             Dim play As ScreenClass = f.Screeny
             f.ClickAt(HexPoint(play, 1, 1))
             Assert.Equal(2, game.EditObj.UnitSelected)
+            ' The order bar's Details hides the HQ's officer tab; Details again brings it back.
+            f.ClickAt(PartPoint(Of OrderWindowClass)(play, "Details"))
+            Assert.Equal(New Point(-1, -1), PartPoint(Of PlayExtraWindowClass2)(play, "Click to play this actioncard"))
+            f.ClickAt(PartPoint(Of OrderWindowClass)(play, "Details"))
             Dim pp As Integer = data.RegimeObj(0).ResPts
             ' The pre-event marks units 0 and 3; Cancel plays nothing and takes the marks off.
             f.ClickAt(PartPoint(Of PlayExtraWindowClass2)(play, "Click to play this actioncard"))

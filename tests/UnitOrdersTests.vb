@@ -91,27 +91,41 @@ Public Class UnitOrdersTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' In both styles of DoStrategicTransfer (RuleVar 350 at 0: from the HQ, with the leg to the
+    ''' unit; at 1: from the unit) the HQ loses the capacity the panel shows, and a transfer over
+    ''' its capacity is refused.
+    ''' </summary>
     <Fact>
-    Public Sub StrategicTransferCarriesAUnitToAFarOwnHexWithinItsHQsCapacity()
+    Public Sub StrategicTransferTakesTheCostShownFromItsHQAndOneOverItsCapacityIsRefused()
         Dim data As DataClass = Scenario()
         Dim hq As Integer = TestGame.AddInfantry(data, 1, 1, 0, 5)
         data.UnitObj(hq).IsHQ = True
         data.UnitObj(0).HQ = hq
+        Dim second As Integer = TestGame.AddInfantry(data, 2, 4, 0, 10)
+        data.UnitObj(second).HQ = hq
         Dim f As PlayForm = Playing(data)
         Try
             Dim game As GameClass = GameOf(f)
-            game.Data.UnitObj(hq).LandCap = 10
-            GiveOrder(f, 2, 2, "Strategic", 0, 9)
-            Dim go As Point = PartPoint(Of StrategicWindowClass)(f.Screeny, "Move the unit to the target hex")
-            ' 10 capacity is too little for 10 infantry over seven hexes: refused.
-            f.ClickAt(go)
-            Assert.Equal(2, game.Data.UnitObj(0).X)
-            game.Data.UnitObj(hq).LandCap = 100000
-            f.ClickAt(go)
-            Assert.Equal(0, game.Data.UnitObj(0).X)
-            Assert.Equal(9, game.Data.UnitObj(0).Y)
-            Assert.True(game.Data.UnitObj(hq).LandCap < 100000)
-            Assert.True(WindowOf(Of PlayExtraWindowClass2)(f.Screeny) > -1)
+            For Each style As Integer In New Integer() {0, 1}
+                Dim unr As Integer = If(style = 0, 0, second)
+                Dim ux As Integer = game.Data.UnitObj(unr).X
+                Dim uy As Integer = game.Data.UnitObj(unr).Y
+                game.Data.RuleVar(350) = style
+                game.Data.UnitObj(hq).LandCap = 10
+                GiveOrder(f, ux, uy, "Strategic", 0, 8 + style)
+                Dim go As Point = PartPoint(Of StrategicWindowClass)(f.Screeny, "Move the unit to the target hex")
+                f.ClickAt(go)
+                Assert.Equal(ux, game.Data.UnitObj(unr).X)
+                Dim panel As WindowClass = f.Screeny.WindowList(WindowOf(Of StrategicWindowClass)(f.Screeny))
+                Dim said As String = CStr(GetType(StrategicWindowClass).GetField("Message", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(panel))
+                Dim cost As Integer = CInt(Text.RegularExpressions.Regex.Match(said, "needs (\d+)").Groups(1).Value)
+                game.Data.UnitObj(hq).LandCap = cost
+                f.ClickAt(go)
+                Assert.Equal(8 + style, game.Data.UnitObj(unr).Y)
+                Assert.Equal(0, game.Data.UnitObj(hq).LandCap)
+                Assert.True(WindowOf(Of PlayExtraWindowClass2)(f.Screeny) > -1)
+            Next
         Finally
             Finish(f)
         End Try
@@ -217,15 +231,30 @@ Public Class UnitOrdersTests
         Dim sappers As Integer = TestGame.AddInfantry(data, 1, 6, 0, 10)
         Dim repairers As Integer = TestGame.AddInfantry(data, 0, 8, 0, 10)
         Dim blasters As Integer = TestGame.AddInfantry(data, 0, 8, 0, 10)
+        ' Roads may be built on the plain land for 30 EP, not on the sea at 1,0.
+        data.LandscapeTypeObj(0).CanBuildRoad = True
+        data.LandscapeTypeObj(0).RoadCostModifier = 1
+        data.RoadTypeObj(0).EPCost = 30
+        data.MapObj(0).HexObj(1, 0).LandscapeType = 1
         Dim f As PlayForm = Playing(data)
         Try
             Dim game As GameClass = GameOf(f)
             For Each u As Integer In New Integer() {engineers, sappers, repairers, blasters}
                 game.Data.SFObj(game.Data.UnitObj(u).SFList(0)).EP = 5000
             Next
+            Dim sf As SFClass = game.Data.SFObj(game.Data.UnitObj(engineers).SFList(0))
+            sf.EP = 29
             GiveOrder(f, 1, 1, "Road", 1, 2)
+            Assert.False(game.HandyFunctionsObj.HasHexRoad(1, 1, 0))
+            f.ClickAt(Order(f, "Cancel"))
+            sf.EP = 5000
+            GiveOrder(f, 1, 1, "Road", 1, 0)
+            Assert.False(game.HandyFunctionsObj.HasHexRoad(1, 1, 0))
+            f.ClickAt(HexPoint(f.Screeny, 1, 2))
             Assert.True(game.HandyFunctionsObj.HasHexRoad(1, 1, 0))
             Assert.Equal(2, game.Data.UnitObj(engineers).Y)
+            Assert.Equal(4970, sf.EP)
+            Assert.Equal(80, sf.Ap)
             GiveOrder(f, 1, 6, "Blow bridge", 1, 7)
             Assert.False(game.Data.MapObj(0).HexObj(1, 6).Bridge(3))
             Assert.False(game.Data.MapObj(0).HexObj(1, 7).Bridge(0))
