@@ -25,8 +25,8 @@ Public Class NewUnitWindowClass
     End Sub
 
     ''' <summary>
-    ''' New unit and New HQ put a unit of the regime on the selected hex when the regime owns it;
-    ''' the new unit becomes the selected one.
+    ''' New unit and New HQ put a unit of the regime on the selected hex when the regime owns it and
+    ''' has the PP NewUnit charges; the new unit becomes the selected one.
     ''' </summary>
     Public Overrides Function HandleMouseClick(ByVal x As Integer, ByVal y As Integer, ByVal b As Integer) As WindowReturnClass
         Dim tempreturn As WindowReturnClass = MyBase.HandleMouseClick(x, y, b)
@@ -35,6 +35,8 @@ Public Class NewUnitWindowClass
         Dim m As Integer = game.EditObj.MapSelected
         If game.SelectX < 0 Or game.SelectY < 0 OrElse game.Data.MapObj(m).HexObj(game.SelectX, game.SelectY).Regime <> game.Data.Turn Then
             Msg = "Select a hex of your own."
+        ElseIf game.Data.Round <> 0 And game.Data.RegimeObj(game.Data.Turn).ResPts < game.Data.RuleVar(If(part = HqId, 47, 46)) Then
+            Msg = "Not enough PP (" & Trim(Str(game.Data.RuleVar(If(part = HqId, 47, 46)))) & ")."
         Else
             Dim r As OrderResult = game.ProcessingObj.NewUnit(game.SelectX, game.SelectY, m, part = HqId, game.Data.Turn)
             If r.OK Then

@@ -6,7 +6,7 @@
 Public Class PlainPanelWindowClass
     Inherits WindowClass
 
-    Private CloseId As Integer
+    Protected CloseId As Integer
 
     ''' <summary>
     ''' By default a lower panel, 1024 by 200 with a shade of 150 and the title ttitle on the left,

@@ -3,13 +3,13 @@
 ''' turn it is and every research field with its cost and whether the regime has it, a list to pick
 ''' one and a Buy button that calls ProcessingClass.BuyResearch. A refusal is shown on the panel.
 ''' The play screen gives clicks to the map, menu and order bar first, which lie over all but the
-''' panel's lowest 90 pixels, so the list, Buy and a second Close button sit there; the fields are
+''' panel's lowest 90 pixels, so the list, Buy and the panel's Close sit there; the fields are
 ''' also drawn above them.
 ''' </summary>
 Public Class PlayResearchWindowClass
     Inherits PlainPanelWindowClass
 
-    Private FieldListId, BuyId, CloseId2 As Integer
+    Private FieldListId, BuyId As Integer
     Private Fields As ListClass
     Private Msg As String = ""
 
@@ -19,7 +19,8 @@ Public Class PlayResearchWindowClass
         FieldListId = AddSubPart(New ListSubPartClass(Fields, 4, 600, 0, game, False, "", False, True, 0, True, 200, False, BackBitmap, 20, 680), 20, 680, 600, 80, 0)
         SubPartList(SubpartNr(FieldListId)).Descript = "Research fields"
         BuyId = AddSubPart(New TextButtonPartClass("Buy", 120, "Buy the chosen research field", BackBitmap, 650, 680, False, False, 25), 650, 680, 120, 25, 1)
-        CloseId2 = AddSubPart(New TextButtonPartClass("Close", 120, "Close the research panel", BackBitmap, 650, 715, False, False, 25), 650, 715, 120, 25, 1)
+        RemoveSubPart(CloseId)
+        CloseId = AddSubPart(New TextButtonPartClass("Close", 120, "Close this panel", BackBitmap, 650, 715, False, False, 25), 650, 715, 120, 25, 1)
     End Sub
 
     ''' <summary>The regime's people, whose group prices research (0 when it has none).</summary>
@@ -65,15 +66,10 @@ Public Class PlayResearchWindowClass
     End Sub
 
     ''' <summary>
-    ''' Buy buys the picked field unless the regime has it already or BuyResearch refuses; the lower
-    ''' Close does what the panel's Close does.
+    ''' Buy buys the picked field unless the regime has it already or BuyResearch refuses.
     ''' </summary>
     Public Overrides Function HandleMouseClick(ByVal x As Integer, ByVal y As Integer, ByVal b As Integer) As WindowReturnClass
         Dim tempreturn As WindowReturnClass = MyBase.HandleMouseClick(x, y, b)
-        If ClickedPart(x, y) = CloseId2 Then
-            tempreturn.AddCommand(1, 5)
-            tempreturn.AddCommand(2, 20)
-        End If
         If tempreturn.Counter > -1 Or Fields.ListCount < 0 Then Return tempreturn
         Dim f As Integer = SubPartList(SubpartNr(FieldListId)).GetSelect()
         game.EditObj.TempProdList1 = f

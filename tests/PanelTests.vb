@@ -305,7 +305,7 @@ Public Class PanelTests
             Assert.False(data.RegimeObj(0).ResField(2))
             Assert.Equal(90, data.RegimeObj(0).ResPts)
             Assert.Equal("Not enough Research Pts.", GetType(PlayResearchWindowClass).GetField("Msg", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Panel(Of PlayResearchWindowClass)(f)))
-            Press(Of PlayResearchWindowClass)(f, "Close the research panel")
+            Press(Of PlayResearchWindowClass)(f, "Close this panel")
             Assert.Equal(-1, WindowOf(Of PlayResearchWindowClass)(f.Screeny))
             Assert.True(WindowOf(Of PlayExtraWindowClass2)(f.Screeny) > -1)
         Finally
@@ -313,12 +313,12 @@ Public Class PanelTests
         End Try
     End Sub
 
-    ''' <summary>Opens a lower panel from the menu and closes it with closetip.</summary>
-    Private Sub OpenAndClose(Of T As WindowClass)(ByVal f As PlayForm, ByVal tip As String, Optional ByVal closetip As String = "Close this panel")
+    ''' <summary>Opens a lower panel from the menu and closes it with its Close.</summary>
+    Private Sub OpenAndClose(Of T As WindowClass)(ByVal f As PlayForm, ByVal tip As String)
         Menu(f, tip)
         Assert.True(WindowOf(Of T)(f.Screeny) > -1, tip)
         Assert.Equal(-1, WindowOf(Of PlayExtraWindowClass2)(f.Screeny))
-        Press(Of T)(f, closetip)
+        Press(Of T)(f, "Close this panel")
         Assert.Equal(-1, WindowOf(Of T)(f.Screeny))
         Assert.True(WindowOf(Of PlayExtraWindowClass2)(f.Screeny) > -1, tip)
     End Sub
@@ -352,7 +352,7 @@ Public Class PanelTests
             OpenAndClose(Of OfficerPoolWindowClass)(f, "The officer pool")
             OpenAndClose(Of ChangeModelWindowClass)(f, "Upgrade troops of the selected unit to a new model")
             OpenAndClose(Of SFDesignWindowClass)(f, "Design new models of a troop type")
-            OpenAndClose(Of PlayResearchWindowClass)(f, "Buy research", "Close the research panel")
+            OpenAndClose(Of PlayResearchWindowClass)(f, "Buy research")
             OpenAndClose(Of DipWindowClass)(f, "Relations with the other regimes")
             OpenAndClose(Of AirSupplyWindowClass)(f, "Air supply of the selected HQ")
             OverMap(Of BigMiniMapWindowClass)(f, "The whole map, over the map")
@@ -376,14 +376,15 @@ Public Class PanelTests
     End Function
 
     ''' <summary>
-    ''' Refusals change nothing and say why: with 5 PP the town (10 PP) is not built and no new
-    ''' model (10 PP) is designed; no unit is made on an enemy hex; an item whose research blue
-    ''' lacks is not offered for production.
+    ''' Refusals change nothing and say why: with 5 PP the town (10 PP) is not built, no new model
+    ''' (10 PP) is designed and no HQ (9 PP) is made; no unit is made on an enemy hex; an item
+    ''' whose research blue lacks is not offered for production.
     ''' </summary>
     <Fact>
     Public Sub RefusalsAreShownAndChangeNothing()
         Dim data As DataClass = Scenario()
         data.RegimeObj(0).ResPts = 5
+        data.RuleVar(47) = 9
         data.ItemTypeObj(1).ResFieldNeeded(0) = 2
         Dim f As PlayForm = Playing(data)
         Try
@@ -398,11 +399,14 @@ Public Class PanelTests
             Press(Of SFDesignWindowClass)(f, "A new model of the chosen base type")
             Assert.Equal("Not enough PP.", Msg(Of SFDesignWindowClass)(f))
             Assert.Equal(types, data.SFTypeCounter)
-            Assert.Equal(5, data.RegimeObj(0).ResPts)
 
-            f.ClickAt(HexPoint(f.Screeny, 3, 2))
             Menu(f, "A new unit or HQ on the selected hex")
             Dim units As Integer = data.UnitCounter
+            Press(Of NewUnitWindowClass)(f, "Make a new HQ on the selected hex")
+            Assert.Equal("Not enough PP (9).", Msg(Of NewUnitWindowClass)(f))
+            Assert.Equal(units, data.UnitCounter)
+            Assert.Equal(5, data.RegimeObj(0).ResPts)
+            f.ClickAt(HexPoint(f.Screeny, 3, 2))
             Press(Of NewUnitWindowClass)(f, "Make a new unit on the selected hex")
             Assert.Equal("Select a hex of your own.", Msg(Of NewUnitWindowClass)(f))
             Assert.Equal(units, data.UnitCounter)
