@@ -1,7 +1,8 @@
 ''' <summary>
 ''' One battle on one hex (GameClass.TempCombat). Init gathers the attacking units' sub-formations
-''' and those of the hostile units on the target hex, DoBattle fights the rounds, EndBattle removes
-''' the destroyed sub-formations and units, takes the hex and writes the battle to the history.
+''' and those of the hostile units on the target hex, DoBattle fights the rounds, EndBattle takes
+''' the attackers' AP, removes the destroyed sub-formations and units, takes the hex and writes the
+''' battle to the history.
 ''' Attack types as the history reads them: 1 movement contact, 2 land, 12 sea, 11 land artillery,
 ''' 13 sea artillery, 14 airstrike, 15 bombing run, 17 anticap dogfight, 19 paradrop, 21 amphibious,
 ''' 31 event or declaration of war (attackers already in the hex).
@@ -368,9 +369,10 @@ Public Class CombatClass
     End Function
 
     ''' <summary>
-    ''' Writes the kill and loss statistics, records the battle in the history, removes the
-    ''' destroyed sub-formations and units, and gives the hex to the attackers when none of its
-    ''' defenders is left (never a sea hex, never after an artillery or air strike).
+    ''' Takes the attackers' AP (PayAp), writes the kill and loss statistics, records the battle in
+    ''' the history, removes the destroyed sub-formations and units, and gives the hex to the
+    ''' attackers when none of its defenders is left (never a sea hex, never after an artillery or
+    ''' air strike).
     ''' </summary>
     Public Sub EndBattle()
         Dim p, i, unr, tp, pp As Integer
@@ -381,6 +383,7 @@ Public Class CombatClass
         Dim hx As HexClass
 
         If Not BattleFought Then Exit Sub
+        PayAp()
         hx = game.Data.MapObj(TargetMap).HexObj(TargetX, TargetY)
 
         ' Statistics: a loss for the regime that owned the killed individuals, a kill for the other side.
@@ -489,6 +492,39 @@ Public Class CombatClass
             End If
         Next
         If game.Data.RuleVar(843) > 0 Then game.EventRelatedObj.DoCheckSpecificEvent(CInt(game.Data.RuleVar(843)), -1, -1, -1, -1, -1, -1, -1, -1)
+    End Sub
+
+    ''' <summary>
+    ''' Takes from each attacking sub-formation the AP its attack asked of it (as MapWindowClass.
+    ''' AttackReach and the AI's JoinUnits functions ask it): the step into the hex for land and sea
+    ''' attacks, the flight (distance times GetSlowestAirSpeed) for an airstrike, and all its AP for
+    ''' an artillery strike, a bombing run and, with RuleVar(341) = 1, an airstrike. On top comes
+    ''' RuleVar(325) per round fought, times the attackers' stack points over 100, at most 10 times
+    ''' RuleVar(325). AP never goes below 0.
+    ''' </summary>
+    Private Sub PayAp()
+        Dim p, unr, cost, stack, extra As Integer
+        For p = 0 To PartCounter
+            If PartAttacker(p) Then stack += PartStartQty(p) * game.Data.SFTypeObj(PartType(p)).PowerPts
+        Next
+        extra = Math.Min(10 * game.Data.RuleVar(325), game.Data.RuleVar(325) * RoundsFought * stack / 100)
+        For p = 0 To PartCounter
+            If PartAttacker(p) Then
+                unr = PartUnit(p)
+                With game.Data.UnitObj(unr)
+                    Select Case AttackType
+                        Case 2, 12
+                            cost = game.HandyFunctionsObj.MoveApCostPreview(unr, .X, .Y, .Map, TargetX, TargetY, TargetMap, True, False, False, False, False, False, False, False, -1, 0)
+                        Case 14
+                            cost = game.HandyFunctionsObj.Distance(.X, .Y, .Map, TargetX, TargetY, TargetMap, 9999) * game.NewAIObj.GetSlowestAirSpeed(unr)
+                            If game.Data.RuleVar(341) = 1 Then cost = game.Data.SFObj(PartSF(p)).Ap
+                        Case 11, 13, 15
+                            cost = game.Data.SFObj(PartSF(p)).Ap
+                    End Select
+                End With
+                game.Data.SFObj(PartSF(p)).Ap = Math.Max(0, game.Data.SFObj(PartSF(p)).Ap - cost - extra)
+            End If
+        Next
     End Sub
 
     ''' <summary>Adds qty to the regime's SKills (kills) or SLoss (loss = True) of type tp in this round.</summary>

@@ -77,11 +77,16 @@ Public Class PlayOrdersTests
             Assert.True(game.EditObj.TempUnitList.CheckIfPresent(second))
             ' The combat tab lists both attackers.
             Assert.Equal(2, BarTitles(f.Screeny).FindAll(Function(t) t = "ATTACKING UNIT").Count)
+            Dim sfs() As SFClass = {game.Data.SFObj(game.Data.UnitObj(0).SFList(0)), game.Data.SFObj(game.Data.UnitObj(second).SFList(0))}
+            Dim ap() As Integer = {sfs(0).Ap, sfs(1).Ap}
             f.ClickAt(Order(f, "Attack"))
             Assert.IsType(Of CombatScreenClass)(f.Screeny)
             Dim c As CombatClass = game.TempCombat
             Assert.True(c.BattleFought)
             Assert.Equal(2, c.AttList.counter + 1)
+            ' Each attacker paid the step in: 20 AP of plain land and RuleVar(4)'s 10 for enemy land.
+            Assert.Equal(ap(0) - 30, sfs(0).Ap)
+            Assert.Equal(ap(1) - 30, sfs(1).Ap)
             Dim killed As Integer = 0
             For p As Integer = 0 To c.PartCounter
                 If Not c.PartAttacker(p) Then killed += c.PartKilled(p)
@@ -125,8 +130,9 @@ Public Class PlayOrdersTests
         End Try
     End Sub
 
+    ''' <summary>The strike fires up the guns' AP, so they can't strike again this turn.</summary>
     <Fact>
-    Public Sub ArtilleryStrikeKillsOnTheTargetAndNeverTakesTheHex()
+    Public Sub ArtilleryStrikeKillsOnTheTargetNeverTakesTheHexAndSpendsTheGunsAP()
         Dim data As DataClass = Scenario(1)
         data.AddSFType()
         With data.SFTypeObj(1)
@@ -138,6 +144,7 @@ Public Class PlayOrdersTests
         End With
         Dim gun As Integer = TestGame.AddInfantry(data, 1, 2, 0, 10)
         data.SFObj(data.UnitObj(gun).SFList(0)).Type = 1
+        TestGame.AddInfantry(data, 3, 1, 1, 10)
         Dim f As PlayForm = Playing(data)
         Try
             Dim game As GameClass = GameOf(f)
@@ -152,6 +159,13 @@ Public Class PlayOrdersTests
             Assert.Equal(-1, game.Data.MapObj(0).HexObj(3, 2).UnitCounter)
             Assert.False(game.TempCombat.Conquered)
             Assert.Equal(1, game.Data.MapObj(0).HexObj(3, 2).Regime)
+            ' The enemy at 3,1 is in range too, but the guns have no AP left.
+            f.ClickAt(PartPoint(Of WindowClass)(f.Screeny, "Back to the play screen"))
+            f.ClickAt(HexPoint(f.Screeny, 1, 2))
+            f.ClickAt(Order(f, "Artillery"))
+            f.ClickAt(HexPoint(f.Screeny, 3, 1))
+            Assert.Equal(-1, game.EditObj.TargetX)
+            Assert.Contains("can't reach", game.EditObj.FeedBackString)
         Finally
             Finish(f)
         End Try
