@@ -154,6 +154,10 @@ Public Class StartTests
         Dim scen As GameClass = TestGame.TwoRegimes()
         scen.Data.RegimeObj(1).Name = "Loaded Red"
         scen.Data.serialize(file)
+        ' Mono's file dialog keeps what it last did in the user's mwf_config: names opened before,
+        ' which drop down over the name being typed, and "Desktop://" as the folder, which it takes
+        ' for a missing ~/Desktop on the next open. A player's first load starts from none of it.
+        GetType(Form).Assembly.GetType("System.Windows.Forms.MWFConfig").GetMethod("RemoveAllClassValues").Invoke(Nothing, New Object() {"FileDialog"})
         Dim f As PlayForm = StartedForm()
         Dim bound As New DialogBound(60)
         Try
