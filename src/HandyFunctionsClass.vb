@@ -1,4 +1,4 @@
-''' <summary>
+﻿''' <summary>
 ''' The game's rule helpers, part A: hex geometry, movement and supply reach, recon and zone of
 ''' control, supply amounts, regime relations and the HQ chain. Part B (HandyFunctionsClass.2.vb)
 ''' holds the unit, troop, power, staff, production, history and message helpers.
@@ -1548,12 +1548,12 @@ Partial Public Class HandyFunctionsClass
     ''' Marks in TempValue(map) with 0 each neighbour of (x, y) that engineer unit unr can build a
     ''' road or bridge to (see ProcessingClass.BuildInfra) and gives every other hex 9999. Needs
     ''' RuleVar(32) above -1, a neighbour whose landscape allows roads, something to build on that
-    ''' side (a road, or a bridge over an unbridged river) and enough engineer points in the unit.
+    ''' side and the engineer points BuildInfra takes for it: a river side's bridge cost, else (or
+    ''' when that is 0) the cost of the road type built.
     ''' </summary>
     Public Sub InfraHexHighlight(ByVal x As Integer, ByVal y As Integer, ByVal map As Integer, ByVal unr As Integer)
-        Dim d, side, lt, cost, ep, i As Integer
+        Dim d, side, lt, cost, ep, i, river, road, rt As Integer
         Dim n As Coordinate
-        Dim bridge As Boolean
         RedimTempValue(9999)
         If game.Data.RuleVar(32) < 0 Then Exit Sub
         For i = 0 To game.Data.UnitObj(unr).SFCount
@@ -1566,18 +1566,22 @@ Partial Public Class HandyFunctionsClass
                 lt = game.Data.MapObj(map).HexObj(n.x, n.y).LandscapeType
                 If lt > -1 Then
                     If game.Data.LandscapeTypeObj(lt).CanBuildRoad Then
+                        river = game.Data.MapObj(map).HexObj(x, y).RiverType(side)
+                        road = game.Data.MapObj(map).HexObj(x, y).RoadType(side)
+                        rt = -1
+                        If road = -1 Then
+                            rt = CInt(game.Data.RuleVar(32))
+                        ElseIf road = game.Data.RuleVar(821) Then
+                            rt = CInt(game.Data.RuleVar(820))
+                        End If
                         cost = 0
-                        bridge = False
-                        If game.Data.MapObj(map).HexObj(x, y).RiverType(side) > -1 And Not game.Data.MapObj(map).HexObj(x, y).Bridge(side) Then
-                            cost = CInt(game.Data.LandscapeTypeObj(lt).RoadCostModifier * game.Data.BridgeObj(0).EPCost * game.Data.RiverTypeObj(game.Data.MapObj(map).HexObj(x, y).RiverType(side)).BridgeCostModifier)
-                            bridge = True
+                        If river > -1 Then cost = CInt(game.Data.LandscapeTypeObj(lt).RoadCostModifier * game.Data.BridgeObj(0).EPCost * game.Data.RiverTypeObj(river).BridgeCostModifier)
+                        If cost = 0 And rt > -1 Then cost = CInt(game.Data.LandscapeTypeObj(lt).RoadCostModifier * game.Data.RoadTypeObj(rt).EPCost)
+                        ' Marked where BuildInfra changes something: a river's missing bridge, a
+                        ' missing road, or (no river) the upgrade of a RuleVar(821) road.
+                        If (river > -1 And Not game.Data.MapObj(map).HexObj(x, y).Bridge(side)) Or road = -1 Or (river = -1 And rt > -1 And rt <> road) Then
+                            If ep >= cost Then game.EditObj.TempValue(map).Value(n.x, n.y) = 0
                         End If
-                        If game.Data.MapObj(map).HexObj(x, y).RoadType(side) = -1 And Not bridge Then
-                            cost = CInt(game.Data.LandscapeTypeObj(lt).RoadCostModifier * game.Data.RoadTypeObj(CInt(game.Data.RuleVar(32))).EPCost)
-                        ElseIf Not bridge Then
-                            cost = -1
-                        End If
-                        If cost > -1 And ep >= cost Then game.EditObj.TempValue(map).Value(n.x, n.y) = 0
                     End If
                 End If
             End If

@@ -29,14 +29,14 @@ Public Class SFDesignWindowClass
         UpgradeId = AddSubPart(New TextButtonPartClass("Upgrade", 110, "The next mark of the chosen model", BackBitmap, 640, 125, False, False, 25), 640, 125, 110, 25, 1)
     End Sub
 
-    ''' <summary>Base types (new model) and the regime's models (improve, upgrade), with costs.</summary>
+    ''' <summary>Base types (new model) and the regime's models, ModelID above 0 (improve, upgrade), with costs.</summary>
     Private Function MakeTypes() As ListClass
         Dim rows As New ListClass
         For t As Integer = 0 To game.Data.SFTypeCounter
             SetCosts(t)
             With game.Data.SFTypeObj(t)
                 If .ModelIsBase Then rows.add(.Name & " (base)", t, "new model: " & Trim(Str(.TempNewCost)) & " " & Pool(t))
-                If Not .ModelIsBase And .ModelRegime = game.Data.Turn Then rows.add(.Name, t, "improve: " & Trim(Str(.TempImproveCost)) & ", upgrade: " & Trim(Str(.TempUpgradeCost)) & " " & Pool(t))
+                If .ModelID > 0 And .ModelRegime = game.Data.Turn Then rows.add(.Name, t, "improve: " & Trim(Str(.TempImproveCost)) & ", upgrade: " & Trim(Str(.TempUpgradeCost)) & " " & Pool(t))
             End With
         Next
         Return rows
@@ -116,7 +116,7 @@ Public Class SFDesignWindowClass
                 Else
                     game.ProcessingObj.MakeNewSFTypeModel(t)
                 End If
-            ElseIf .ModelIsBase Or .ModelRegime <> game.Data.Turn Then
+            ElseIf Not (.ModelID > 0 And .ModelRegime = game.Data.Turn) Then
                 Msg = "Only your own models can be improved or upgraded."
             ElseIf Have(t) < If(part = ImproveId, .TempImproveCost, .TempUpgradeCost) Then
                 Msg = "Not enough " & Pool(t) & "."

@@ -224,10 +224,12 @@ Public Class PanelTests
     End Sub
 
     ''' <summary>
-    ''' Job 3: a new model of the infantry (Rifling: 10 PP, named from the list), its improvement
-    ''' (nothing new: free) and its mark II (10 PP); then, with Tactics bought, blue's infantry model
-    ''' is improved (20 PP) and 5 of unit 0's 10 infantry change to it, paid from its HQ (20
-    ''' production points a troop at 10 a supply point: 10 supply).
+    ''' Job 3: blue's start model (family -1) is not offered, and Improve with only the base type
+    ''' to pick is refused and renames nothing; a new model of the infantry (Rifling: 10 PP, named
+    ''' from the list), its improvement (nothing new: free, "Garand B") and its mark II (10 PP);
+    ''' then, with Tactics bought, the first Garand is improved (20 PP) and 5 of unit 0's 10
+    ''' infantry, now Garands, change to it, paid from its HQ (20 production points a troop at 10
+    ''' a supply point: 10 supply).
     ''' </summary>
     <Fact>
     Public Sub DesignNewModelImproveUpgradeAndChangeTroopsToTheNewModel()
@@ -236,7 +238,12 @@ Public Class PanelTests
         Try
             Dim game As GameClass = GameOf(f)
             Assert.Equal(0, data.SFTypeObj(1).ModelRegime)
+            Dim name As String = data.SFTypeObj(1).Name
             Menu(f, "Design new models of a troop type")
+            PickRow(Of SFDesignWindowClass)(f, "Troop types", 1)
+            Press(Of SFDesignWindowClass)(f, "An improved version of the chosen model")
+            Assert.Equal(2, data.SFTypeCounter)
+            Assert.Equal(name, data.SFTypeObj(1).Name)
             PickRow(Of SFDesignWindowClass)(f, "Troop types", 0)
             Press(Of SFDesignWindowClass)(f, "A new model of the chosen base type")
             Assert.Equal(3, data.SFTypeCounter)
@@ -244,12 +251,14 @@ Public Class PanelTests
             Assert.Equal(0, data.SFTypeObj(3).ModelRegime)
             Assert.Equal(1, data.SFTypeObj(3).ModelLevel)
             Assert.Equal(90, data.RegimeObj(0).ResPts)
-            PickRow(Of SFDesignWindowClass)(f, "Troop types", 2)
+            PickRow(Of SFDesignWindowClass)(f, "Troop types", 1)
             Press(Of SFDesignWindowClass)(f, "An improved version of the chosen model")
             Assert.Equal(2, data.SFTypeObj(4).ModelVersion)
+            Assert.Equal("Garand B", data.SFTypeObj(4).Name)
+            Assert.Equal(name, data.SFTypeObj(1).Name)
             Assert.Equal(4, data.SFTypeObj(3).UpgradeToo)
             Assert.Equal(90, data.RegimeObj(0).ResPts)
-            PickRow(Of SFDesignWindowClass)(f, "Troop types", 2)
+            PickRow(Of SFDesignWindowClass)(f, "Troop types", 1)
             Press(Of SFDesignWindowClass)(f, "The next mark of the chosen model")
             Assert.Equal(2, data.SFTypeObj(5).ModelMark)
             Assert.Equal(80, data.RegimeObj(0).ResPts)
@@ -261,10 +270,11 @@ Public Class PanelTests
             Menu(f, "Design new models of a troop type")
             PickRow(Of SFDesignWindowClass)(f, "Troop types", 1)
             Press(Of SFDesignWindowClass)(f, "An improved version of the chosen model")
-            Assert.Equal(6, data.SFTypeObj(1).UpgradeToo)
-            Assert.Equal(20, data.SFTypeObj(1).UpgradeCost)
+            Assert.Equal(6, data.SFTypeObj(3).UpgradeToo)
+            Assert.Equal(20, data.SFTypeObj(3).UpgradeCost)
             Assert.Equal(50, data.RegimeObj(0).ResPts)
 
+            data.SFObj(data.UnitObj(0).SFList(0)).Type = 3
             f.ClickAt(HexPoint(f.Screeny, 2, 2))
             Menu(f, "Upgrade troops of the selected unit to a new model")
             Dim supply As Integer = data.UnitObj(2).Supply
@@ -278,7 +288,7 @@ Public Class PanelTests
             For i As Integer = 0 To data.UnitObj(0).SFCount
                 qty(data.SFObj(data.UnitObj(0).SFList(i)).Type) += data.SFObj(data.UnitObj(0).SFList(i)).Qty
             Next
-            Assert.Equal(5, qty(1))
+            Assert.Equal(5, qty(3))
             Assert.Equal(5, qty(6))
             Assert.Equal(supply - 10, data.UnitObj(2).Supply)
         Finally

@@ -217,11 +217,14 @@ Public Class UnitOrdersTests
         Dim data As DataClass = Scenario()
         data.RuleVar(7) = 0
         data.AddRiverType()
-        ' A bridged river between 1,6 and its neighbour 1,7 (side 3 of 1,6, side 0 of 1,7).
-        data.MapObj(0).HexObj(1, 6).RiverType(3) = 0
-        data.MapObj(0).HexObj(1, 6).Bridge(3) = True
-        data.MapObj(0).HexObj(1, 7).RiverType(0) = 0
-        data.MapObj(0).HexObj(1, 7).Bridge(0) = True
+        ' Bridged rivers between 1,1 and 1,2 and between 1,6 and 1,7 (side 3 of the upper hex,
+        ' side 0 of the lower).
+        For Each ry As Integer In New Integer() {1, 6}
+            data.MapObj(0).HexObj(1, ry).RiverType(3) = 0
+            data.MapObj(0).HexObj(1, ry).Bridge(3) = True
+            data.MapObj(0).HexObj(1, ry + 1).RiverType(0) = 0
+            data.MapObj(0).HexObj(1, ry + 1).Bridge(0) = True
+        Next
         data.AddLocType()
         data.LocTypeObj(0).StructuralPts = 10000
         data.AddLoc(0, 8, 0)
@@ -231,11 +234,20 @@ Public Class UnitOrdersTests
         Dim sappers As Integer = TestGame.AddInfantry(data, 1, 6, 0, 10)
         Dim repairers As Integer = TestGame.AddInfantry(data, 0, 8, 0, 10)
         Dim blasters As Integer = TestGame.AddInfantry(data, 0, 8, 0, 10)
-        ' Roads may be built on the plain land for 30 EP, not on the sea at 1,0.
+        ' Roads may be built on the plain land for 30 EP, not on the sea at 1,0. The bridged river
+        ' south of 1,1 has no road: building there takes the bridge's 50 EP. South of 1,2
+        ' runs a road of type 0 (RuleVar 821), upgraded to type 1 (RuleVar 820) for 40 EP.
         data.LandscapeTypeObj(0).CanBuildRoad = True
         data.LandscapeTypeObj(0).RoadCostModifier = 1
         data.RoadTypeObj(0).EPCost = 30
+        data.BridgeObj(0).EPCost = 50
         data.MapObj(0).HexObj(1, 0).LandscapeType = 1
+        data.AddRoadType()
+        data.RoadTypeObj(1).EPCost = 40
+        data.RuleVar(820) = 1
+        data.RuleVar(821) = 0
+        data.MapObj(0).HexObj(1, 2).RoadType(3) = 0
+        data.MapObj(0).HexObj(1, 3).RoadType(0) = 0
         Dim f As PlayForm = Playing(data)
         Try
             Dim game As GameClass = GameOf(f)
@@ -243,7 +255,7 @@ Public Class UnitOrdersTests
                 game.Data.SFObj(game.Data.UnitObj(u).SFList(0)).EP = 5000
             Next
             Dim sf As SFClass = game.Data.SFObj(game.Data.UnitObj(engineers).SFList(0))
-            sf.EP = 29
+            sf.EP = 49
             GiveOrder(f, 1, 1, "Road", 1, 2)
             Assert.False(game.HandyFunctionsObj.HasHexRoad(1, 1, 0))
             f.ClickAt(Order(f, "Cancel"))
@@ -251,10 +263,14 @@ Public Class UnitOrdersTests
             GiveOrder(f, 1, 1, "Road", 1, 0)
             Assert.False(game.HandyFunctionsObj.HasHexRoad(1, 1, 0))
             f.ClickAt(HexPoint(f.Screeny, 1, 2))
-            Assert.True(game.HandyFunctionsObj.HasHexRoad(1, 1, 0))
+            Assert.Equal(0, game.Data.MapObj(0).HexObj(1, 1).RoadType(3))
             Assert.Equal(2, game.Data.UnitObj(engineers).Y)
-            Assert.Equal(4970, sf.EP)
+            Assert.Equal(4950, sf.EP)
             Assert.Equal(80, sf.Ap)
+            GiveOrder(f, 1, 2, "Road", 1, 3)
+            Assert.Equal(1, game.Data.MapObj(0).HexObj(1, 2).RoadType(3))
+            Assert.Equal(1, game.Data.MapObj(0).HexObj(1, 3).RoadType(0))
+            Assert.Equal(4910, sf.EP)
             GiveOrder(f, 1, 6, "Blow bridge", 1, 7)
             Assert.False(game.Data.MapObj(0).HexObj(1, 6).Bridge(3))
             Assert.False(game.Data.MapObj(0).HexObj(1, 7).Bridge(0))
