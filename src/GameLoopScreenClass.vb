@@ -200,6 +200,18 @@ Public Class GameLoopScreenClass
             .DoDeckCards()
             .DoAutoEvents()
             .SetExtraStat(r)
+            ' Troops present: each type's Qty over r's own units, counted as MakeInitialSFTypeModel counts them.
+            For t As Integer = 0 To Game.Data.SFTypeCounter
+                Game.Data.RegimeObj(r).SPresent(t, Game.Data.Round) = 0
+            Next
+            For u As Integer = 0 To Game.Data.UnitCounter
+                If Game.Data.UnitObj(u).Regime = r And Game.Data.UnitObj(u).PreDef = -1 Then
+                    For s As Integer = 0 To Game.Data.UnitObj(u).SFCount
+                        Dim sf As SFClass = Game.Data.SFObj(Game.Data.UnitObj(u).SFList(s))
+                        Game.Data.RegimeObj(r).SPresent(sf.Type, Game.Data.Round) += sf.Qty
+                    Next
+                End If
+            Next
             .CheckForWinner()
             .SetInitialReconAndZOC(r)
             .LocationProductionPrognosis()

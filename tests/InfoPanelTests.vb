@@ -342,8 +342,9 @@ Public Class InfoPanelTests
 
     ''' <summary>
     ''' Rule 650 names regime variable 5 as an extra statistic, named by string 700; the turn loop
-    ''' records it in round 1 and the screen shows it under that name. With fog of war and rule 313
-    ''' off another regime's figures are hidden; rule 313 shows them.
+    ''' records it in round 1 and the screen shows it under that name. Present counts the regime's
+    ''' troops on its units, not on its templates. With fog of war and rule 313 off another regime's
+    ''' figures are hidden; rule 313 shows them.
     ''' </summary>
     <Fact>
     Public Sub StatisticsShowExtraStatsAndHideOthersInTheFog()
@@ -352,6 +353,9 @@ Public Class InfoPanelTests
         data.TempString(700) = "Morale"
         data.RegimeObj(0).RegimeSlot(5) = 42
         data.FOWOn = True
+        TestGame.AddInfantry(data, 1, 2, 0, 5)
+        Dim template As Integer = TestGame.AddTemplate(data, 1, 7)
+        data.UnitObj(template).Regime = 0
         Dim f As PlayForm = PlayDriver.Playing(data)
         Try
             f.ClickAt(Menu(f, "The statistics of every regime"))
@@ -359,10 +363,12 @@ Public Class InfoPanelTests
             Dim stats As StatsWindowClass = Panel(Of StatsWindowClass)(f)
             f.ClickAt(PartPoint(Of StatsWindowClass)(f.Screeny, "Show morale by round"))
             Assert.Equal(New String() {"Morale", "42", "42"}, stats.Table(1))
+            f.ClickAt(PartPoint(Of StatsWindowClass)(f.Screeny, "Show present by round"))
+            Assert.Equal(New String() {"Infantry", "15", "15"}, stats.Table(1))
             f.ClickAt(ListRow(Of StatsWindowClass)(f.Screeny, 1))
             Assert.Equal(0, stats.Table.Count)
             data.RuleVar(313) = 1
-            f.ClickAt(ListRow(Of StatsWindowClass)(f.Screeny, 1))
+            f.ClickAt(PartPoint(Of StatsWindowClass)(f.Screeny, "Show morale by round"))
             Assert.Equal(New String() {"Morale", "0", "0"}, stats.Table(1))
         Finally
             PlayDriver.Finish(f)
