@@ -53,6 +53,7 @@ Public Class BradatroButtonPartClass
                 .CompositingMode = Drawing2D.CompositingMode.SourceCopy
                 .DrawImage(tBackbitmap, New Rectangle(0, 0, OwnBitmap.Width, OwnBitmap.Height), New Rectangle(bbx, bby, OwnBitmap.Width, OwnBitmap.Height), GraphicsUnit.Pixel)
                 .CompositingMode = Drawing2D.CompositingMode.SourceOver
+                .Dispose()
             End With
         End If
     End Sub
@@ -133,6 +134,7 @@ Public Class BradatroButtonPartClass
                 Draw(g, bm, 0, 0, 0, 0, 0, 0.4)
             End If
         End If
+        g.Dispose()
         Return OwnBitmap
     End Function
     ''' <summary>
@@ -212,6 +214,7 @@ Public Class BradatroButtonPartClass
 
         ' Returns the same OwnBitmap object that Paint returns, so anyone holding an earlier
         ' result now sees the highlighted image.
+        g.Dispose()
         Return OwnBitmap
     End Function
 End Class
