@@ -305,8 +305,9 @@ Partial Public Class CustomBitmapClass
             End If
         End If
 
-        ' Only the local reference is cleared. The bitmap built above is returned to the caller,
+        ' The drawing surface is released here. The bitmap built above is returned to the caller,
         ' who owns it from then on.
+        gr.Dispose()
         gr = Nothing
         DrawActionCardBradatro = bm
     End Function
