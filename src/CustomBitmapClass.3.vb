@@ -54,6 +54,7 @@ Partial Public Class CustomBitmapClass
         ' A width or height of -1 means there is no map. The method exits here, after the clear,
         ' so the caller gets a plain black bitmap.
         If game.Data.MapObj(game.EditObj.MapSelected).MapWidth = -1 Or game.Data.MapObj(game.EditObj.MapSelected).MapHeight = -1 Then
+            tempg.Dispose()
             Exit Sub
         End If
         ' MapWidth and MapHeight are last indices, so adding 1 gives the hex count. Example:
@@ -546,17 +547,6 @@ Partial Public Class CustomBitmapClass
                                     tempw = tempw * 2
                                     temph = temph * 2
 
-                                    ' Raises the anchor to at least 1 before the half-height
-                                    ' offset is added.
-                                    If tempy < 1 Then
-                                        tempy = 1
-                                    End If
-                                    If tempx - tempsize.Width / 2 < 2 Then
-                                        tempx = tempx + tempsize.Width / 2
-                                    End If
-                                    If tempx + tempsize.Width / 2 > bwidth Then
-                                        tempx = tempx - tempsize.Width / 2
-                                    End If
                                     ' The hex name is uppercased. It is measured with
                                     ' BradatroFont10, or with PridaniaFont3 when that font is not
                                     ' loaded.
@@ -567,6 +557,17 @@ Partial Public Class CustomBitmapClass
                                         tempsize = tempg.MeasureString(tempstring, game.PridaniaFont3)
                                     Else
                                         tempsize = tempg.MeasureString(tempstring, game.BradatroFont10)
+                                    End If
+                                    ' Raises the anchor to at least 1 before the half-height
+                                    ' offset is added.
+                                    If tempy < 1 Then
+                                        tempy = 1
+                                    End If
+                                    If tempx - tempsize.Width / 2 < 2 Then
+                                        tempx = tempx + tempsize.Width / 2
+                                    End If
+                                    If tempx + tempsize.Width / 2 > bwidth Then
+                                        tempx = tempx - tempsize.Width / 2
                                     End If
                                     ' The label is centred on the anchor, then shifted left so its
                                     ' right edge fits the bitmap, then set to 0 if it starts left
@@ -632,12 +633,12 @@ Partial Public Class CustomBitmapClass
                                     Else
                                         tempstring = Trim(Str(Math.Min(9, i)))
                                     End If
-                                    tempsize = tempg.MeasureString(tempstring, game.BradatroFont10)
-                                    DrawMod.DrawTextColouredBradatro(tempg, tempstring, game.BradatroFont10, tempx + tempw / 2 - tempsize.Width / 2, tempy - 3, Color.White, False)
+                                    tempsize = tempg.MeasureString(tempstring, If(game.BradatroFont10, game.PridaniaFont3))
+                                    DrawMod.DrawTextColouredBradatro(tempg, tempstring, If(game.BradatroFont10, game.PridaniaFont3), tempx + tempw / 2 - tempsize.Width / 2, tempy - 3, Color.White, False)
 
                                 End If
 
-                                ' From here the placement, clamping, measuring and backing box
+                                ' From here the placement, measuring, clamping and backing box
                                 ' follow the lower-tier steps above.
                                 tempx = tempx + tempw / 2
                                 tempy = tempy - temph / 2
@@ -645,6 +646,13 @@ Partial Public Class CustomBitmapClass
                                 tempw = tempw * 2
                                 temph = temph * 2
 
+                                tempstring = game.HandyFunctionsObj.GetHexName(jj, kk, game.EditObj.MapSelected)
+                                tempstring = UCase(tempstring)
+                                If IsNothing(game.BradatroFont10) Then
+                                    tempsize = tempg.MeasureString(tempstring, game.PridaniaFont3)
+                                Else
+                                    tempsize = tempg.MeasureString(tempstring, game.BradatroFont10)
+                                End If
                                 If tempy < 1 Then
                                     tempy = 1
                                 End If
@@ -653,13 +661,6 @@ Partial Public Class CustomBitmapClass
                                 End If
                                 If tempx + tempsize.Width / 2 > bwidth Then
                                     tempx = tempx - tempsize.Width / 2
-                                End If
-                                tempstring = game.HandyFunctionsObj.GetHexName(jj, kk, game.EditObj.MapSelected)
-                                tempstring = UCase(tempstring)
-                                If IsNothing(game.BradatroFont10) Then
-                                    tempsize = tempg.MeasureString(tempstring, game.PridaniaFont3)
-                                Else
-                                    tempsize = tempg.MeasureString(tempstring, game.BradatroFont10)
                                 End If
                                 tempx = tempx - tempsize.Width / 2
                                 ' Shifts the label left so its right edge fits the bitmap width,
@@ -687,6 +688,7 @@ Partial Public Class CustomBitmapClass
             End If
         End If
 
+        tempg.Dispose()
     End Sub
 
 
