@@ -10,7 +10,7 @@ Partial Public Class CustomBitmapClass
     ''' counter, or people or regime colour plus historical tint), an optional frame, the HQ colour
     ''' bar, the optional national icon, then the icon of the dominant SF type, an HQ sprite, or a
     ''' NATO sprite. It draws onto toG at tx,ty if toG is given, otherwise onto the scratch bitmap.
-    ''' It returns tmpbmp2 only in the scratch case and Nothing otherwise. Any OverruleHis other
+    ''' It returns tmpbmp2b only in the scratch case and Nothing otherwise. Any OverruleHis other
     ''' than -1 skips all drawing. OverruleRegime only pre-builds that regime's cached counter.
     ''' </summary>
     Public Function DrawUnitSmall(ByVal nr As Integer, Optional ByVal forcehighlight As Boolean = False, Optional ByVal toG As Graphics = Nothing, Optional ByVal tx As Integer = 0, Optional ByVal ty As Integer = 0, Optional ByVal ShowAttacker As Boolean = False, Optional ByVal OverruleHis As Integer = -1, Optional ByVal OverrulePower As Integer = -1, Optional ByVal OverruleRegime As Integer = -1) As Bitmap
@@ -451,6 +451,7 @@ Partial Public Class CustomBitmapClass
             'check if there is a counter
             sourcex = -1
             HighestSFCounter = -1
+            HighestSFOverAll = -1
             'suppress icon when seen on recon
             If XA.x > 1 Then
                 ' Non-HQ units pick an icon from their SFs. HQ units use the regime's HQ sprite in
@@ -816,7 +817,8 @@ Partial Public Class CustomBitmapClass
         ' The bitmap is only returned when drawing went to the scratch surface. Callers that pass
         ' toG receive Nothing.
         If IsNothing(toG) = True Then
-            Return tmpbmp2
+            g2.Dispose()
+            Return tmpbmp2b
         End If
 
     End Function
