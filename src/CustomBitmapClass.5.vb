@@ -451,6 +451,7 @@ Partial Public Class CustomBitmapClass
             ' the comparison 0 > -1.
             small = -1
             Alpha1 = -1
+            move = -1
             If reconCoords.x > 1 Then
 
                 If game.Data.UnitObj(nr).IsHQ = False Then
@@ -902,9 +903,9 @@ Partial Public Class CustomBitmapClass
                                 x = 12 + CInt(((64 - pw) / 2))
                                 If CanMove = True Or OverruleHis > -1 Then
                                     If game.Data.Turn = game.Data.UnitObj(nr).Regime And (game.Data.UnitObj(nr).DidMove = True Or game.Data.UnitObj(nr).DidAttack = True) Then
-                                        DrawMod.DrawTextColouredBradatroCounter(g2, VB.Trim(numbers), stdFont1, tx + x, ty + 2, Color.FromArgb(255, CInt(red2), CInt(green2), CInt(blue2)), False)
-                                    Else
                                         DrawMod.DrawTextColouredBradatroCounter(g2, VB.Trim(numbers), stdFont1, tx + x, ty + 2, Color.FromArgb(255, CInt(red2 / 1.2), CInt(green2 / 1.2), CInt(blue2 / 1.2)), False)
+                                    Else
+                                        DrawMod.DrawTextColouredBradatroCounter(g2, VB.Trim(numbers), stdFont1, tx + x, ty + 2, Color.FromArgb(255, CInt(red2), CInt(green2), CInt(blue2)), False)
                                     End If
                                 Else
                                     DrawMod.DrawTextColouredBradatroCounter(g2, VB.Trim(numbers), stdFont1, tx + x, ty + 2, Color.FromArgb(128, CInt(red2), CInt(green2), CInt(blue2)), False)
@@ -1243,10 +1244,11 @@ Partial Public Class CustomBitmapClass
 
         End If
 
-        ' Without toG the finished counter is returned through the class-level bitmap tmpbmp2, so
+        ' Without toG the finished counter is returned through the class-level bitmap tmpbmp2b, so
         ' callers must read or copy it before the next call draws over it.
         If IsNothing(toG) Then
-            Return tmpbmp2
+            g2.Dispose()
+            Return tmpbmp2b
         Else
             Return Bm
         End If
