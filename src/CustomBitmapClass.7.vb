@@ -98,9 +98,15 @@ Partial Public Class CustomBitmapClass
 
             ' Only zero or positive strengths are written.
             If force > -1 Then
-                red2 = game.Data.RegimeObj(regnr).Red2
-                green2 = game.Data.RegimeObj(regnr).Green2
-                blue2 = game.Data.RegimeObj(regnr).Blue2
+                If regnr > -1 Then
+                    red2 = game.Data.RegimeObj(regnr).Red2
+                    green2 = game.Data.RegimeObj(regnr).Green2
+                    blue2 = game.Data.RegimeObj(regnr).Blue2
+                Else
+                    red2 = 255.0!
+                    green2 = 255.0!
+                    blue2 = 255.0!
+                End If
                 Dim red As Integer = 0
                 Dim green As Integer = 0
                 Dim blue As Integer = 0
@@ -116,19 +122,21 @@ Partial Public Class CustomBitmapClass
                     force = 9999
                 End If
                 force2 = force
-                tSize = g2.MeasureString(Trim(Str(force2)), New Font("Times New Roman", 11, FontStyle.Bold, GraphicsUnit.Pixel))
-                ' Centres the text on x = 18; assigning to an Integer rounds the result. A width
-                ' of 20 gives 18 - 10 = 8.
-                textwidth = 18 - tSize.Width / 2
-                textpos = textwidth
-                ' The four copies shifted one pixel left, right, up and down form the outline. The
-                ' fifth copy, drawn last at the centre (textpos, 23) in the side's own colour,
-                ' fills it.
-                DrawTextColoured(g2, Trim(Str(force2)), New Font("Times New Roman", 11, FontStyle.Bold, GraphicsUnit.Pixel), textpos - 1, 23, Color.FromArgb(255, red, blue, green))
-                DrawTextColoured(g2, Trim(Str(force2)), New Font("Times New Roman", 11, FontStyle.Bold, GraphicsUnit.Pixel), textpos + 1, 23, Color.FromArgb(255, red, blue, green))
-                DrawTextColoured(g2, Trim(Str(force2)), New Font("Times New Roman", 11, FontStyle.Bold, GraphicsUnit.Pixel), textpos, 22, Color.FromArgb(255, red, blue, green))
-                DrawTextColoured(g2, Trim(Str(force2)), New Font("Times New Roman", 11, FontStyle.Bold, GraphicsUnit.Pixel), textpos, 24, Color.FromArgb(255, red, blue, green))
-                DrawTextColoured(g2, Trim(Str(force2)), New Font("Times New Roman", 11, FontStyle.Bold, GraphicsUnit.Pixel), textpos, 23, Color.FromArgb(255, CInt(red2), CInt(green2), CInt(blue2)))
+                Using textFont As New Font("Times New Roman", 11, FontStyle.Bold, GraphicsUnit.Pixel)
+                    tSize = g2.MeasureString(Trim(Str(force2)), textFont)
+                    ' Centres the text on x = 18; assigning to an Integer rounds the result. A width
+                    ' of 20 gives 18 - 10 = 8.
+                    textwidth = 18 - tSize.Width / 2
+                    textpos = textwidth
+                    ' The four copies shifted one pixel left, right, up and down form the outline. The
+                    ' fifth copy, drawn last at the centre (textpos, 23) in the side's own colour,
+                    ' fills it.
+                    DrawTextColoured(g2, Trim(Str(force2)), textFont, textpos - 1, 23, Color.FromArgb(255, red, blue, green))
+                    DrawTextColoured(g2, Trim(Str(force2)), textFont, textpos + 1, 23, Color.FromArgb(255, red, blue, green))
+                    DrawTextColoured(g2, Trim(Str(force2)), textFont, textpos, 22, Color.FromArgb(255, red, blue, green))
+                    DrawTextColoured(g2, Trim(Str(force2)), textFont, textpos, 24, Color.FromArgb(255, red, blue, green))
+                    DrawTextColoured(g2, Trim(Str(force2)), textFont, textpos, 23, Color.FromArgb(255, CInt(red2), CInt(green2), CInt(blue2)))
+                End Using
             End If
         ElseIf regnr > -1 Then
             red2 = game.Data.RegimeObj(regnr).Red2
@@ -147,6 +155,7 @@ Partial Public Class CustomBitmapClass
             green2 = 255.0!
             blue2 = 255.0!
         End If
+        g2.Dispose()
         ' Returns the shared field itself, so the caller's bitmap is the one the next call
         ' repaints.
         DrawHistoryForce = tmpbmp2
