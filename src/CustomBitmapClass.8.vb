@@ -311,14 +311,14 @@ Partial Public Class CustomBitmapClass
                                 game.Data.LandscapeTypeObj(tmp).TempHexBitmap.SetResolution(DPIx, DPIy)
                                 game.Data.LandscapeTypeObj(tmp).TempHexBitmap.MakeTransparent(Color.FromArgb(255, 255, 0, 255))
 
-                                ' Land pictures are rebuilt pixel by pixel from the zoom-0
-                                ' picture when any weather channel is non-zero. Sea types, and
+                                ' Land pictures are rebuilt pixel by pixel from the picture at
+                                ' this zoom when any weather channel is non-zero. Sea types, and
                                 ' an all-zero weather colour, get a plain copy through
                                 ' DrawSimple instead.
                                 If (game.Data.WheaterColor(0) <> 0 Or game.Data.WheaterColor(1) <> 0 Or game.Data.WheaterColor(2) <> 0) And game.Data.LandscapeTypeObj(tmp).IsSea = False Then
                                     For v = 0 To game.Data.LandscapeTypeObj(tmp).TempHexBitmap.Height - 1
                                         For u = 0 To game.Data.LandscapeTypeObj(tmp).TempHexBitmap.Width - 1
-                                            tempcolor = BitmapStore.GetBitmap(picid, 0).GetPixel(u, v)
+                                            tempcolor = BitmapStore.GetBitmap(picid, Zoom).GetPixel(u, v)
                                             temps = 0
                                             tempint = tempcolor.A
                                             ' Pixels with red and blue both at 255 get alpha 0,
@@ -344,6 +344,7 @@ Partial Public Class CustomBitmapClass
                                 Else
                                     g4 = Graphics.FromImage(game.Data.LandscapeTypeObj(tmp).TempHexBitmap)
                                     DrawMod.DrawSimple(g4, BitmapStore.GetBitmap(picid, Zoom), 0, 0)
+                                    g4.Dispose()
                                     g4 = Nothing
 
                                 End If
@@ -423,7 +424,7 @@ Partial Public Class CustomBitmapClass
 
                     For v = 0 To game.Data.LandscapeTypeObj(tmp).TempHexBitmap.Height - 1
                         For u = 0 To game.Data.LandscapeTypeObj(tmp).TempHexBitmap.Width - 1
-                            tempcolor = BitmapStore.GetBitmap(picid, 0).GetPixel(u, v)
+                            tempcolor = BitmapStore.GetBitmap(picid, Zoom).GetPixel(u, v)
                             temps = 0
                             tempint = tempcolor.A
                             If tempcolor.R = 255 And tempcolor.B = 255 Then tempint = 0
@@ -444,6 +445,7 @@ Partial Public Class CustomBitmapClass
 
                     g4 = Graphics.FromImage(game.Data.LandscapeTypeObj(tmp).TempHexBitmap)
                     DrawMod.DrawSimple(g4, BitmapStore.GetBitmap(picid, Zoom), 0, 0)
+                    g4.Dispose()
                     g4 = Nothing
 
                 End If
@@ -561,7 +563,7 @@ Partial Public Class CustomBitmapClass
                     ' nothing is drawn.
                     If ShieldVar > -1 Then
 
-                        temps = CInt(BitmapStore.GetWidth(ShieldVar, 0) / wost)
+                        temps = CInt(BitmapStore.GetWidth(ShieldVar, Zoom) / wost)
                         tempint = 0
                         If temps > 1 Then
                             rr = New System.Random(CInt(randomvalue))
@@ -631,6 +633,7 @@ Partial Public Class CustomBitmapClass
                                             If game.Data.LandscapeTypeObj(ExternalWeights(j)).CheckOverride2(k) = True Then
                                                 SpecialLayerPicID(j) = 1
                                             Else
+                                                SpecialLayerPicID(j) = 0
                                             End If
                                         Else
                                             SpecialLayerPicID(j) = 0
@@ -902,6 +905,9 @@ Partial Public Class CustomBitmapClass
                                 If game.Data.LandscapeTypeObj(Weight(i)).SpecialLayer6 = True Then
 
                                     SpecialWeight(SpecialCounter) = True
+                                    For ix = 0 To 5
+                                        SpecialHexPic(SpecialCounter, ix) = 0
+                                    Next ix
                                     If SpecialLayerPicID(1) > 0 Then SpecialHexPic(SpecialCounter, 0) = game.Data.LandscapeTypeObj(k).LayerSpriteID(game.SPRITE64(1, 0, 0, 0, 0, 0))
                                     If SpecialLayerPicID(2) > 0 Then SpecialHexPic(SpecialCounter, 1) = game.Data.LandscapeTypeObj(k).LayerSpriteID(game.SPRITE64(0, 1, 0, 0, 0, 0))
                                     If SpecialLayerPicID(3) > 0 Then SpecialHexPic(SpecialCounter, 2) = game.Data.LandscapeTypeObj(k).LayerSpriteID(game.SPRITE64(0, 0, 1, 0, 0, 0))
@@ -910,6 +916,7 @@ Partial Public Class CustomBitmapClass
                                     If SpecialLayerPicID(6) > 0 Then SpecialHexPic(SpecialCounter, 5) = game.Data.LandscapeTypeObj(k).LayerSpriteID(game.SPRITE64(0, 0, 0, 0, 0, 1))
 
                                 Else
+                                    SpecialWeight(SpecialCounter) = False
                                     SpecialLayerPic(SpecialCounter) = game.Data.LandscapeTypeObj(k).LayerSpriteID(game.SPRITE64(SpecialLayerPicID(1), SpecialLayerPicID(2), SpecialLayerPicID(3), SpecialLayerPicID(4), SpecialLayerPicID(5), SpecialLayerPicID(6)))
 
                                 End If
@@ -1441,7 +1448,7 @@ Partial Public Class CustomBitmapClass
             tmp2 = game.Data.MapObj(cmap).HexObj(cx, cy).SpriteNr
 
             If tmp > -1 Then
-                If game.Data.LandscapeTypeObj(tmp).PlotLast(tmp2) = True Then
+                If tmp2 > -1 AndAlso game.Data.LandscapeTypeObj(tmp).PlotLast(tmp2) = True Then
 
                     If InfoMode = False Then
                         If game.Data.MapObj(cmap).HexObj(cx, cy).Regime = tempplot And game.Data.Round > 0 And tempv = False And game.Data.RuleVar(327) = 0 Then
@@ -2542,7 +2549,7 @@ Partial Public Class CustomBitmapClass
 
                             For v = 0 To game.Data.LandscapeTypeObj(tmp).TempHexBitmap.Height - 1
                                 For u = 0 To game.Data.LandscapeTypeObj(tmp).TempHexBitmap.Width - 1
-                                    tempcolor = BitmapStore.GetBitmap(picid, 0).GetPixel(u, v)
+                                    tempcolor = BitmapStore.GetBitmap(picid, Zoom).GetPixel(u, v)
                                     temps = 0
                                     tempint = tempcolor.A
                                     If tempcolor.R = 255 And tempcolor.B = 255 Then tempint = 0
@@ -2560,6 +2567,7 @@ Partial Public Class CustomBitmapClass
                         Else
                             g4 = Graphics.FromImage(game.Data.LandscapeTypeObj(tmp).TempHexBitmap)
                             DrawMod.DrawSimple(g4, BitmapStore.GetBitmap(picid, Zoom), 0, 0)
+                            g4.Dispose()
                             g4 = Nothing
 
                         End If
