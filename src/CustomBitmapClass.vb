@@ -136,12 +136,16 @@ Partial Public Class CustomBitmapClass
             ' is at most 250; if the title measures 270 at 14 and 245 at 13, it is drawn at 13. If
             ' no size fits, the For loop leaves fontsize at 6 and that size is used.
             For fontsize = 14 To 7 Step -1
-                sizef = g.MeasureString(game.Data.ActionCardObj(nr).Title, New Font("Arial Black", fontsize, FontStyle.Regular, GraphicsUnit.Pixel))
+                Using measurefont As New Font("Arial Black", fontsize, FontStyle.Regular, GraphicsUnit.Pixel)
+                    sizef = g.MeasureString(game.Data.ActionCardObj(nr).Title, measurefont)
+                End Using
                 If sizef.Width <= 250 Then
                     Exit For
                 End If
             Next fontsize
-            DrawTextColoured(g, game.Data.ActionCardObj(nr).Title, New Font("Arial Black", fontsize, FontStyle.Regular, GraphicsUnit.Pixel), 21, 26, White)
+            Using titlefont As New Font("Arial Black", fontsize, FontStyle.Regular, GraphicsUnit.Pixel)
+                DrawTextColoured(g, game.Data.ActionCardObj(nr).Title, titlefont, 21, 26, White)
+            End Using
             Dim textstr As String
             ' Str puts a leading space before a non-negative number, so Trim(Str(5)) gives "5"; a
             ' cost of -1 is shown as N/A instead.
@@ -149,7 +153,9 @@ Partial Public Class CustomBitmapClass
             If game.Data.ActionCardObj(nr).PPCost = -1 Then
                 textstr = "N/A"
             End If
-            DrawTextColoured(g, textstr, New Font("Arial Black", 22, FontStyle.Bold, GraphicsUnit.Pixel), 223, 26, White)
+            Using costfont As New Font("Arial Black", 22, FontStyle.Bold, GraphicsUnit.Pixel)
+                DrawTextColoured(g, textstr, costfont, 223, 26, White)
+            End Using
             Dim tmptext As String
             tmptext = game.Data.ActionCardObj(nr).Text
             Dim tmptext2 As String
@@ -312,8 +318,9 @@ Partial Public Class CustomBitmapClass
             tmpbmp = temptextarea.Paint
             DrawSimple(g, tmpbmp, 15, 275)
         End If
-        ' Only the local reference to the Graphics is cleared; the finished bitmap goes back to
+        ' The Graphics is released and its local reference cleared; the finished bitmap goes back to
         ' the caller.
+        g.Dispose()
         g = Nothing
         DrawActionCard = resultimg
     End Function
