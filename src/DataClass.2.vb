@@ -2241,7 +2241,7 @@ Sub SetEventNames()
 
         'ID=139
         ExecTypeNames(139) = "ExecModifyAttackScore"
-        ExecTypeVarCount(139) = 3
+        ExecTypeVarCount(139) = 4
         ExecTypeVarName(139, 1) = "SFType # (-1=all)"
         ExecTypeVarName(139, 2) = "SFTypeGroup # (-1=all)"
         ExecTypeVarName(139, 3) = "Versus SFTypeGroup # (-1=all)"
@@ -2689,7 +2689,7 @@ Sub SetEventNames()
 
         'ID=184
         ExecTypeNames(184) = "ExecSetProduction"
-        ExecTypeVarCount(184) = 2
+        ExecTypeVarCount(184) = 4
         ExecTypeVarName(184, 1) = "Slot(0-3)# "
         ExecTypeVarName(184, 2) = "Itemtype#"
         ExecTypeVarName(184, 3) = "Percentage(0-100)"

@@ -88,6 +88,9 @@ Public Class EventTests
         Dim data As DataClass = game.Data
         TestGame.AddTemplate(data, 0, 5)
         data.RegimeObj(0).RegimeSlot(5) = 7
+        data.AddLocType()
+        data.AddLoc(4, 4, 0)
+        data.MapObj(0).HexObj(4, 4).Location = 0
         For e As Integer = 0 To 1
             data.AddEvent()
             ' Check: regime 0 slot 5 = 7 (holds) or = 8 (fails).
@@ -99,6 +102,8 @@ Public Class EventTests
             Exec(data, e, 6, 0, 1, 1 + e, 0).DataString = "Guards"  ' unit from template 0 at 1,1
             Exec(data, e, 176, 1)                       ' remove unit 1 (Red's)
             Exec(data, e, 2, 1, -1, 0, 0).DataString = "Hello " & e ' message to Red
+            Exec(data, e, 148, 4, 4)                    ' work on hex 4,4
+            Exec(data, e, 184, 1, 0, 60 + e, 1)         ' its town's slot 1 makes item 0 at 60%
             Line(data, e, T_ENDCHECK)
         Next
 
@@ -120,6 +125,8 @@ Public Class EventTests
         Assert.Equal(0, data.RegimeObj(1).MessCounter)
         Assert.Equal("Hello 0", data.RegimeObj(1).MessString(0))
         Assert.Equal(-1, data.RegimeObj(0).MessCounter)
+        Assert.Equal(0, data.LocObj(0).Production(1))
+        Assert.Equal(60, data.LocObj(0).ProdPercent(1))
     End Sub
 
     ' Job 2: checks nest and skip to their own end, loops run over numbers and over the regimes,
