@@ -2007,12 +2007,12 @@ Partial Public Class DataClass
         RuleVersion(859) = 0
         RuleString(861) = "Enable reclaim resources on disband. 0.x-1 is part returned, 0=no (uses first itemtype with sftype spec.)"
         If namesonly = False Then
-            RuleVar(861) = 9
+            RuleVar(861) = 0
         End If
         RuleGroup(861) = 12
         RuleString(862) = "Enable prevent inland port building (1=no inland port building, 0=build everywhere)"
         If namesonly = False Then
-            RuleVar(861) = 9
+            RuleVar(862) = 0
         End If
         RuleGroup(862) = 12
         ' Rule 808 stays in group 12 with a versioned reset. Rule 816 is written here but filed
