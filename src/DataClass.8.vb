@@ -106,6 +106,7 @@ Partial Public Class DataClass
         ' 1 moves entries 2 and 3 down to 1 and 2, renumbers their cards the same way, and sets
         ' the counter to 2.
         ChangeEventNr(nr, -1)
+        BitmapStore.RemoveBitmapNr(EventPicNr(nr))
         If nr < EventPicCounter Then
             For c = nr To EventPicCounter - 1
                 EventPicName(c) = EventPicName(c + 1)
