@@ -193,14 +193,14 @@ Partial Public Class EventRelatedClass
             'If we have combatunits
             If cumulpow > 0 Then
                 'Now, if rnd gives us the production slot, use that aigroup, multiply by the factor and change production item
-                cumulpow = CInt(Rnd() * cumulpow)
-                ' The roll scaled to total power is compared with a running sum of weights. The
-                ' walk stops at the first unit whose running sum minus one is at most the roll; if
-                ' none qualifies, itemtyp stays -1 and production is untouched.
+                cumulpow = Int(Rnd() * cumulpow)
+                ' The roll, a whole number below the total power, is compared with a running sum
+                ' of weights. The walk stops at the first unit whose running sum minus one is at
+                ' least the roll.
                 itemtyp = -1
                 For unitcounter = 0 To templist.Counter
                     processpow += templist.Weight(unitcounter)
-                    If cumulpow >= processpow - 1 Then
+                    If cumulpow <= processpow - 1 Then
                         ' slot is never assigned in this branch, so it is 0 here; slot 0's percent
                         ' times the location type's MaxProd is passed along with the chosen unit
                         ' and the target AI group.
@@ -241,6 +241,7 @@ Partial Public Class EventRelatedClass
                         ' The candidate list is rebuilt for each matching slot, using the same
                         ' chain filter and weighting as the reassess branch.
                         templist = New SimpleList
+                        cumulpow = 0
 
                         For unitcounter = 0 To game.data.UnitCounter
                             If game.Data.UnitObj(unitcounter).Regime = game.Data.Turn AndAlso game.HandyFunctionsObj.IsUnitInHQChain(unitcounter, game.Data.LocObj(loc).HQ) Then
@@ -253,11 +254,12 @@ Partial Public Class EventRelatedClass
                         'If we have combatunits
                         If cumulpow > 0 Then
                             'Now, if rnd gives us the production slot, use that aigroup, multiply by the factor and change production item
-                            cumulpow = CInt(Rnd() * cumulpow)
+                            cumulpow = Int(Rnd() * cumulpow)
                             itemtyp = -1
+                            processpow = 0
                             For unitcounter = 0 To templist.Counter
                                 processpow += templist.Weight(unitcounter)
-                                If cumulpow >= processpow - 1 Then
+                                If cumulpow <= processpow - 1 Then
                                     ' Here the matching slot's own percent is passed, not slot
                                     ' 0's.
                                     itemtyp = game.AIObj.FindBestSuitedItemType(templist.Id(unitcounter), tooaigroup, game.Data.LocObj(loc).ProdPercent(slot) * game.Data.LocTypeObj(game.Data.LocObj(loc).Type).MaxProd, loc, True, 30)
