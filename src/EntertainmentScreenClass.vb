@@ -124,14 +124,16 @@ Public Class EntertainmentScreenClass
     End Function
     Public Overrides Function HandleTimer() As ScreenReturnClass
         Dim iacounter As WindowReturnClass
+        Dim mapRedraw As Boolean = False
         Dim returnobject As ScreenReturnClass = New ScreenReturnClass
         Dim i As Integer, j As Integer
 
         If WindowCounter > -1 Then
             For i = 0 To WindowCounter
                 iacounter = WindowList(i).handleTimer
-                ' Each tick overwrites every window's flag, and commands are read only from
-                ' windows that report a change.
+                ' Each tick overwrites every window's flag (a map refresh requested this tick is
+                ' restored after the loop), and commands are read only from windows that report a
+                ' change.
                 WindowFlag(i) = iacounter.Flag
                 If iacounter.Flag Then
                     If iacounter.Counter > -1 Then
@@ -144,6 +146,7 @@ Public Class EntertainmentScreenClass
                                 If iacounter.CommandData(j) = 12 Then
                                     WindowList(GetNr(wdown)).DoRefresh()
                                     WindowFlag(GetNr(wdown)) = True
+                                    mapRedraw = True
                                 End If
                             End If
                         Next
@@ -153,6 +156,7 @@ Public Class EntertainmentScreenClass
                 ' for the screen to report a change.
                 If iacounter.Flag Then returnobject.flag = iacounter.Flag
             Next
+            If mapRedraw Then WindowFlag(GetNr(wdown)) = True
             Return returnobject
         Else
             Return returnobject
