@@ -410,6 +410,7 @@ Partial Public Class EventRelatedClass
                 End If
             Next
             dat1 = t
+            If dat1 = -1 Then Exit Sub
         End If
         ' Calls MoveRegimeHigher once for each index from dat1 up to RegimeCounter - 1. For
         ' example, dat1 = 2 with RegimeCounter = 5 calls it with 2, 3 and 4.
@@ -552,6 +553,7 @@ Partial Public Class EventRelatedClass
 
 
             lens = game.ProcessingObj.GetRandomFromStringList(sl)
+            If lens = -1 Then Exit Sub
             foundy = 1
             For xxxx = 0 To game.Data.HistoricalUnitObj(temp1).DeckCardCounter
                 If game.Data.HistoricalUnitObj(temp1).DeckCard(xxxx) = CInt(game.Data.StringListObj(sl).Data(lens, 1)) Then foundy = 0
@@ -598,6 +600,7 @@ Partial Public Class EventRelatedClass
 
 
             lens = game.ProcessingObj.GetRandomFromStringList(sl)
+            If lens = -1 Then Exit Sub
             foundy = 1
             For xxxx = 0 To game.Data.HistoricalUnitObj(temp1).AutoEventCounter
                 If game.Data.HistoricalUnitObj(temp1).AutoEvent(xxxx) = CInt(game.Data.StringListObj(sl).Data(lens, 1)) Then foundy = 0
