@@ -157,6 +157,7 @@ Partial Public Class EventRelatedClass
         ' selects it. A unit matching more than one test is still moved only once.
         For u2 = 0 To game.Data.UnitCounter
             MoveThisUnit = 0
+            CombatDone = False
             ' Direct matches on his or dat4 skip units whose PreDef is not -1.
             If game.Data.UnitObj(u2).Historical = his And his > -1 And game.Data.UnitObj(u2).PreDef = -1 Then
                 MoveThisUnit = 1
@@ -167,7 +168,7 @@ Partial Public Class EventRelatedClass
             ' Units whose HQ unit belongs to historical dat4 are also selected, which pulls in
             ' subordinates attached to that HQ.
             If game.Data.UnitObj(u2).HQ > -1 Then
-                If game.Data.UnitObj(game.Data.UnitObj(u2).HQ).Historical = dat4 Then
+                If game.Data.UnitObj(game.Data.UnitObj(u2).HQ).Historical = dat4 And dat4 > -1 Then
                     MoveThisUnit = 1
                 End If
             End If
@@ -571,6 +572,7 @@ Partial Public Class EventRelatedClass
         Dim huid As Integer
 
         huid = game.HandyFunctionsObj.GetHistoricalUnitByID(dat1)
+        If huid = -1 Then Exit Sub
         ' With dat3 > 0, the HQ is found as the unit belonging to historical ID dat3. Otherwise
         ' dat2 is taken as the HQ unit's index as given.
         If dat3 > 0 Then
