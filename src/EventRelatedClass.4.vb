@@ -763,6 +763,7 @@ Partial Public Class EventRelatedClass
                 Return game.Data.UnitObj(dat1).TempOwner
             End If
         End If
+        Return -1
     End Function
     Function CheckUnitX(ByVal dat1 As Integer, ByVal dat2 As Integer, ByVal dat3 As Integer, ByVal y2 As Integer) As Integer
         Return game.Data.UnitObj(dat1).X
