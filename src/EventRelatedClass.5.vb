@@ -8,6 +8,7 @@ Partial Public Class EventRelatedClass
     Public Function CheckFirstUnitWithHistoricalNr(ByVal dat1 As Integer, ByVal dat2 As Integer, ByVal dat3 As Integer, ByVal y2 As Integer) As Integer
         Dim g, hist As Integer
         hist = game.HandyFunctionsObj.GetHistoricalUnitByID(dat1)
+        If hist = -1 Then Return -1
         For g = 0 To game.Data.UnitCounter
             If game.Data.UnitObj(g).PreDef = -1 And game.Data.UnitObj(g).Historical = hist Then
                 Return g
@@ -73,6 +74,8 @@ Partial Public Class EventRelatedClass
         If nr > -1 Then
             If game.Data.StringListObj(nr).Length < row Or row < 0 Then Return ""
             If game.Data.StringListObj(nr).Width < col Or col < 0 Then Return ""
+        Else
+            Return ""
         End If
         ' A cell that was never filled is written back as an empty string, so this read also
         ' changes the stored list and later reads see "" instead of Nothing.
@@ -316,7 +319,7 @@ Partial Public Class EventRelatedClass
                             dis = game.HandyFunctionsObj.Distance(x, y, game.EditObj.MapSelected, hx, hy, game.EditObj.MapSelected, 9999)
                             ' Keeps only hexes within maxdis while tracking the smallest distance
                             ' seen.
-                            If dis <= maxdis AndAlso dis < classdis Then
+                            If (dis <= maxdis Or maxdis = -1) AndAlso dis < classdis Then
                                 classdis = dis
                             End If
                         End If
@@ -354,14 +357,14 @@ Partial Public Class EventRelatedClass
                         pp = 0
                         For counter = 0 To game.Data.MapObj(game.EditObj.MapSelected).HexObj(hx, hy).UnitCounter
                             unit = game.Data.MapObj(game.EditObj.MapSelected).HexObj(hx, hy).UnitList(counter)
-                            pp = game.HandyFunctionsObj.GetPowerPtsAbsolute(unit, True, True)
+                            pp += game.HandyFunctionsObj.GetPowerPtsAbsolute(unit, True, True)
                         Next
                         dis = game.HandyFunctionsObj.Distance(x, y, game.EditObj.MapSelected, hx, hy, game.EditObj.MapSelected, 9999)
                         ' Each hostile hex within maxdis with positive power adds pp divided by
                         ' distance × dismod, truncated by Int. For example, pp 600 at distance 2
                         ' with dismod 3 adds Int(600 / 6) = 100. A scaled distance of 0 (the hex
                         ' itself, or dismod 0) adds pp undivided.
-                        If dis <= maxdis And pp > 0 Then
+                        If (dis <= maxdis Or maxdis = -1) And pp > 0 Then
                             dis *= dismod
                             If dis > 0 Then
                                 pp = Int(pp / dis)
