@@ -3,8 +3,8 @@ Partial Public Class EventRelatedClass
     ''' <summary>
     ''' Hands every land hex of area code areacode in slot areaslot to toregnr. Units there whose
     ''' regime is neither toregnr nor allied to it are handled by unitstoareacode. A value of -1
-    ''' destroys them. A value of 0 or more moves them into hexes of that area code, or destroys
-    ''' them if no such hex exists. Any value below -1 makes them join toregnr. Each taken hex then
+    ''' destroys them. A value of 0 or more moves them into hexes of that area code held by the
+    ''' hex's previous owner, or destroys them if no such hex exists. Any value below -1 makes them join toregnr. Each taken hex then
     ''' has its location production and HQ cleared. Last, every location on map 0 owned by toregnr
     ''' drops production items it cannot build.
     ''' </summary>
@@ -66,7 +66,7 @@ Partial Public Class EventRelatedClass
                                 For x2 = 0 To game.Data.MapObj(game.EditObj.EventMap).MapWidth
                                     For y2 = 0 To game.Data.MapObj(game.EditObj.EventMap).MapHeight
                                         If game.Data.MapObj(game.EditObj.EventMap).HexObj(x2, y2).AreaCode(areaslot) = unitstoareacode Then
-                                            If game.Data.MapObj(game.EditObj.EventMap).HexObj(x2, y2).Regime = game.Data.MapObj(game.EditObj.EventMap).HexObj(x2, y2).Regime Then
+                                            If game.Data.MapObj(game.EditObj.EventMap).HexObj(x2, y2).Regime = game.Data.MapObj(game.EditObj.EventMap).HexObj(x, y).Regime Then
                                                 ' A candidate's weight is its distance plus 10 for
                                                 ' each unit already standing there. For example, a
                                                 ' hex 3 away holding 2 units (UnitCounter 1) weighs
@@ -507,8 +507,8 @@ Partial Public Class EventRelatedClass
                         ' example, "random12" gives 12.
                         slnr = CInt(Val(Mid(datastring, 7, datastring.Length - 6)))
                         Dim rndvar As Integer = game.ProcessingObj.GetRandomFromStringList(game.HandyFunctionsObj.GetStringListByID(slnr))
-                        newname = game.Data.StringListObj(game.HandyFunctionsObj.GetStringListByID(slnr)).Data(rndvar, 1)
                         If rndvar > -1 Then
+                            newname = game.Data.StringListObj(game.HandyFunctionsObj.GetStringListByID(slnr)).Data(rndvar, 1)
                             sizecounter = 0
                             ' Up to 1000 picks are tried until one matches no existing location
                             ' name, including the name just given to the new location. After 1000
@@ -523,7 +523,7 @@ Partial Public Class EventRelatedClass
                             End If
                         End If
                     Loop
-                    game.Data.LocObj(game.Data.LocCounter).Name = newname
+                    If newname IsNot Nothing Then game.Data.LocObj(game.Data.LocCounter).Name = newname
                 End If
             Else
                 locnr = game.Data.MapObj(game.EditObj.EventMap).HexObj(x, y).Location
@@ -533,8 +533,10 @@ Partial Public Class EventRelatedClass
                 game.Data.LocObj(locnr).Type = loctype
                 game.Data.LocObj(locnr).People = ppl
                 game.Data.LocObj(locnr).StructuralPts = CInt(prozent * game.Data.LocTypeObj(loctype).StructuralPts)
-                game.Data.MapObj(game.EditObj.EventMap).HexObj(x, y).LandscapeType = game.Data.LocTypeObj(loctype).OverdrawLTNr
-                game.Data.MapObj(game.EditObj.EventMap).HexObj(x, y).SpriteNr = game.Data.LocTypeObj(loctype).OverdrawSpriteNr
+                If game.Data.LocTypeObj(loctype).OverdrawLTNr > -1 Then
+                    game.Data.MapObj(game.EditObj.EventMap).HexObj(x, y).LandscapeType = game.Data.LocTypeObj(loctype).OverdrawLTNr
+                    game.Data.MapObj(game.EditObj.EventMap).HexObj(x, y).SpriteNr = game.Data.LocTypeObj(loctype).OverdrawSpriteNr
+                End If
                 If Len(datastring) > 1 Then
                     game.Data.LocObj(locnr).Name = datastring
                 End If
