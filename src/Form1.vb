@@ -909,6 +909,7 @@ Public Class Form1
         ElseIf m.ClosePopUp Then
             Screeny.Dispose()
             Screeny = StoredScreeny
+            StoredScreeny = Nothing
             Game.EditObj.TempCoordList = New CoordList
             Game.EditObj.MyDelegate()
             Screeny.FlagAll()
