@@ -343,6 +343,9 @@ Public Class HistoryWindowClass
             End If
             step2 = Nothing
         Next
+        ' When the records ran out before the next unapplied step was found, every record up to
+        ' lastnum has been applied.
+        If count <= steps And lastnum > -1 Then RealStepNr = lastnum
 
 
         ' After the loop, the selection is set to the last battle hex if any battle was seen;
@@ -496,6 +499,7 @@ Public Class HistoryWindowClass
         Me.MiniMapId = AddSubPart(New MiniMapPartClass(game, True, 200, 150, False, False, -1, -1, 0, Me.HumanPlayer), 5, 95, 200, 150, 0)
         DrawMod.DrawRectangle(mygraphics, 5 - 1, 95 - 1, 200 + 2, 150 + 2, 0, 0, 0, 255, 1)
         DrawMod.DrawRectangle(mygraphics, 5 - 2, 95 - 2, 200 + 4, 150 + 4, 255, 255, 255, 255, 1)
+        mygraphics.Dispose()
 
         ' A map list appears only when there are at least two maps (MapCounter > 0).
         If game.Data.MapCounter > 0 Then
@@ -806,7 +810,7 @@ Public Class HistoryWindowClass
                 ' finished and the replay has caught up. In that last case Curstep moves past
                 ' EndStep, which leads to the turn-ending branch below. While the AI runs the
                 ' newest step is left alone: the AI thread may still be recording it, and Forward
-                ' would take it again next time as one more step.
+                ' would skip the records added to it afterwards.
                 If Curstep < EndStep - 1 Or (Curstep < EndStep And game.AIRunning = False And game.AIThreadRunning = False) Or EndStep = -1 Or (game.EditObj.AIMoving = True And game.AIRunning = False And game.AIThreadRunning = False And Curstep >= EndStep) Then
 
 
