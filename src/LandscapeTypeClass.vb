@@ -635,26 +635,26 @@ Public Class LandscapeTypeClass
     End Sub
 
     ''' <summary>
-    ''' Frees the basic sprite and picture bitmaps of every entry, plus the 64 layer bitmaps when
-    ''' SpecialLayer is True. The ID values in these arrays are left as they were.
+    ''' Frees both basic sprite bitmaps and the picture bitmap of every entry, plus the 64 layer
+    ''' bitmaps when SpecialLayer is True or a slot holds a handle above 0 from
+    ''' ReloadSpecialSprites. The ID values in these arrays are left as they were.
     ''' </summary>
     Public Sub Kill()
         Dim index As Integer
         If BasicSpriteCounter > -1 Then
             For index = 0 To BasicSpriteCounter
                 BitmapStore.RemoveBitmapNr(BasicSpriteID(index))
+                BitmapStore.RemoveBitmapNr(BasicSpriteID2(index))
                 BitmapStore.RemoveBitmapNr(BasicPicID(index))
 
 
             Next
         End If
-        If SpecialLayer Then
-            For index = 1 To 64
+        For index = 1 To 64
+            If SpecialLayer OrElse LayerSpriteID(index) > 0 Then
                 BitmapStore.RemoveBitmapNr(LayerSpriteID(index))
-
-
-            Next
-        End If
+            End If
+        Next
     End Sub
 
     ''' <summary>
