@@ -92,6 +92,7 @@ Public Class ListSubPartClass : Inherits SubPartClass
       gr.CompositingMode = Drawing2D.CompositingMode.SourceCopy
       gr.DrawImage(tbackbitmap, New Rectangle(0, 0, OwnBitmap.Width, OwnBitmap.Height), New Rectangle(bbx, bby, OwnBitmap.Width, OwnBitmap.Height), GraphicsUnit.Pixel)
       gr.CompositingMode = Drawing2D.CompositingMode.SourceOver
+      gr.Dispose()
     End If
         Width = twidth
         ' Height follows the same row arithmetic as the bitmap size, so Paint's layout matches the
@@ -404,7 +405,7 @@ Public Class ListSubPartClass : Inherits SubPartClass
                 pib = BitmapStore.GetBitmap(DrawMod.TGame.LISTBLOCK, 0)
                 DrawSimplePart2(gr, pib, New Rectangle(0, 0, 20, 2), New Rectangle(sx, sy, sw, 2))
                 pib = BitmapStore.GetBitmap(DrawMod.TGame.LISTBLOCK, 0)
-                DrawSimplePart2(gr, pib, New Rectangle(0, 8, 20, 2), New Rectangle(sx, sy + sh - 2, 10, 2))
+                DrawSimplePart2(gr, pib, New Rectangle(0, 8, 20, 2), New Rectangle(sx, sy + sh - 2, sw, 2))
             End If
         End If
     ' The white outline around the item area narrows by 21 pixels when the scroller strip is
@@ -427,6 +428,7 @@ Public Class ListSubPartClass : Inherits SubPartClass
     If BradatroStyle = True Then
       DrawFrame(OwnBitmap, backbitmap, gr, 0, 0, Width, Height, -1, -1)
     End If
+    gr.Dispose()
     Return OwnBitmap
   End Function
   ''' <summary>
