@@ -45,7 +45,9 @@ Public Class MapSelectWindowClass
         If 0 > game.CornerY Then game.CornerY = 0
         UnitSelected = game.EditObj.UnitSelected
         Dim g As Graphics = Graphics.FromImage(OwnBitmap)
-        Call DrawMod.DrawTextColouredOutline(g, "Select a highlighted hex", New Font("Arial Black", 19, FontStyle.Regular, GraphicsUnit.Pixel), 250, 15, Color.White, False)
+        Dim titleFont As New Font("Arial Black", 19, FontStyle.Regular, GraphicsUnit.Pixel)
+        Call DrawMod.DrawTextColouredOutline(g, "Select a highlighted hex", titleFont, 250, 15, Color.White, False)
+        titleFont.Dispose()
         Dim c As Bitmap
         ' A hand card takes precedence over a regime card slot when deciding which card image to
         ' draw on the right.
@@ -56,6 +58,7 @@ Public Class MapSelectWindowClass
             c = game.CustomBitmapObj.DrawActionCard(game.Data.RegimeObj(game.Data.Turn).ActionCard(game.EditObj.DoCardSlot), -1, False)
             Call DrawMod.DrawScaled(g, c, 580, 220, 200, 300, False)
         End If
+        g.Dispose()
         ViewMessage()
     End Sub
 
@@ -97,8 +100,8 @@ Public Class MapSelectWindowClass
 
     ''' <summary>
     ''' Hit-tests each subpart rectangle in order, using strict bounds so edge pixels miss, and
-    ''' handles the first control whose id matches. Map, cancel and confirm clicks return straight
-    ''' away.
+    ''' handles the first control whose id matches. Minimap, map, cancel and confirm clicks return
+    ''' straight away.
     ''' </summary>
     Public Overrides Function HandleMouseClick(ByVal x As Integer, ByVal y As Integer, ByVal b As Integer) As WindowReturnClass
         Dim gc As Integer
@@ -116,6 +119,7 @@ Public Class MapSelectWindowClass
                             Dim c As Integer = SubPartList(gc).Click(x - SubPartX(gc), y - SubPartY(gc), 1)
                             ViewMessage()
                             tempreturn.SetFlag(True)
+                            Return tempreturn
                         Case mapid
                             Dim ck As Integer = game.SelectX
                             Dim ck1 As Integer = game.SelectY
