@@ -519,7 +519,7 @@ Partial Public Class NewAIClass
 								' Reseeding replaces TempRandomStrategy for the rest of this try
 								' and for later tries. All later draws in this area group follow
 								' this seed.
-								TempRandomStrategy = New Random(TempStrategyCounter + game.Data.Round * 6540 * (game.Data.Turn * 500))
+								TempRandomStrategy = New Random(CInt((TempStrategyCounter + CLng(game.Data.Round) * 6540 * (CLng(game.Data.Turn) * 500)) Mod Integer.MaxValue))
 								
 								' The fourth root of a uniform draw leans toward 1. A draw of
 								' 0.0625 gives 0.5, and 0.5 gives about 0.84. Higher values let
@@ -1091,7 +1091,7 @@ Partial Public Class NewAIClass
 								If i = 1 Then
 									OkScore = AreaSupplyBorder(CorpsStartLoc(k), EndMove)
 								End If
-								If i >= 2 Then
+								If i >= 1 Then
 									OkThirdTarget = TempSimpleList2.FindNr(k, - 1, - 1, - 1, - 1, - 1)
 								End If
 								If OkThirdTarget > - 1 Then
