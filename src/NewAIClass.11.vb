@@ -146,6 +146,7 @@ Partial Public Class NewAIClass
 				OpGroup = -1
 				enemyRegime = GetRegime(regNr)
 				If game.Data.RuleVar(335) > 0 Then
+					changed = 0
 					For idx = 0 To 3
 						' With RuleVar(335) set, up to four source records of four slots each
 						' start at that index. Slot +0 and slot +1 give the hex x and y, and slot
@@ -153,7 +154,6 @@ Partial Public Class NewAIClass
 						' the enemy regime owns its area.
 						If game.Data.RegimeObj(enemyRegime).RegimeSlot(CInt(game.Data.RuleVar(335) + 3 + idx * 4)) > 0 And game.Data.RegimeObj(enemyRegime).RegimeSlot(CInt(game.Data.RuleVar(335) + 0 + idx * 4)) > -1 Then
 							sourceArea = AreaMatrixWide(game.Data.RegimeObj(enemyRegime).RegimeSlot(CInt(game.Data.RuleVar(335) + 0 + idx * 4)), game.Data.RegimeObj(enemyRegime).RegimeSlot(CInt(game.Data.RuleVar(335) + 1 + idx * 4)))
-							changed = 0
 							If sourceArea > 0 AndAlso GetRegime(AreaOwner(sourceArea)) = enemyRegime Then
 								changed = 1
 								atemp2(sourceArea) = 1
@@ -171,6 +171,7 @@ Partial Public Class NewAIClass
 						End If
 					Next
 				End If
+				stepNr = 0
 				' Breadth-first flood by levels. Areas whose atemp2 equals stepNr expand to their
 				' neighbours, which receive stepNr + 1. The loop stops when a whole level adds
 				' nothing.
@@ -196,7 +197,7 @@ Partial Public Class NewAIClass
 								' Sea hops start only from areas labelled 9999, that is, supplied
 								' over land. If area 4 has 9999 and its empty land slot has sea
 								' neighbour 9 sharing sea 3, area 9 gets label 3.
-								If AreaSupplyBorder(area, idx) = 0 And AreasupplyborderSea(area, idx) > 0 And StrLandEnemySupply(area) = 9999 And Not (area = neighbour) Then
+								If AreaSupplyBorder(area, idx) = 0 And AreasupplyborderSea(area, idx) > 0 And StrLandEnemySupply(area) = 9999 And Not (area = AreasupplyborderSea(area, idx)) Then
 									neighbour = AreasupplyborderSea(area, idx)
 									If GetRegime(AreaOwner(neighbour)) = enemyRegime And atemp2(neighbour) = 0 Then
 										atemp2(neighbour) = atemp2(area) + 1
@@ -223,10 +224,10 @@ Partial Public Class NewAIClass
 				OpGroup = -1
 				enemyRegime = GetRegime(regNr)
 				If game.Data.RuleVar(335) > 0 Then
+					changed = 0
 					For idx = 0 To 3
 						If game.Data.RegimeObj(enemyRegime).RegimeSlot(CInt(game.Data.RuleVar(335) + 3 + idx * 4)) > 0 And game.Data.RegimeObj(enemyRegime).RegimeSlot(CInt(game.Data.RuleVar(335) + 0 + idx * 4)) > -1 Then
 							sourceArea = AreaMatrixWide(game.Data.RegimeObj(enemyRegime).RegimeSlot(CInt(game.Data.RuleVar(335) + 0 + idx * 4)), game.Data.RegimeObj(enemyRegime).RegimeSlot(CInt(game.Data.RuleVar(335) + 1 + idx * 4)))
-							changed = 0
 							If sourceArea > 0 AndAlso GetRegime(AreaOwner(sourceArea)) = enemyRegime Then
 								changed = 1
 								atemp2(sourceArea) = 1
@@ -294,10 +295,10 @@ Partial Public Class NewAIClass
 			FriendlySupply(area) = 0
 		Next
 		If game.Data.RuleVar(335) > 0 Then
+			flag = 0
 			For idx = 0 To 3
 				If game.Data.RegimeObj(GetGameDataTurn()).RegimeSlot(CInt(game.Data.RuleVar(335) + 3 + idx * 4)) > 0 AndAlso game.Data.RegimeObj(GetGameDataTurn()).RegimeSlot(CInt(game.Data.RuleVar(335) + 0 + idx * 4)) > -1 Then
 					sourceArea = AreaMatrixWide(game.Data.RegimeObj(GetGameDataTurn()).RegimeSlot(CInt(game.Data.RuleVar(335) + 0 + idx * 4)), game.Data.RegimeObj(GetGameDataTurn()).RegimeSlot(CInt(game.Data.RuleVar(335) + 1 + idx * 4)))
-					flag = 0
 					' Sources use the same four-record slot layout as the enemy flood, and an area
 					' counts only if the current regime owns it.
 					If sourceArea > 0 AndAlso (sourceArea > 0 And GetRegime(AreaOwner(sourceArea)) = GetGameDataTurn()) Then
