@@ -727,7 +727,7 @@ Keepli6:
                     End If
                     ' When the clock condition holds, the loss is applied, the survivor's share is
                     ' added to enemystrength, and the neighbour is counted in z.
-                    If (Attacker = False And StrCounterAttack(i, j) - game.Data.RuleVar(831) >= (AreaBorder(j, i) / 2)) Or StrCounterAttack(i, j) + game.Data.RuleVar(831) >= AreaBorder(j, i) Then
+                    If (Attacker = False And StrCounterAttack(i, j) - game.Data.RuleVar(831) >= (AreaBorder(j, i) / 2)) Or StrCounterAttack(i, j) - game.Data.RuleVar(831) >= AreaBorder(j, i) Then
                         AreaEnemy(i) -= leftdam
                         If makelog Then Me.AddLog(GetAreaName(i, True) & " LOSES " & Str(leftdam))
                         If AreaEnemy(i) < 0 Then AreaEnemy(i) = 0
