@@ -195,7 +195,7 @@ Partial Public Class NewAIClass
 
                         ' An area equal to the next entry of the chain ends the chain; if it is
                         ' held, the group defends it and stops looking.
-                        If AnAreaNr = Source And game.HandyFunctionsObj.IsAlliedOrSelf(GetRegime(game.Data.MapObj(0).HexObj(AreaCenter(AnAreaNr).x, AreaCenter(AnAreaNr).y).Regime), GetGameDataTurn(), False) Then
+                        If AnAreaNr = Source AndAlso AnAreaNr > -1 AndAlso game.HandyFunctionsObj.IsAlliedOrSelf(GetRegime(game.Data.MapObj(0).HexObj(AreaCenter(AnAreaNr).x, AreaCenter(AnAreaNr).y).Regime), GetGameDataTurn(), False) Then
                             For k = 0 To game.Data.UnitCounter
                                 If game.Data.UnitObj(k).PreDef = -1 Then
                                     If game.Data.UnitObj(k).X > -1 And game.Data.UnitObj(k).AIGroup = j And GetRegime(game.Data.UnitObj(k).Regime) = GetGameDataTurn() Then
