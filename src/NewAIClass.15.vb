@@ -136,8 +136,8 @@ Partial Public Class NewAIClass
         If RandomAreaNeighbourCount(nr) > -1 Then
             Dim count As Integer = 0
             Dim i, ii, add, r As Integer
-            ' r lies from 0 to the list's last index: a list ending at index 2 gives r in 0 to 2.
-            r = Int((RandomAreaNeighbourCount(nr) + 1) * Rnd())
+            ' r lies from 1 to the list's length: a list ending at index 2 gives r in 1 to 3.
+            r = Int((RandomAreaNeighbourCount(nr) + 1) * Rnd()) + 1
             count = 0
             ' Walks the list in stored order; the running count of accepted entries is compared to
             ' r right after each increment.
@@ -191,7 +191,7 @@ Partial Public Class NewAIClass
             If tAreaGroup = -1 Or tAreaGroup = AreaGroup(i) Then
                 If (AreaBroadBorder(nr, i) > 0 And AreaBroadBorder(nr, i) < 99) Or (nr = i And allowsame = True) Then
                     If Not (allowsame = False And nr = i) Then
-                        If Not (game.HandyFunctionsObj.IsASleep(game.Data.MapObj(0).HexObj(AreaCenter(nr).x, AreaCenter(nr).y).Regime) And Not game.HandyFunctionsObj.IsHostileNotSelf2(GetGameDataTurn, game.Data.MapObj(0).HexObj(AreaCenter(nr).x, AreaCenter(nr).y).Regime)) Then 'not enter regimes in sleep (case of barbarian), but only for activ turn player
+                        If Not (game.HandyFunctionsObj.IsASleep(game.Data.MapObj(0).HexObj(AreaCenter(i).x, AreaCenter(i).y).Regime) And Not game.HandyFunctionsObj.IsHostileNotSelf2(GetGameDataTurn, game.Data.MapObj(0).HexObj(AreaCenter(i).x, AreaCenter(i).y).Regime)) Then 'not enter regimes in sleep (case of barbarian), but only for activ turn player
                             ' IsNeutral compares the regime of nr's centre with that of candidate
                             ' i; neutral pairs are never candidates.
                             If game.HandyFunctionsObj.IsNeutral(GetRegime(game.Data.MapObj(0).HexObj(AreaCenter(nr).x, AreaCenter(nr).y).Regime), GetRegime(game.Data.MapObj(0).HexObj(AreaCenter(i).x, AreaCenter(i).y).Regime)) = False Then
@@ -263,7 +263,7 @@ Partial Public Class NewAIClass
             If tAreaGroup = -1 Or tAreaGroup = AreaGroup(i) Then
                 If (AreaBorder(nr, i) > 0 And AreaBorder(nr, i) < 99) Or (nr = i And allowsame = True) Then
                     If Not (allowsame = False And nr = i) Then
-                        If Not (game.HandyFunctionsObj.IsASleep(game.Data.MapObj(0).HexObj(AreaCenter(nr).x, AreaCenter(nr).y).Regime) And Not game.HandyFunctionsObj.IsHostileNotSelf2(GetGameDataTurn, game.Data.MapObj(0).HexObj(AreaCenter(nr).x, AreaCenter(nr).y).Regime)) Then 'not enter regimes in sleep (case of barbarian), but only for activ turn player
+                        If Not (game.HandyFunctionsObj.IsASleep(game.Data.MapObj(0).HexObj(AreaCenter(i).x, AreaCenter(i).y).Regime) And Not game.HandyFunctionsObj.IsHostileNotSelf2(GetGameDataTurn, game.Data.MapObj(0).HexObj(AreaCenter(i).x, AreaCenter(i).y).Regime)) Then 'not enter regimes in sleep (case of barbarian), but only for activ turn player
                             If game.HandyFunctionsObj.IsNeutral(GetRegime(game.Data.MapObj(0).HexObj(AreaCenter(nr).x, AreaCenter(nr).y).Regime), GetRegime(game.Data.MapObj(0).HexObj(AreaCenter(i).x, AreaCenter(i).y).Regime)) = False Then
                                 add = 1
                                 If not1 = i Or not2 = i Or not3 = i Or not4 = i Or not5 = i Then
@@ -479,6 +479,7 @@ Partial Public Class NewAIClass
             Next y
         Next x
 
+        If sm < 0 Then Exit Sub
         ' First run; its TempValue and TempCameFrom output becomes the Real matrices.
         game.HandyFunctionsObj.MakeMovePrediction2(game.Data.Turn, game.Data.RuleVar(99), 99, game.Data.RuleVar(3), game.Data.UnitObj(sm).X, game.Data.UnitObj(sm).Y, 0, True, True, False, True, False, False, False, False, False, False, False, 0, False, False, False, False, -1, -1, -1, -1, 0, 9999, -1, 0)
         For x = 0 To game.Data.MapObj(0).MapWidth
