@@ -14,6 +14,7 @@ Partial Public Class NewAIClass
         Dim Owner(,) As Integer
         Dim Checked(,) As Integer
         Dim Neighbour As Coordinate
+        Dim SourceFound As Boolean
 
         ' VB ReDim bounds are inclusive, so each array has MapWidth + 1 columns and MapHeight + 1
         ' rows, which matches the 0-to-MapWidth loops below.
@@ -35,6 +36,7 @@ Partial Public Class NewAIClass
                 ' below.
                 SupplyMatrixReal(b, c) = 9999
                 SupplyMatrixPrognosis(b, c) = 9999
+                SupplyMatrixPrognosisEasyRoads(b, c) = 9999
                 SupplyMatrixDistance(b, c) = -1
                 Owner(b, c) = 0
             Next c
@@ -53,6 +55,7 @@ Partial Public Class NewAIClass
                     ' A slot hex only counts as a source when its current regime is the side's own
                     ' or an ally's.
                     If Me.game.HandyFunctionsObj.IsAlliedOrSelf(RulerRegime, GetGameDataTurn(), False) Then
+                        SourceFound = True
 
                         'ORDINARY
                         Me.game.HandyFunctionsObj.MakeMovePrediction2(GetGameDataTurn(), CInt(Me.game.Data.RuleVar(99)), 99, CInt(Me.game.Data.RuleVar(3)), Me.game.Data.RegimeObj(GetGameDataTurn()).RegimeSlot((Me.game.Data.RuleVar(335) + 0) + (a * 4)), Me.game.Data.RegimeObj(GetGameDataTurn()).RegimeSlot((Me.game.Data.RuleVar(335) + 1) + (a * 4)), 0, True, True, False, True, False, False, False, False, False, False, False, 0, False, False, False, False, -1, -1, -1, -1, 0, 9999, -1, 0)
@@ -109,6 +112,7 @@ Partial Public Class NewAIClass
             ' The loop includes AreaCount, so AreaCenter must have that many + 1 entries.
             For a = 0 To Me.AreaCount
                 If IsAreaSupplySource(a, Me.game.Data.Turn) Then
+                    SourceFound = True
                     'ORDINARY
                     Me.game.HandyFunctionsObj.MakeMovePrediction2(GetGameDataTurn(), CInt(Me.game.Data.RuleVar(99)), 99, CInt(Me.game.Data.RuleVar(3)), Me.AreaCenter(a).x, Me.AreaCenter(a).y, 0, True, True, False, True, False, False, False, False, False, False, False, 0, False, False, False, False, -1, -1, -1, -1, 0, 9999, -1, 0)
 
@@ -149,6 +153,8 @@ Partial Public Class NewAIClass
             Next a
 
         End If
+        ' Without any supply source no hex is charged an easy-road supply cost.
+        If Not SourceFound Then ReDim SupplyMatrixPrognosisEasyRoads(Me.game.Data.MapObj(0).MapWidth, Me.game.Data.MapObj(0).MapHeight)
         ' Each group with a headquarters unit seeds one hex. When two groups seed the same hex,
         ' the group with the higher index overwrites the earlier one in SupplyMatrix.
         For h1 = 0 To Me.GroupCounter
