@@ -148,7 +148,7 @@ Partial Public Class NewAIClass
 			End While
 			' The descending count carries on along the route from the defend or corps centre.
 			' fromLoc gets the next value and each hex toward stopLoc gets one less.
-			If game.Data.UnitObj(hq).AIAttack > -1 And game.Data.UnitObj(hq).AIFollowup > -1 Then
+			If game.Data.UnitObj(hq).AIAttack > -1 And game.Data.UnitObj(hq).AIFollowup > -1 AndAlso game.Data.MapObj(0).HexObj(AreaCenter(game.Data.UnitObj(hq).AIAttack).x, AreaCenter(game.Data.UnitObj(hq).AIAttack).y).Regime <> -1 Then
 				cur.x = -1
 				If game.Data.UnitObj(hq).AIDefend > -1 Then
 					cur = AreaCenter(game.Data.UnitObj(hq).AIDefend)
