@@ -965,7 +965,7 @@ Partial Public Class NewAIClass
                             ' Every map hex is tried as a candidate, so the whole map is scanned
                             ' once for each such hex.
                             CurrentAreaNo = AreaMatrixWide(k1, k2)
-                            If GetRegime(game.Data.MapObj(0).HexObj(AreaCenter(CurrentAreaNo).x, AreaCenter(CurrentAreaNo).y).Regime) = GetRegime(game.Data.MapObj(0).HexObj(x, y).Regime) Then
+                            If CurrentAreaNo > 0 AndAlso GetRegime(game.Data.MapObj(0).HexObj(AreaCenter(CurrentAreaNo).x, AreaCenter(CurrentAreaNo).y).Regime) = GetRegime(game.Data.MapObj(0).HexObj(x, y).Regime) Then
                                 HexDistance = game.HandyFunctionsObj.Distance(x, y, 0, k1, k2, 0, 9)
                                 If HexDistance > 0 And HexDistance < ROLEARMOUR Then
                                     If HexDistance < ArmyDistance Then
