@@ -617,12 +617,12 @@ PermutationH:
                             ' record whose normalized score is at or below Variance4. Scores are
                             ' scaled between the weights at positions 0 and Counter. Example:
                             ' weights 100, 150 and 300 give 0, 0.25 and 1, so Variance4 0.84 picks
-                            ' the 150 record. If all weights are equal, 0/0 gives NaN, the test
-                            ' fails, and no record is used.
+                            ' the 150 record. If all weights are equal, every record scales to 0
+                            ' and the last one is used.
                             For z = HistoryScoreList.Counter To 0 Step -1
 
                                 t = HistoryScoreList.Weight(HistoryScoreList.Counter) - HistoryScoreList.Weight(0)
-                                Variance1 = (HistoryScoreList.Weight(z) - HistoryScoreList.Weight(0)) / t
+                                If t <> 0 Then Variance1 = (HistoryScoreList.Weight(z) - HistoryScoreList.Weight(0)) / t Else Variance1 = 0
 
                                 If Variance1 <= Variance4 Then
 
@@ -686,6 +686,7 @@ PermutationH:
                                             MB2 = HistoryMove(HistoryNr).Data4(TempInt3)
 
                                             StrategyObj.Add(MarkerNr, 1, MatrixCounter, z, MB1, MB2, 0, False)
+                                            MoveMatrixUnitMarker(MatrixCounter) = z
                                         Else
                                             z = Int(Rnd() * (MarkerObj.Counter + 1))
                                             MB1 = MarkerObj.Data1(z)
@@ -724,7 +725,7 @@ PermutationH:
                                                 ' Historical value above -1 with this unit, or when
                                                 ' only this unit is targeted; in both cases the
                                                 ' category must match too.
-                                                If game.Data.UnitObj(MoveMatrixUnit(MatrixCounter)).Historical = game.Data.UnitObj(MoveMatrixUnit(TempInt2)).Historical And game.Data.UnitObj(MoveMatrixUnit(TempInt2)).Historical > -1 Or TempInt6 = 0 Then
+                                                If MoveMatrixUnit(TempInt2) > -1 AndAlso (game.Data.UnitObj(MoveMatrixUnit(MatrixCounter)).Historical = game.Data.UnitObj(MoveMatrixUnit(TempInt2)).Historical And game.Data.UnitObj(MoveMatrixUnit(TempInt2)).Historical > -1 Or TempInt6 = 0) Then
                                                     If game.Data.UnitObj(MoveMatrixUnit(MatrixCounter)).TempCategory = game.Data.UnitObj(MoveMatrixUnit(TempInt2)).TempCategory Then
                                                         DoctrineOK = 1
                                                     End If
@@ -733,7 +734,7 @@ PermutationH:
                                                 ' With RuleVar 356 set, each other slot joins with
                                                 ' chance 1 - 2 / MoveMatrixCounter; for example, 80%
                                                 ' with 10 units. Only same-category units can join.
-                                                If MatrixCounter = TempInt2 Or Rnd() > 2 / MoveMatrixCounter Then
+                                                If MoveMatrixUnit(TempInt2) > -1 AndAlso (MatrixCounter = TempInt2 Or Rnd() > 2 / MoveMatrixCounter) Then
                                                     If game.Data.UnitObj(MoveMatrixUnit(MatrixCounter)).TempCategory = game.Data.UnitObj(MoveMatrixUnit(TempInt2)).TempCategory Then
                                                         'OneInX chance to transferyour doctrine or just one case
                                                         'have the same role.
@@ -1064,7 +1065,7 @@ PermutationH:
                             ' Only category 1 units take part. DoctrineNr now holds the lowest
                             ' total AP cost found, starting at 9999, and TempInt holds the
                             ' matching marker index.
-                            If game.Data.UnitObj(TempUnit).TempCategory = 1 Then
+                            If TempUnit > -1 AndAlso game.Data.UnitObj(TempUnit).TempCategory = 1 Then
                                 DoctrineNr = 9999
                                 TempInt = -1
 
@@ -1142,8 +1143,8 @@ PermutationH:
 
 
                     ' Progress display for this pass; the maximum shown is the Counter of the
-                    ' marker list last chosen during fine-tuning.
-                    game.EditObj.AIProgressMax = MarkerObj.Counter
+                    ' general marker list walked by this pass.
+                    game.EditObj.AIProgressMax = MarkerList.Counter
                     game.EditObj.AIProgressNow = ttxx
                     game.EditObj.TempAIString = "Systematical attack permutations."
 
