@@ -148,10 +148,9 @@ Partial Public Class NewAIClass
         Next a
 
         If NumberFound > -1 Then
-            ' CInt rounds to nearest, so the pick runs from 0 to NumberFound + 1. With three
-            ' candidates NumberFound is 2 and Rnd() * 3 rounds to 0..3. A pick of 3 matches
-            ' nothing in the second pass, and the function falls through to TempMarker.
-            NumberFound = CInt(Rnd() * (NumberFound + 1))
+            ' Uniform pick from 0 to NumberFound. With three candidates NumberFound is 2 and
+            ' Int(Rnd() * 3) gives 0..2, each matching one candidate in the second pass.
+            NumberFound = CInt(Int(Rnd() * (NumberFound + 1)))
             Counter = -1
             ' This pass repeats the first pass's tests exactly, so Counter reaches the pick on the
             ' matching candidate.
@@ -285,6 +284,7 @@ Partial Public Class NewAIClass
 
                     ' Picks the marker list that matches the unit's category; category 4 falls
                     ' back to MarkerList when the engineer list is empty.
+                    markers = Nothing
                     If Me.game.Data.UnitObj(unr).TempCategory = 1 Then markers = Me.MarkerList
                     If Me.game.Data.UnitObj(unr).TempCategory = 2 Then markers = Me.ArtMarkerList
                     If Me.game.Data.UnitObj(unr).TempCategory = 5 Then markers = Me.ArtMarkerList
@@ -608,7 +608,7 @@ Partial Public Class NewAIClass
                                 For j = Me.HistoryScoreList.Counter To 0 Step -1
 
                                     Dim y3 As Integer = Me.HistoryScoreList.Weight(Me.HistoryScoreList.Counter) - Me.HistoryScoreList.Weight(0)
-                                    temp = (Me.HistoryScoreList.Weight(j) - Me.HistoryScoreList.Weight(0)) / y3
+                                    If y3 <> 0 Then temp = (Me.HistoryScoreList.Weight(j) - Me.HistoryScoreList.Weight(0)) / y3 Else temp = 0
 
                                     If temp <= temp_y Then
                                         y = Me.HistoryScoreList.Id(j)
