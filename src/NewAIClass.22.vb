@@ -396,14 +396,14 @@ Partial Public Class NewAIClass
                             UnitOnThis = False
 
                             ' Continue For jumps straight to the next unit. A unit whose current
-                            ' hex is already within RuleVar(52) on the OpHQ grid is never charged,
+                            ' hex is already within RuleVar(53) on the OpHQ grid is never charged,
                             ' even when CanMove is False.
-                            If SupplyMatrixOpHQReal(game.Data.UnitObj(UnitID).X, game.Data.UnitObj(UnitID).Y) <= game.Data.RuleVar(52) Then
+                            If SupplyMatrixOpHQReal(game.Data.UnitObj(UnitID).X, game.Data.UnitObj(UnitID).Y) <= game.Data.RuleVar(53) Then
                                 UnitOnThis = True
                                 Continue For
                             End If
 
-                            If GetRegime(game.Data.MapObj(0).HexObj(ToHex.x, ToHex.y).Regime) = GetGameDataTurn() Or game.Data.Turn = TempOwner(ToHex.x, ToHex.y) Then 'If supplied, travel along supply until process is completed
+                            If GetRegime(game.Data.MapObj(0).HexObj(ToHex.x, ToHex.y).Regime) = GetGameDataTurn() Or GetGameDataTurn() = GetRegime(TempOwner(ToHex.x, ToHex.y)) Then 'If supplied, travel along supply until process is completed
 
                                 ' As in Mode 0, one accepted Real step ends the check for this
                                 ' unit, here through Continue For instead of Exit While.
@@ -437,7 +437,7 @@ Partial Public Class NewAIClass
 
                                 'Not supplied!
 
-                                If game.Data.UnitObj(UnitID).IsHQ Then
+                                If game.Data.UnitObj(UnitID).IsHQ And UnitTotalValue > 0 Then
                                     ' Same scale as the HQ case in Mode 0. A non-HQ unit with
                                     ' CanMove False starts at 150 / 2 = 75; with both shortfalls
                                     ' this becomes 187.5, stored as 188, and then 282.
@@ -590,7 +590,7 @@ Partial Public Class NewAIClass
 
                                 'Not supplied!
 
-                                If game.Data.UnitObj(UnitID).IsHQ = True Then
+                                If game.Data.UnitObj(UnitID).IsHQ = True And UnitTotalValue > 0 Then
                                     penalty = 100 * (game.HandyFunctionsObj.GetPowerPtsAbsolute(UnitID, False, True) / UnitTotalValue) * 0.25
                                 Else
                                     ' STRATEGY_MINIMUMEPATURN (50) is the non-HQ base. With
