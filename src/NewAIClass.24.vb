@@ -347,9 +347,11 @@ Partial Public Class NewAIClass
         Dim around(5) As Coordinate
         Dim lAround(5) As Coordinate
 
-        ' Grows HexOccupyMatrix when it is narrower than the map. ptemp and ptemp2 must already
-        ' cover the whole map.
+        ' Grows HexOccupyMatrix when it is narrower or shorter than the map. ptemp and ptemp2 must
+        ' already cover the whole map.
         If HexOccupyMatrix.GetUpperBound(0) < game.Data.MapObj(0).MapWidth Then
+            ReDim HexOccupyMatrix(game.Data.MapObj(0).MapWidth, game.Data.MapObj(0).MapHeight)
+        ElseIf HexOccupyMatrix.GetUpperBound(1) < game.Data.MapObj(0).MapHeight Then
             ReDim HexOccupyMatrix(game.Data.MapObj(0).MapWidth, game.Data.MapObj(0).MapHeight)
         End If
 
@@ -469,6 +471,7 @@ Partial Public Class NewAIClass
 
 
             'stacking penalty
+            If game.Data.UnitObj(tempold).TempCategory = 1 Then
             temptarget.x = uengr1
             ' The hex's prognosed stacking for this turn is compared with RuleVar(30). The excess
             ' is weighted by the unit's power relative to average. For example, 14 against a limit
@@ -490,6 +493,7 @@ Partial Public Class NewAIClass
                         pts = pts - testPt
                     End If
                 End If
+            End If
             End If
 
         Next unr
@@ -620,13 +624,13 @@ Partial Public Class NewAIClass
                         If partmultiplier < 30 Then
                             partmultiplier = 30
                         End If
-                        temp = CInt((temp) * (partmultiplier / 100)) + CInt(partmultiplier / 2)
 
                         If AreaMatrixNarrow(temp2.x, temp2.y) > 0 Then
                             If AreaIsExtra(AreaMatrixNarrow(temp2.x, temp2.y)) = True Then
                                 partmultiplier = partmultiplier + 75
                             End If
                         End If
+                        temp = CInt((temp) * (partmultiplier / 100)) + CInt(partmultiplier / 2)
 
                         If temp > 0 And MakeLog = True Then
                             AddLog("After score modifcation norm= " & VB.Str(temp))
