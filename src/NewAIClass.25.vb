@@ -396,10 +396,10 @@ Partial Public Class NewAIClass
                     Area1 = AreaMatrixWide(game.Data.UnitObj(UL.unr(i)).X, game.Data.UnitObj(UL.unr(i)).Y)
                 End If
 
-                ' Every unit adds to AtkSum, and only units in a matching area add to DefSum. With
-                ' no attack area, AttackCenter is 0, so units outside all areas also count. Powers
+                ' Every unit adds to AtkSum, and only units in a matching area add to DefSum. An
+                ' attack area of 0 matches no unit. Powers
                 ' of 50 and 30 inside and 20 outside give 80 / 100 = 0.8.
-                If Area1 <> DefendCenter And Area1 <> AttackCenter Then
+                If Area1 <> DefendCenter And (Area1 <> AttackCenter Or AttackCenter <= 0) Then
                     'Not defended: Only definitions true for now
                     AtkSum = AtkSum + GetUnitPower(UL.unr(i), True, -1, -1, -1, -1, False, 10.0F, False, False, False)
                 Else
