@@ -253,11 +253,11 @@ Partial Public Class NewAIClass
         DefChance = GetCurrentDefendingPowerPointsOn(x, y, False, False, False)
         defchance = defchance
         ' The stacking penalty needs positive power and stack, and a positive rule variable 833.
-        ' It then applies when the total stack exceeds the limit in rule variable 834, counting
+        ' It then applies when the total stack exceeds the limit in rule variable 833, counting
         ' air stack already committed against the hex this turn.
         If airatk > 0 And airdef > 0 Then
             If game.Data.RuleVar(833) > 0 Then
-                unitpower = CSng(game.Data.RuleVar(834))
+                unitpower = CSng(game.Data.RuleVar(833))
                 airdef += game.Data.MapObj(0).HexObj(x, y).BattleStackAir(game.Data.Turn)
                 If airdef > unitpower Then
                     ' Keeps 30 percent outright and scales the other 70 percent by limit / stack.
