@@ -187,6 +187,7 @@ Partial Public Class NewAIClass
                             ' unit to matrix without scanning.
                             game.Data.UnitObj(uNr).TempSlot = SlotCounter
                             MoveMatrixUnitMarker(SlotCounter) = -1 'prosessed later
+                            CloseRoad.onmap = False
                             If game.Data.UnitObj(uNr).TempStrategic Then
                                 'this code makes it possible to separate a good friendly road "target" for returning to supply
                                 CloseRoad = GetCloseFriendlyRoadHex(game.Data.UnitObj(uNr).X, game.Data.UnitObj(uNr).Y, 4, -1)
@@ -373,7 +374,7 @@ Partial Public Class NewAIClass
         ' pass lowers it, and any newly reached hex sets it back to 1. For dist = 8, levels 0 to 7
         ' are expanded, so the scores go up to 8. The loop also stops one pass after a level adds
         ' nothing.
-        While a >= 0 And dist2 < dist
+        While a >= 0 And dist2 < dist - 1
             a = a - 1
             dist2 = dist2 + 1
             For x = 0 To game.Data.MapObj(0).MapWidth
