@@ -45,6 +45,7 @@ Partial Public Class NewAIClass
         End If
 
         ImageBitmap.Save(IODestination, System.Drawing.Imaging.ImageFormat.Jpeg)
+        ImageBitmap.Dispose()
 
         IODestination.Close()
 
@@ -79,6 +80,7 @@ Partial Public Class NewAIClass
     Public Sub Screenshot1(ByRef g As System.Drawing.Graphics, ByRef tObj(,) As Integer)
         Dim x, y As Integer
         Dim tdone(game.Data.MapObj(0).MapWidth, game.Data.MapObj(0).MapHeight) As Integer
+        Dim tFont As New Font("Times New Roman", 13, FontStyle.Bold, GraphicsUnit.Pixel)
 
         For x = 0 To game.Data.MapObj(0).MapWidth
             For y = 0 To game.Data.MapObj(0).MapHeight
@@ -86,13 +88,14 @@ Partial Public Class NewAIClass
                 ' offset as the grid so each number lands on its hex.
                 If tObj(x, y) > -1 Then
                     If x = 0 Or (x Mod 2) = 0 Then
-                        DrawMod.DrawTextOutline(g, Str(tObj(x, y)), New Font("Times New Roman", 13, FontStyle.Bold, GraphicsUnit.Pixel), x * 40 + 2, y * 32 + 2)
+                        DrawMod.DrawTextOutline(g, Str(tObj(x, y)), tFont, x * 40 + 2, y * 32 + 2)
                     Else
-                        DrawMod.DrawTextOutline(g, Str(tObj(x, y)), New Font("Times New Roman", 13, FontStyle.Bold, GraphicsUnit.Pixel), x * 40 + 2, y * 32 + 2 + 16)
+                        DrawMod.DrawTextOutline(g, Str(tObj(x, y)), tFont, x * 40 + 2, y * 32 + 2 + 16)
                     End If
                 End If
             Next y
         Next x
+        tFont.Dispose()
 
     End Sub
     ''' <summary>
