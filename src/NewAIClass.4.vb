@@ -370,11 +370,6 @@ Partial Public Class NewAIClass
                         c2 += 1
                         Exit For
                     End If
-                    If game.Data.UnitObj(d).Regime = game.Data.Turn Then
-
-                        game.Data.UnitObj(c).SOInterceptRdnStop = STRATEGY_MINIMUMEPATURN
-
-                    End If
 
                 Next
                 If c2 > 0 Then
@@ -579,15 +574,15 @@ Partial Public Class NewAIClass
         Dim c As Integer
         Dim hq As Integer
         Dim did As Integer
-        If game.Data.UnitObj(hq).AIDefend > AreaCount Then
-            Return 1
-        End If
         ' Each group adds its CorpsStrength once, for the first of its defend, attack or fallback
         ' areas that narrowly borders the area with a value of 1 to 98. The did flag stops a group
         ' from being counted twice.
         For c = 0 To GroupCounter
             hq = GetGroupHQ(c)
             If hq > -1 Then
+                If game.Data.UnitObj(hq).AIDefend > AreaCount Then
+                    Return 1
+                End If
                 did = 0
                 If game.Data.UnitObj(hq).AIDefend > -1 Then
                     If AreaNarrowBorder(game.Data.UnitObj(hq).AIDefend, area) > 0 And AreaNarrowBorder(game.Data.UnitObj(hq).AIDefend, area) < 99 Then
@@ -679,7 +674,7 @@ Partial Public Class NewAIClass
                     game.HandyFunctionsObj.MakeMovePrediction2(game.Data.Turn, CInt(game.Data.RuleVar(99)), 99, CInt(game.Data.RuleVar(3)), AreaCenter(ar).x, AreaCenter(ar).y, 0, True, True, False, True, False, False, False, False, False, False, False, 0, False, False, False, False, -1, -1, -1, -1, 0, 9999, -1, 0)
 
                     If game.EditObj.TempValue(0).Value(x, y) > game.Data.RuleVar(51) Then 'does not have a path on roads for whole distance
-                        If game.EditObj.TempValue(0).Value(ar2, ar3) < 999 Then
+                        If game.EditObj.TempValue(0).Value(x, y) < 999 Then
                             log = True
                             ' Walks the came-from chain from the location back towards the centre.
                             ' Each step gets a road on the side facing the previous hex and on the
