@@ -101,8 +101,8 @@ For s As Integer = 0 To game.Data.UnitCounter
 	If game.Data.UnitObj(s).HQ = hq Then
 	Dim group As Integer = game.Data.UnitObj(s).AIGroup
 	
-	' Units whose group index is above GroupCounter are ignored.
-	If group <= Me.GroupCounter Then
+	' Units whose group index is negative or above GroupCounter are ignored.
+	If group > -1 And group <= Me.GroupCounter Then
 		If groupchecked(group) = False Then
 			groupchecked(group) = True
 			
@@ -398,7 +398,7 @@ For s = 0 To game.Data.UnitCounter
                                         ' Group 0 is excluded, so units of group 0 keep whatever
                                         ' HQ they have.
                                         If game.Data.UnitObj(s1).AIGroup > 0 And game.Data.UnitObj(s1).AIGroup = game.Data.UnitObj(s).AIGroup Then
-                                            If game.Data.UnitObj(s1).Regime = game.Data.Turn Then
+                                            If game.Data.UnitObj(s1).Regime = game.Data.Turn And game.Data.UnitObj(s1).X > -1 Then
                                                 If game.EditObj.TempValue(0).Value(game.Data.UnitObj(s1).X, game.Data.UnitObj(s1).Y) < game.Data.RuleVar(51) Then
                                                     If game.Data.UnitObj(s1).IsHQ Then
                                                         uu = s1
