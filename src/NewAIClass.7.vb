@@ -130,12 +130,16 @@ Partial Public Class NewAIClass
                         GroupHis(d) = GroupHis(d + 1)
                     Next d
                     GroupCounter = GroupCounter - 1
-                    ' Units of the side to move that point at group c or higher are lowered by
-                    ' one, so their links follow the shifted entries.
+                    ' Units of the side to move that point at group c are left ungrouped, and those
+                    ' at higher groups are lowered by one, so their links follow the shifted entries.
                     For a = 0 To game.Data.UnitCounter
                         If game.Data.UnitObj(a).PreDef = -1 Then
                             If game.Data.UnitObj(a).AIGroup >= c And GetRegime(game.Data.UnitObj(a).Regime) = GetGameDataTurn() Then
-                                game.Data.UnitObj(a).AIGroup = game.Data.UnitObj(a).AIGroup - 1
+                                If game.Data.UnitObj(a).AIGroup = c Then
+                                    game.Data.UnitObj(a).AIGroup = -1
+                                Else
+                                    game.Data.UnitObj(a).AIGroup = game.Data.UnitObj(a).AIGroup - 1
+                                End If
                             End If
                         End If
                     Next a
@@ -187,6 +191,7 @@ Partial Public Class NewAIClass
                         If game.Data.UnitObj(a).IsHQ = True Then
                             counter1 = game.Data.UnitObj(a).Historical
                             GroupCounter = GroupCounter + 1
+                            GrowGroupArrays()
                             GroupType(GroupCounter) = game.Data.HistoricalUnitObj(counter1).Type
                             GroupHis(GroupCounter) = counter1
                             GroupName(GroupCounter) = game.Data.UnitObj(a).Name
@@ -291,6 +296,7 @@ Partial Public Class NewAIClass
                     ' with a superior but no subordinate HQs becomes type 5.
                     If game.Data.UnitObj(c).IsHQ = True Then
                         GroupCounter = GroupCounter + 1
+                        GrowGroupArrays()
                         h = game.HandyFunctionsObj.HowmanyHQsBelow(c)
                         h2 = game.HandyFunctionsObj.HowmanyHQsAbove(c)
                         If h2 = 0 And h = 0 Then
@@ -476,6 +482,19 @@ Partial Public Class NewAIClass
         ReDim CorpsStrength(GroupCounter)
         ReDim CorpsAirStrength(GroupCounter)
         ReDim CorpsTempAirStrength(GroupCounter)
+    End Sub
+
+    ' Grows the group arrays, keeping their contents, when GroupCounter is past their end.
+    Private Sub GrowGroupArrays()
+        If GroupCounter > UBound(GroupType) Then
+            ReDim Preserve GroupType(GroupCounter)
+            ReDim Preserve GroupHis(GroupCounter)
+            ReDim Preserve GroupName(GroupCounter)
+            ReDim Preserve GroupAttack(GroupCounter)
+            ReDim Preserve GroupDefend(GroupCounter)
+            ReDim Preserve GroupFallBack(GroupCounter)
+            ReDim Preserve GroupFollowUp(GroupCounter)
+        End If
     End Sub
 
     ''' <summary>
