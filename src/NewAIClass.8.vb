@@ -105,9 +105,9 @@ Partial Public Class NewAIClass
                                         game.Data.UnitObj(j).FinalX = AreaCenter(too).x
                                         game.Data.UnitObj(j).FinalY = AreaCenter(too).y
                                         ' Air and naval units are excluded, as is the HQ itself. A
-                                        ' unit is only taken when both its X and its Y differ from
+                                        ' unit is only taken when its X or its Y differs from
                                         ' the target centre's.
-                                        If game.Data.UnitObj(j).PreDef = -1 AndAlso game.Data.UnitObj(j).AIGroup > -1 And GetRegime(game.Data.UnitObj(j).Regime) = GetGameDataTurn() And game.Data.UnitObj(j).PreDef = -1 And game.Data.UnitObj(j).X > -1 AndAlso j <> i And game.HandyFunctionsObj.HasUnitAirSF(j, False, False, False) = False And game.HandyFunctionsObj.HasUnitNavySF(j) = False AndAlso game.Data.UnitObj(j).X <> game.Data.UnitObj(j).FinalX And game.Data.UnitObj(j).Y <> game.Data.UnitObj(j).FinalY AndAlso game.Data.UnitObj(j).FinalX > -1 And game.Data.UnitObj(j).FinalY > -1 Then
+                                        If game.Data.UnitObj(j).PreDef = -1 AndAlso game.Data.UnitObj(j).AIGroup > -1 And GetRegime(game.Data.UnitObj(j).Regime) = GetGameDataTurn() And game.Data.UnitObj(j).PreDef = -1 And game.Data.UnitObj(j).X > -1 AndAlso j <> i And game.HandyFunctionsObj.HasUnitAirSF(j, False, False, False) = False And game.HandyFunctionsObj.HasUnitNavySF(j) = False AndAlso (game.Data.UnitObj(j).X <> game.Data.UnitObj(j).FinalX Or game.Data.UnitObj(j).Y <> game.Data.UnitObj(j).FinalY) AndAlso game.Data.UnitObj(j).FinalX > -1 And game.Data.UnitObj(j).FinalY > -1 Then
                                             'we have now a single unit whose role is not yet settled and which is at a spot with a special assembly role
                                             'first find the nearest friendly road-hex
                                             target = GetCloseFriendlyRoadHex(game.Data.UnitObj(j).X, game.Data.UnitObj(j).Y, 3)
@@ -402,11 +402,11 @@ Partial Public Class NewAIClass
                         Next
                         For j = 0 To game.Data.UnitCounter
                             ' A unit is taken only if it was planned for this HQ and category. It
-                            ' must also not be air or naval, must still differ in both X and Y
+                            ' must also not be air or naval, must still differ in X or Y
                             ' from its final hex, and must stand on a road hex while its final hex
                             ' is also a road hex. FinalX/FinalY are the area centre written during
                             ' planning, not the road hex found there.
-                            If game.Data.UnitObj(j).TempStrategic = True And game.Data.UnitObj(j).TempCapType = cat AndAlso game.Data.UnitObj(j).PreDef = -1 And game.Data.UnitObj(j).TempCapHQ = i AndAlso game.Data.UnitObj(j).AIGroup > -1 And game.Data.UnitObj(j).Regime = game.Data.Turn And game.Data.UnitObj(j).PreDef = -1 And game.Data.UnitObj(j).X > -1 AndAlso j <> i And game.HandyFunctionsObj.HasUnitAirSF(j, False, False, False) = False And game.HandyFunctionsObj.HasUnitNavySF(j) = False AndAlso game.Data.UnitObj(j).X <> game.Data.UnitObj(j).FinalX And game.Data.UnitObj(j).Y <> game.Data.UnitObj(j).FinalY AndAlso game.HandyFunctionsObj.HasHexRoad(game.Data.UnitObj(j).X, game.Data.UnitObj(j).Y, 0) AndAlso game.Data.UnitObj(j).FinalX > -1 And game.Data.UnitObj(j).FinalY > -1 AndAlso game.HandyFunctionsObj.HasHexRoad(game.Data.UnitObj(j).FinalX, game.Data.UnitObj(j).FinalY, 0) Then
+                            If game.Data.UnitObj(j).TempStrategic = True And game.Data.UnitObj(j).TempCapType = cat AndAlso game.Data.UnitObj(j).PreDef = -1 And game.Data.UnitObj(j).TempCapHQ = i AndAlso game.Data.UnitObj(j).AIGroup > -1 And game.Data.UnitObj(j).Regime = game.Data.Turn And game.Data.UnitObj(j).PreDef = -1 And game.Data.UnitObj(j).X > -1 AndAlso j <> i And game.HandyFunctionsObj.HasUnitAirSF(j, False, False, False) = False And game.HandyFunctionsObj.HasUnitNavySF(j) = False AndAlso (game.Data.UnitObj(j).X <> game.Data.UnitObj(j).FinalX Or game.Data.UnitObj(j).Y <> game.Data.UnitObj(j).FinalY) AndAlso game.HandyFunctionsObj.HasHexRoad(game.Data.UnitObj(j).X, game.Data.UnitObj(j).Y, 0) AndAlso game.Data.UnitObj(j).FinalX > -1 And game.Data.UnitObj(j).FinalY > -1 AndAlso game.HandyFunctionsObj.HasHexRoad(game.Data.UnitObj(j).FinalX, game.Data.UnitObj(j).FinalY, 0) Then
                                 target.x = game.Data.UnitObj(j).FinalX
                                 target.y = game.Data.UnitObj(j).FinalY
                                 ' maxcount is the distance to the final hex, the same measure as
@@ -816,6 +816,7 @@ Partial Public Class NewAIClass
         Next
         ' Rnd is below 1, so Int gives 0 to sumcorps − 1, and adding 1 gives a rank from 1 to
         ' sumcorps.
+        If sumcorps = 0 Then Return -1
         i2 = CInt(Int(Rnd() * sumcorps))
         i2 += 1
         If i2 > sumcorps Then i2 = sumcorps
