@@ -53,12 +53,12 @@ Partial Public Class NewAIClass
         ReDim FriendlySupply(AreaCount)
         ReDim EnemySupply(AreaCount)
         If game.Data.RuleVar(335) > 0 Then
+            FoundFriendlySupply = 0
             For I = 0 To 3
                 If game.Data.RegimeObj(GetGameDataTurn()).RegimeSlot(game.Data.RuleVar(335) + 3 + I * 4) > 0 Then
                     ' AreaMatrixWide turns the record's hex into an area number. A value of zero
                     ' or less means the hex lies in no area, and the record seeds nothing.
                     CounterA = AreaMatrixWide(game.Data.RegimeObj(GetGameDataTurn()).RegimeSlot(game.Data.RuleVar(335) + 0 + I * 4), game.Data.RegimeObj(GetGameDataTurn()).RegimeSlot(game.Data.RuleVar(335) + 1 + I * 4))
-                    FoundFriendlySupply = 0
                     If CounterA > 0 Then
                         If CounterA > 0 And GetRegime(AreaOwner(CounterA)) = GetGameDataTurn() Then
                             FoundFriendlySupply = 1
@@ -272,7 +272,8 @@ Partial Public Class NewAIClass
                                                 ' The loop below then closes the gap by shifting
                                                 ' every later group's name, type, history, target,
                                                 ' source, strength, engineer flag, stance, start
-                                                ' location and land strength down by one.
+                                                ' location, land strength, size and last orders down
+                                                ' by one.
                                                 CorpsStrength(V1) = CorpsStrength(V1) + CorpsStrength(T1)
                                                 For J = T1 To GroupCounter - 1
                                                     GroupType(J) = GroupType(J + 1)
@@ -285,13 +286,18 @@ Partial Public Class NewAIClass
                                                     CorpsStance(J) = CorpsStance(J + 1)
                                                     CorpsStartLoc(J) = CorpsStartLoc(J + 1)
                                                     CorpsLandStrength(J) = CorpsLandStrength(J + 1)
+                                                    GroupSize(J) = GroupSize(J + 1)
+                                                    GroupAttack(J) = GroupAttack(J + 1)
+                                                    GroupDefend(J) = GroupDefend(J + 1)
+                                                    GroupFallBack(J) = GroupFallBack(J + 1)
+                                                    GroupFollowUp(J) = GroupFollowUp(J + 1)
                                                 Next J
                                                 ' Net effect is one group fewer.
                                                 GroupCounter = GroupCounter - 2 + 1
 
                                                 ' Unit references must follow the shift: any
-                                                ' AIGroup, left flank or right flank at or above the
-                                                ' removed index drops by one. Example: with groups 0
+                                                ' AIGroup, TempGroup, left flank or right flank at or
+                                                ' above the removed index drops by one. Example: with groups 0
                                                 ' to 6, removing 2 shifts groups 3 to 6 down to 2 to
                                                 ' 5. Units of survivor 4, merged ones included, now
                                                 ' read 3, which is where the survivor's data sits.
@@ -299,6 +305,9 @@ Partial Public Class NewAIClass
                                                     If game.Data.UnitObj(I).PreDef = -1 Then
                                                         If game.Data.UnitObj(I).AIGroup >= T1 And GetRegime(game.Data.UnitObj(I).Regime) = GetGameDataTurn() Then
                                                             game.Data.UnitObj(I).AIGroup = game.Data.UnitObj(I).AIGroup - 1
+                                                        End If
+                                                        If game.Data.UnitObj(I).TempGroup >= T1 And GetRegime(game.Data.UnitObj(I).Regime) = GetGameDataTurn() Then
+                                                            game.Data.UnitObj(I).TempGroup = game.Data.UnitObj(I).TempGroup - 1
                                                         End If
 
                                                         If game.Data.UnitObj(I).AILeftFlank >= T1 And GetRegime(game.Data.UnitObj(I).Regime) = GetGameDataTurn() Then
@@ -803,7 +812,7 @@ Partial Public Class NewAIClass
                         For I = 0 To game.Data.UnitCounter
                             If game.Data.UnitObj(I).PreDef = -1 Then
                                 If GetRegime(game.Data.UnitObj(I).Regime) = GetGameDataTurn() And game.Data.UnitObj(I).AIGroup = RelID And game.Data.UnitObj(I).IsHQ = False Then
-                                    Z = game.HandyFunctionsObj.Distance(game.Data.UnitObj(I).X, game.Data.UnitObj(I).Y, 0, AreaCenter(T).X, AreaCenter(T).Y, 0, 9999)
+                                    Z = game.HandyFunctionsObj.Distance(game.Data.UnitObj(I).X, game.Data.UnitObj(I).Y, 0, AreaCenter(CorpsSource(T)).X, AreaCenter(CorpsSource(T)).Y, 0, 9999)
                                     Call SimpleList2.Add(I, Z, 0, 0, 0, 0, 0, True)
                                 End If
                             End If
