@@ -46,6 +46,7 @@ Public Class NumberSliderSubPartClass2 : Inherits SubPartClass
             g.CompositingMode = Drawing2D.CompositingMode.SourceCopy
             g.DrawImage(tbackbitmap, New Rectangle(0, 0, OwnBitmap.Width, OwnBitmap.Height), New Rectangle(bbx, bby, OwnBitmap.Width, OwnBitmap.Height), GraphicsUnit.Pixel)
             g.CompositingMode = Drawing2D.CompositingMode.SourceOver
+            g.Dispose()
         End If
         bx = bbx
         by = bby
@@ -101,6 +102,7 @@ Public Class NumberSliderSubPartClass2 : Inherits SubPartClass
         Else
             DrawMod.DrawText(g, prefix & Str(curval) & suffix, OwnFont, 2, 4)
         End If
+        g.Dispose()
         Return OwnBitmap
     End Function
     Public Overrides Function HandleMouseUp(ByVal x As Integer, ByVal y As Integer) As Integer
