@@ -121,6 +121,7 @@ Public Class PlayExtraWindowClass2
         ' Snapshot that the play-card branch of HandleMouseClick restores after the card has run.
         tSelectX = game.SelectX
         tSelectY = game.SelectY
+        tSelectMap = game.EditObj.MapSelected
         tCornerX = game.CornerX
         tCornerY = game.CornerY
 
@@ -234,6 +235,7 @@ Public Class PlayExtraWindowClass2
         If CurrentView = 3 And game.EditObj.UnitSelected > -1 Then
             OfficerTab(g)
         End If
+        g.Dispose()
     End Sub
 
     ''' <summary>
@@ -1885,7 +1887,7 @@ Public Class PlayExtraWindowClass2
                                 tempreturn.AddCommand(4, 67)
                                 tempreturn.AddCommand(4, 68)
                                 tempreturn.AddCommand(4, 9)
-                                dostuff()
+                                DoRefresh()
                                 tempreturn.SetFlag(True)
                                 Return tempreturn
                             End If
@@ -1969,7 +1971,7 @@ Public Class PlayExtraWindowClass2
                                         tempreturn.AddCommand(4, 67)
                                         tempreturn.AddCommand(4, 68)
                                         tempreturn.AddCommand(4, 9)
-                                        dostuff()
+                                        DoRefresh()
                                         tempreturn.SetFlag(True)
                                         Return tempreturn
 
@@ -1979,10 +1981,10 @@ Public Class PlayExtraWindowClass2
                             ' The retreat level cycles 0, 25, 50, 75 and back to 0, and any other
                             ' value resets to 0; the box shows 100, 75, 50, 25. The new value goes
                             ' to every unit of the current regime that shares the selected unit's
-                            ' Historical value.
+                            ' Historical value, or to the selected unit alone when it has none.
                             Case 2 'set retreat status
                                 For t = 0 To game.Data.UnitCounter
-                                    If game.Data.UnitObj(t).Historical = game.Data.UnitObj(game.EditObj.UnitSelected).Historical And game.Data.UnitObj(t).Regime = game.Data.Turn Then
+                                    If (t = game.EditObj.UnitSelected Or (game.Data.UnitObj(t).Historical > -1 And game.Data.UnitObj(t).Historical = game.Data.UnitObj(game.EditObj.UnitSelected).Historical)) And game.Data.UnitObj(t).Regime = game.Data.Turn Then
 
                                         If game.Data.UnitObj(t).SODefendPercent = 0 Then
                                             game.Data.UnitObj(t).SODefendPercent = 25
@@ -2008,7 +2010,8 @@ Public Class PlayExtraWindowClass2
 
                             ' The supply request cycles 50, 75, 100 and back to 50, and other
                             ' values go to 50. An HQ changes alone. Any other unit changes
-                            ' together with every own unit sharing its Historical value.
+                            ' together with every own unit sharing its Historical value, or
+                            ' alone when it has none.
                             Case 3 'supply request percent
                                 If game.Data.UnitObj(game.EditObj.UnitSelected).IsHQ Then
                                     If game.Data.UnitObj(game.EditObj.UnitSelected).SOSupReqPercent = 50 Then
@@ -2026,7 +2029,7 @@ Public Class PlayExtraWindowClass2
                                 Else
 
                                     For t = 0 To game.Data.UnitCounter
-                                        If game.Data.UnitObj(t).Historical = game.Data.UnitObj(game.EditObj.UnitSelected).Historical And game.Data.UnitObj(t).Regime = game.Data.Turn Then
+                                        If (t = game.EditObj.UnitSelected Or (game.Data.UnitObj(t).Historical > -1 And game.Data.UnitObj(t).Historical = game.Data.UnitObj(game.EditObj.UnitSelected).Historical)) And game.Data.UnitObj(t).Regime = game.Data.Turn Then
 
                                             If game.Data.UnitObj(t).SOSupReqPercent = 50 Then
                                                 game.Data.UnitObj(t).SOSupReqPercent = 75

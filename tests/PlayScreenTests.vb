@@ -303,6 +303,9 @@ Public Class PlayScreenTests
         r = bar.MouseRect(MouseFor(bar, 3))
         bar.HandleMouseClick(r.X + 5, r.Y + 5, 1)
         Assert.Equal(50, data.UnitObj(second).SOSupReqPercent)
+        ' Unit 0, also without a historical record, keeps its own orders.
+        Assert.Equal(50, data.UnitObj(0).SODefendPercent)
+        Assert.Equal(100, data.UnitObj(0).SOSupReqPercent)
     End Sub
 
     <Fact>
