@@ -489,7 +489,7 @@ supplyskip:
             pollut = Math.Max(1, Int(NewMove * game.Data.RuleVar(854)))
             game.Data.RegimeObj(game.Data.Turn).RegimeSlot(game.Data.RuleVar(853)) -= pollut
         End If
-        If game.Data.RuleVar(856) > 0 And theater = 0 And movecost > 0 Then
+        If game.Data.RuleVar(856) > 0 And theater = 2 And movecost > 0 Then
             Dim NewMove As Integer = movecost / 1000
             pollut = Math.Max(1, Int(NewMove * game.Data.RuleVar(856)))
             game.Data.RegimeObj(game.Data.Turn).RegimeSlot(game.Data.RuleVar(855)) -= pollut
