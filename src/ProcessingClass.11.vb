@@ -108,7 +108,7 @@ Partial Public Class ProcessingClass
                 Antisupply3 = Antisupply1
 
                 If Antisupply1 > 0 Then
-                    game.EditObj.TransferLostQty = game.HandyFunctionsObj.DoDestroyRandom(unrS, -1, Antisupply1, game.Data.UnitObj(unrH).X, game.Data.UnitObj(unrH).Y, game.Data.UnitObj(unrH).Map, game.Data.UnitObj(unrS).X, game.Data.UnitObj(unrS).Y, game.Data.UnitObj(unrS).Map)
+                    game.EditObj.TransferLostQty = If(Antisupply2 > 0, game.EditObj.TransferLostQty, 0) + game.HandyFunctionsObj.DoDestroyRandom(unrS, -1, Antisupply1, game.Data.UnitObj(unrH).X, game.Data.UnitObj(unrH).Y, game.Data.UnitObj(unrH).Map, game.Data.UnitObj(unrS).X, game.Data.UnitObj(unrS).Y, game.Data.UnitObj(unrS).Map)
                 End If
             End If
 
@@ -214,16 +214,16 @@ Partial Public Class ProcessingClass
             game.Data.RegimeObj(game.Data.Turn).RegimeSlot(game.Data.RuleVar(851)) = game.Data.RegimeObj(game.Data.Turn).RegimeSlot(game.Data.RuleVar(851)) - sup
         End If
         ' The same per-1000 charge applies to carrier transfers, using rule variables 854 for the
-        ' rate and 853 for the slot. Airfield transfers are charged by none of these three blocks.
+        ' rate and 853 for the slot. Airfield transfers are charged only by the third block.
         If game.Data.RuleVar(854) > 0 And theater = 1 And demand > 0 Then
             'FP upon transfer
             sup = Math.Max(1, Int(CInt(demand / 1000) * game.Data.RuleVar(854)))
             game.Data.RegimeObj(game.Data.Turn).RegimeSlot(game.Data.RuleVar(853)) = game.Data.RegimeObj(game.Data.Turn).RegimeSlot(game.Data.RuleVar(853)) - sup
         End If
 
-        ' A second land-only charge from rule variables 856 and 855 can apply on top of the one
-        ' from 852 and 851.
-        If game.Data.RuleVar(856) > 0 And theater = 0 And demand > 0 Then
+        ' The same per-1000 charge applies to airfield transfers, using rule variables 856 for the
+        ' rate and 855 for the slot.
+        If game.Data.RuleVar(856) > 0 And theater = 2 And demand > 0 Then
             'IP upon transfer
             sup = Math.Max(1, Int(CInt(demand / 1000) * game.Data.RuleVar(856)))
             game.Data.RegimeObj(game.Data.Turn).RegimeSlot(game.Data.RuleVar(855)) = game.Data.RegimeObj(game.Data.Turn).RegimeSlot(game.Data.RuleVar(855)) - sup
