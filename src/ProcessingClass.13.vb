@@ -172,9 +172,7 @@ Partial Public Class ProcessingClass
         If game.Data.UnitObj(unr).IsHQ = False Then
             game.Data.RegimeObj(regime).UnitNumber += 1
             s = VB.Trim(Str(game.Data.RegimeObj(regime).UnitNumber))
-            If game.Data.RegimeObj(regime).UnitNumber = 1 Then s = s & "st"
-            If game.Data.RegimeObj(regime).UnitNumber = 2 Then s = s & "nd"
-            If game.Data.RegimeObj(regime).UnitNumber > 2 Then s = s & "th"
+            s = s & OrdinalSuffix(game.Data.RegimeObj(regime).UnitNumber)
             s = s & " " & game.Data.RegimeObj(regime).UnitName
             game.Data.UnitObj(unr).Name = s
             ' Once the unit is no longer an HQ, every unit attached to it is detached by setting
@@ -190,14 +188,21 @@ Partial Public Class ProcessingClass
             ' Becoming an HQ does not reassign any units; it only renames this one.
             game.Data.RegimeObj(regime).HQNumber += 1
             s = VB.Trim(Str(game.Data.RegimeObj(regime).HQNumber))
-            If game.Data.RegimeObj(regime).HQNumber = 1 Then s = s & "st"
-            If game.Data.RegimeObj(regime).HQNumber = 2 Then s = s & "nd"
-            If game.Data.RegimeObj(regime).HQNumber > 2 Then s = s & "th"
+            s = s & OrdinalSuffix(game.Data.RegimeObj(regime).HQNumber)
             s = s & " " & game.Data.RegimeObj(regime).HQName
             game.Data.UnitObj(unr).Name = s
         End If
         'ended 'AddChangeHQ
         Return r
+    End Function
+
+    Private Function OrdinalSuffix(ByVal n As Integer) As String
+        If n < 1 Then Return ""
+        If n Mod 100 >= 11 And n Mod 100 <= 13 Then Return "th"
+        If n Mod 10 = 1 Then Return "st"
+        If n Mod 10 = 2 Then Return "nd"
+        If n Mod 10 = 3 Then Return "rd"
+        Return "th"
     End Function
 
 End Class

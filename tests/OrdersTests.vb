@@ -337,9 +337,10 @@ Public Class OrdersTests
         Assert.False(data.UnitObj(hq2).IsHQ)
         Assert.Equal("1st Division", data.UnitObj(hq2).Name)
         Assert.Equal(-1, data.UnitObj(0).HQ)
+        data.RegimeObj(0).HQNumber = 22
         r = game.ProcessingObj.DoMakeHQ(hq2)
         Assert.True(data.UnitObj(hq2).IsHQ)
-        Assert.Equal("1st Corps", data.UnitObj(hq2).Name)
+        Assert.Equal("23rd Corps", data.UnitObj(hq2).Name)
 
         ' Disbanding a unit gives RuleVar(46) PP back, an HQ RuleVar(47) and halves (RuleVar(48))
         ' the readiness of the units under it.
