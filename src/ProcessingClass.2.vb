@@ -271,7 +271,7 @@ Partial Public Class ProcessingClass
         s1 = game.HandyFunctionsObj.GetStringListByID(s1)
         If s1 > -1 Then
             s2 = GetRandomFromStringList(s1)
-            game.Data.HistoricalUnitObj(j).CommanderFileName = game.Data.StringListObj(s1).Data(s2, 1)
+            If s2 > -1 Then game.Data.HistoricalUnitObj(j).CommanderFileName = game.Data.StringListObj(s1).Data(s2, 1)
         End If
 
 
@@ -284,6 +284,7 @@ Partial Public Class ProcessingClass
             s1 = game.HandyFunctionsObj.GetStringListByID(s1)
             If s1 > -1 Then
                 s2 = GetRandomFromStringList(s1)
+                If s2 = -1 Then Continue For
                 game.Data.HistoricalUnitObj(j).DeckCardCounter += 1
                 ' The counter is raised first so it names the new last slot. ReDim Preserve grows
                 ' both parallel arrays by one and keeps the earlier entries.
@@ -307,6 +308,7 @@ Partial Public Class ProcessingClass
             s1 = game.HandyFunctionsObj.GetStringListByID(s1)
             If s1 > -1 Then
                 s2 = GetRandomFromStringList(s1)
+                If s2 = -1 Then Continue For
                 game.Data.HistoricalUnitObj(j).AutoEventCounter += 1
                 ReDim Preserve game.Data.HistoricalUnitObj(j).AutoEvent(game.Data.HistoricalUnitObj(j).AutoEventCounter)
                 ReDim Preserve game.Data.HistoricalUnitObj(j).AutoChance(game.Data.HistoricalUnitObj(j).AutoEventCounter)
@@ -326,7 +328,7 @@ Partial Public Class ProcessingClass
         s1 = game.HandyFunctionsObj.GetStringListByID(s1)
         If s1 > -1 Then
             s2 = GetRandomFromStringList(s1)
-            game.Data.HistoricalUnitObj(j).CommanderName = game.Data.StringListObj(s1).Data(s2, 1)
+            If s2 > -1 Then game.Data.HistoricalUnitObj(j).CommanderName = game.Data.StringListObj(s1).Data(s2, 1)
         End If
 
 
@@ -335,7 +337,7 @@ Partial Public Class ProcessingClass
         s1 = game.HandyFunctionsObj.GetStringListByID(s1)
         If s1 > -1 Then
             s2 = GetRandomFromStringList(s1)
-            game.Data.HistoricalUnitObj(j).CommanderName += " " & game.Data.StringListObj(s1).Data(s2, 1)
+            If s2 > -1 Then game.Data.HistoricalUnitObj(j).CommanderName += " " & game.Data.StringListObj(s1).Data(s2, 1)
         End If
 
         ' Sprites are loaded last, after the overdraw and commander file names have been set

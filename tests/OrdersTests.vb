@@ -463,7 +463,9 @@ Public Class OrdersTests
         Dim names As StringListClass = AddList(data, New String() {"1", "Weber"})
         Dim portraits As StringListClass = AddList(data, New String() {"1", "officers/weber.bmp"})
         Dim cards As StringListClass = AddList(data, New String() {"1", "3", "40", "Bold."})
-        Dim row() As String = {"1", "", "4", "50", "10", "5", CStr(portraits.ID), CStr(cards.ID), "2", "-1", "0", CStr(names.ID), "-1", "Steady", "0", "0", "0"}
+        ' The event list has only a row of weight 0, so its one draw finds nothing.
+        Dim events As StringListClass = AddList(data, New String() {"0", "7", "50", "Never."})
+        Dim row() As String = {"1", "", "4", "50", "10", "5", CStr(portraits.ID), CStr(cards.ID), "2", CStr(events.ID), "1", CStr(names.ID), "-1", "Steady", "0", "0", "0"}
         Dim pool As StringListClass = AddList(data, row)
         data.RegimeObj(0).OfficerPool = pool.ID
 
@@ -481,6 +483,7 @@ Public Class OrdersTests
         Assert.Equal(1, his.DeckCardCounter)
         Assert.Equal(3, his.DeckCard(1))
         Assert.Equal(40, his.DeckChance(1))
+        Assert.Equal(-1, his.AutoEventCounter)
         Assert.Equal(27, data.RegimeObj(0).ResPts)
 
         ' The officer takes the vacant HQ for his 4 PP.
