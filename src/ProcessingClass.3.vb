@@ -60,6 +60,8 @@ Partial Public Class ProcessingClass
             End If
         End If
 
+        If subpart > -1 Then newunr = his
+
         ' A full formation gets its own template copy. It is numbered by bumping the source's
         ' NameCounter, unless that counter is negative, in which case it stays as it is.
         If subpart = -1 Then
