@@ -244,8 +244,8 @@ Partial Public Class ProcessingClass
                         For k = 0 To Game.Data.MapCounter
                             SPMapMatrix2(k) = Game.EditObj.TempValue(k).Clone
                         Next
-                        ' This prediction stays in TempValue and supplies the map 0 costs used by
-                        ' the proximity test below.
+                        ' This prediction stays in TempValue and supplies the per-map costs used
+                        ' by the proximity test below.
                         MoveResult = Game.HandyFunctionsObj.MakeMovePrediction2(Game.Data.Turn, Game.Data.RuleVar(0), 0, Game.Data.RuleVar(339), Game.Data.UnitObj(i).X, Game.Data.UnitObj(i).Y, Game.Data.UnitObj(i).Map, True, True, True, True, False, True, False, False, False, False, False, 0, False, False, False, False, -1, -1, -1, -1, 0, 9999, -1, 0)
                         For k = 0 To Game.Data.MapCounter
                             SPMapMatrix3(k) = Game.EditObj.TempValue(k).Clone
@@ -259,7 +259,7 @@ Partial Public Class ProcessingClass
                                     ' The unit must lie within RuleVar(339) on that last
                                     ' prediction; units beyond it are neither reinforced nor asked
                                     ' to return troops by this HQ.
-                                    If Game.EditObj.TempValue(0).Value(Game.Data.UnitObj(k).X, Game.Data.UnitObj(k).Y) <= Game.Data.RuleVar(339) Then
+                                    If Game.EditObj.TempValue(Game.Data.UnitObj(k).Map).Value(Game.Data.UnitObj(k).X, Game.Data.UnitObj(k).Y) <= Game.Data.RuleVar(339) Then
                                         v1 = 1
                                         'i'm close enough
                                     Else
@@ -274,7 +274,7 @@ Partial Public Class ProcessingClass
                                             'there's no predef and i'm not hq
                                         End If
                                         If v1 = 1 Then
-                                            ConstructW.Add(k, Game.EditObj.TempValue(0).Value(Game.Data.UnitObj(k).X, Game.Data.UnitObj(k).Y), Game.Data.UnitObj(k).SOReplacementPercent, 0, 0, 0, 0, True)
+                                            ConstructW.Add(k, Game.EditObj.TempValue(Game.Data.UnitObj(k).Map).Value(Game.Data.UnitObj(k).X, Game.Data.UnitObj(k).Y), Game.Data.UnitObj(k).SOReplacementPercent, 0, 0, 0, 0, True)
                                         End If
                                     End If
                                 End If
