@@ -344,7 +344,7 @@ Partial Public Class ProcessingClass
                                     If game.Data.SFTypeObj(game.Data.ItemTypeObj(Np).IsSFType).Theater = 0 Then
                                         ' For human regimes, newly built Theater 0 troops can cost
                                         ' the HQ's staff subformations experience.
-                                        If game.Data.SFTypeObj(HasTheater).StaffPts < 1 And game.Data.RegimeObj(game.Data.Turn).AI = False Then
+                                        If game.Data.SFTypeObj(game.Data.ItemTypeObj(Np).IsSFType).StaffPts < 1 And game.Data.RegimeObj(game.Data.Turn).AI = False Then
                                             HasTheater = game.Data.ItemTypeObj(Np).IsSFType
                                             PowerPoints1 = game.HandyFunctionsObj.GetStaffPoints(RUnit)
                                             GroupPowerPoints = game.HandyFunctionsObj.GetGroupPowerPoints(RUnit)
@@ -645,16 +645,16 @@ Partial Public Class ProcessingClass
 
                     If LITemp > 0 Then
                         game.Data.LocObj(RNo).TempProdPredict(LIAntiSupply) = LITemp
-                        ' The gain summed for the regime slot is Multiplier times the units
-                        ' already multiplied, so 12 units at Multiplier 2 add 24.
+                        ' The gain summed for the regime slot is the units already
+                        ' multiplied, so 12 units at Multiplier 2 add 12.
                         If game.Data.ItemTypeObj(Np).IsRegimeSlot > -1 Then
-                            LRegimeSlot(game.Data.ItemTypeObj(Np).IsRegimeSlot) = LRegimeSlot(game.Data.ItemTypeObj(Np).IsRegimeSlot) + (game.Data.ItemTypeObj(Np).Multiplier * LITemp)
+                            LRegimeSlot(game.Data.ItemTypeObj(Np).IsRegimeSlot) = LRegimeSlot(game.Data.ItemTypeObj(Np).IsRegimeSlot) + LITemp
                         End If
                     End If
                     ' Costs are taken from the live RegimeSlot array so later locations see the
                     ' reduced stock, as in real production; they are based on LIPredict, not on
                     ' the forecast units.
-                    If RRegime = game.Data.Turn And LIPredict > 0 Then
+                    If RRegime = game.Data.Turn And LIPredict > 0 And game.Data.Round > 0 Then
                         For j = 0 To 4
                             If game.Data.ItemTypeObj(Np).RegimeSlotsCost(j) > -1 Then
                                 game.Data.RegimeObj(game.Data.Turn).RegimeSlot(game.Data.ItemTypeObj(Np).RegimeSlotsCost(j)) = game.Data.RegimeObj(game.Data.Turn).RegimeSlot(game.Data.ItemTypeObj(Np).RegimeSlotsCost(j)) - (LIPredict * game.Data.ItemTypeObj(Np).RegimeSlotsCostQty(j))

@@ -102,7 +102,7 @@ Public Class TurnRoutineTests
         game.ProcessingObj.LocationProductionPrognosis()
         Assert.Equal(50, data.LocObj(0).TempProdPredict(0))
         Assert.Equal(20, data.LocObj(0).TempProdPredict(1))
-        Assert.Equal(40, data.RegimeObj(0).TempRegimeSlotIncrease(3))
+        Assert.Equal(20, data.RegimeObj(0).TempRegimeSlotIncrease(3))
         Assert.Equal(20, data.RegimeObj(0).RegimeSlot(3))
         Assert.Equal(15, data.UnitObj(hq).Supply) ' the forecast delivers nothing
     End Sub
