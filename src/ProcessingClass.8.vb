@@ -110,7 +110,7 @@ Partial Public Class ProcessingClass
             If game.HandyFunctionsObj.VisibleEnemyUnitsInHex(ShortestPath(i).x, ShortestPath(i).y, ShortestPath(i).map, Reg, True, True, False) = False Or (game.HandyFunctionsObj.HasUnitAirSF(unr, False, False, False) And game.HandyFunctionsObj.HasUnitNavySF(unr) = False) Then
 
                 ' h1 keeps the hex owner from before any capture. It is not reassigned before the
-                ' conquest-card check further down, which looks up that regime's AI flag.
+                ' conquest-card check further down.
                 h1 = game.Data.MapObj(ShortestPath(i).map).HexObj(ShortestPath(i).x, ShortestPath(i).y).Regime
                 'determining if a hostile regime is entered
                 If game.HandyFunctionsObj.HasUnitAirSF(unr, False, False, False) = False AndAlso game.HandyFunctionsObj.HasUnitNavySF(unr) = False Then
@@ -154,13 +154,13 @@ Partial Public Class ProcessingClass
                         EntChange = 1
                     End If
                 End If
-                ' The cost is asked for the whole move, x1 to x2, not for this single step. It is
+                ' The cost is asked for this single step, from the previous hex to this one. It is
                 ' added once per hex entered, and MovCostArray is used only for the fuel charge.
                 ' For the second theater type, MovCost /= 2 goes through a Double and back to
                 ' Integer, so 7 becomes 3.5 and then 4.
                 For l = 0 To game.Data.UnitObj(unr).SFCount
                     h2 = game.Data.SFObj(game.Data.UnitObj(unr).SFList(l)).Type
-                    MovCost = game.HandyFunctionsObj.MoveApCostPreview2(game.Data.Turn, game.Data.SFTypeObj(h2).MoveType, game.Data.SFTypeObj(h2).Theater, x1, y1, map1, x2, y2, map2, False, False, False, False, False, False, False, False, False, game.Data.SFTypeObj(h2).MoveRedux, False, False, False, False, -1, 0, -1, 0, 0)
+                    MovCost = game.HandyFunctionsObj.MoveApCostPreview2(game.Data.Turn, game.Data.SFTypeObj(h2).MoveType, game.Data.SFTypeObj(h2).Theater, x3, y3, m2, ShortestPath(i).x, ShortestPath(i).y, ShortestPath(i).map, False, False, False, False, False, False, False, False, False, game.Data.SFTypeObj(h2).MoveRedux, False, False, False, False, -1, 0, -1, 0, 0)
                     If game.Data.SFTypeObj(h2).Theater = 2 Then MovCost /= 2
                     MovCostArray(l) += MovCost
                 Next
@@ -190,12 +190,12 @@ Partial Public Class ProcessingClass
                 ' Seeds the ring spread below with distance 0 at each hex entered.
                 MapMatrix(m2).Value(x3, y3) = 0
                 ExecuteMovement.CList.AddCoord(x3, y3, m2)
-                ' A conquest card stops the move on this hex. If the regime found in h1 is AI, the
+                ' A conquest card stops the move on this hex. If the turn regime is AI, the
                 ' card is played at once; otherwise it is queued in DoCardSlot. x2, y2 and map2
                 ' are then moved to this hex so the AP charge and entrenchment below use it.
                 If game.Data.MapObj(m2).HexObj(x3, y3).CardUponConquest > -1 Then
                     game.EditObj.AreaX = x3 : game.EditObj.AreaY = y3 : game.EditObj.AreaMap = m2
-                    If game.Data.RegimeObj(h1).AI = True Then
+                    If game.Data.RegimeObj(game.Data.Turn).AI = True Then
                         PlayCard(game.Data.MapObj(m2).HexObj(x3, y3).CardUponConquest)
                     Else
                         game.EditObj.DoCardSlot = game.Data.MapObj(m2).HexObj(x3, y3).CardUponConquest
