@@ -37,6 +37,7 @@ Partial Public Class ProcessingClass
         ' up after 999 draws.
         While foundfreename = 0 And temploop < 999
             sftypelistnr = GetRandomFromStringList(stringlist)
+            If sftypelistnr = -1 Then Exit Sub
             temploop = temploop + 1
             ' Column 1 of each string-list row holds the name; column 0 holds the weight used by
             ' GetRandomFromStringList.
@@ -526,13 +527,13 @@ Partial Public Class ProcessingClass
             tp += VB.Val(game.Data.StringListObj(nr).Data(c1, 0))
         Next
         If tp < 1 Then Return -1
-        ' Rnd falls in [0, 1), so randomnr is a whole number from 0 to tp inclusive.
-        randomnr = VB.Int(Rnd() * (tp + 1))
+        ' Rnd falls in [0, 1), so randomnr is a whole number from 1 to tp inclusive.
+        randomnr = VB.Int(Rnd() * tp) + 1
         'Now have a value, now find the value** (the one we want is the one lower)
         tp = 0
         rs = -1
         ' Returns the first row whose running total reaches randomnr. For weights 3, 0 and 2 the
-        ' total is 5, so draws 0 to 3 return row 0 and draws 4 to 5 return row 2, while the
+        ' total is 5, so draws 1 to 3 return row 0 and draws 4 to 5 return row 2, while the
         ' zero-weight row 1 is never returned.
         For c1 = 0 To game.Data.StringListObj(nr).Length
             tp += VB.Val(game.Data.StringListObj(nr).Data(c1, 0))
