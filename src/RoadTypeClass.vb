@@ -178,19 +178,19 @@ Imports System.Runtime.Serialization
         End If
     End Sub
     ''' <summary>
-    ''' Releases the bitmap handles taken by LoadSprites. Layer handles are released only while
-    ''' SpecialLayer is True, the same condition under which LoadSprites loads them.
+    ''' Releases the bitmap handles taken by LoadSprites. Layer handles are released while
+    ''' SpecialLayer is True, and also for any slot holding a handle above 0 from ReloadSpecialSprites.
     ''' </summary>
     Public Sub Kill()
         Dim a As Integer
         For a = 0 To 5
             BitmapStore.RemoveBitmapNr(BasicSpriteID(a))
         Next
-        If SpecialLayer = True Then
-            For a = 1 To 64
+        For a = 1 To 64
+            If SpecialLayer = True OrElse LayerSpriteID(a) > 0 Then
                 BitmapStore.RemoveBitmapNr(LayerSpriteID(a))
-            Next
-        End If
+            End If
+        Next
     End Sub
     ''' <summary>
     ''' nr must be 0 to 5. The new name is stored so that it is saved with the road, and ReloadFile
