@@ -146,7 +146,6 @@ Partial Public Class NewAIClass
                                             If ptempb(ownunit) = False Then
                                                 tempareapenalty = tempareapenalty + GetPrognosedAndRealDefendingPowerPointsOn(tc.x, tc.y, True, True)
                                                 ptempb(ownunit) = True
-                                                Exit For
                                             End If
                                         End If
                                     End If
@@ -191,6 +190,7 @@ Partial Public Class NewAIClass
                     ' sums their APPol values for the odds multiplier below.
                     defpow = 0
                     r = 0
+                    unitpower = 0
                     For k = 0 To MoveMatrixCounter
                         z = MoveMatrixUnit(k)
                         tempareaperunit = 0
