@@ -41,9 +41,9 @@ Partial Public Class NewAIClass
             AddLog("")
             AddLog("Move And Attack Round #" & Str(MoveAndAttackRound))
 
-            ' The supply matrix is rebuilt only when its first dimension is smaller than the map
-            ' width.
-            If SupplyMatrix.GetUpperBound(0) < game.Data.MapObj(0).MapWidth Then MakeSupplyMatrix(False)
+            ' The supply matrix is rebuilt only when it is smaller than the map in either
+            ' dimension.
+            If SupplyMatrix.GetUpperBound(0) < game.Data.MapObj(0).MapWidth Or SupplyMatrix.GetUpperBound(1) < game.Data.MapObj(0).MapHeight Then MakeSupplyMatrix(False)
             ' Order matters: the advance axis, then the target area, then the target score matrix
             ' that the later marker and move steps read.
             MakeAdvanceAxisMatrix()
