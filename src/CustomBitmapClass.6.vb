@@ -523,6 +523,7 @@ Partial Public Class CustomBitmapClass
             ' from a zero weight, takes the lead in the first tally.
             tmp2 = -1
             MaxTypeInfantry = -1
+            MaxTypei = -1
 
 
             If nrHex.x > 1 Then
@@ -1421,6 +1422,7 @@ Partial Public Class CustomBitmapClass
         ' Without toG, the finished picture is in tmpbmp2, and that bitmap is returned. With toG,
         ' the picture is already on the caller's surface at tx, ty.
         If Microsoft.VisualBasic.IsNothing(toG) = True Then
+            g2.Dispose()
             Return tmpbmp2
         Else
             Return tmpbmp
