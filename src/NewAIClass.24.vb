@@ -472,28 +472,28 @@ Partial Public Class NewAIClass
 
             'stacking penalty
             If game.Data.UnitObj(tempold).TempCategory = 1 Then
-            temptarget.x = uengr1
-            ' The hex's prognosed stacking for this turn is compared with RuleVar(30). The excess
-            ' is weighted by the unit's power relative to average. For example, 14 against a limit
-            ' of 10 for a unit at twice average power costs 8. It applies only when the planned
-            ' hex equals FinalX/FinalY.
-            temptarget.y = uengr2
-            temp = game.HandyFunctionsObj.GetHexStackPtsPrognosed(temptarget.x, temptarget.y, game.Data.Turn)
-            If temp > game.Data.RuleVar(30) Then
-                testPt = temp - game.Data.RuleVar(30)
-                testPt = testPt * (game.HandyFunctionsObj.GetPowerPtsAbsolute(tempold, False, True) / GetAverageUnitPowerPointsAbsolute)
-                If testPt > 0 Then
-                    If game.Data.UnitObj(tempold).TempX = game.Data.UnitObj(tempold).FinalX And game.Data.UnitObj(tempold).TempY = game.Data.UnitObj(tempold).FinalY Then
-                        If makelog = True Then AddLog("PENALTY <" & game.Data.UnitObj(tempold).Name & "> get " & VB.Str(CInt(testPt / 10)) & " for stacking")
-                        ' A positive RuleVar(379) acts as a percentage on the stacking penalty.
-                        ' The logged figure is taken before this scaling and divided by 10.
-                        If game.Data.RuleVar(379) > 0 Then
-                            testPt = (testPt * game.Data.RuleVar(379)) / 100
+                temptarget.x = uengr1
+                ' The hex's prognosed stacking for this turn is compared with RuleVar(30). The excess
+                ' is weighted by the unit's power relative to average. For example, 14 against a limit
+                ' of 10 for a unit at twice average power costs 8. It applies only when the planned
+                ' hex equals FinalX/FinalY.
+                temptarget.y = uengr2
+                temp = game.HandyFunctionsObj.GetHexStackPtsPrognosed(temptarget.x, temptarget.y, game.Data.Turn)
+                If temp > game.Data.RuleVar(30) Then
+                    testPt = temp - game.Data.RuleVar(30)
+                    testPt = testPt * (game.HandyFunctionsObj.GetPowerPtsAbsolute(tempold, False, True) / GetAverageUnitPowerPointsAbsolute)
+                    If testPt > 0 Then
+                        If game.Data.UnitObj(tempold).TempX = game.Data.UnitObj(tempold).FinalX And game.Data.UnitObj(tempold).TempY = game.Data.UnitObj(tempold).FinalY Then
+                            If makelog = True Then AddLog("PENALTY <" & game.Data.UnitObj(tempold).Name & "> get " & VB.Str(CInt(testPt / 10)) & " for stacking")
+                            ' A positive RuleVar(379) acts as a percentage on the stacking penalty.
+                            ' The logged figure is taken before this scaling and divided by 10.
+                            If game.Data.RuleVar(379) > 0 Then
+                                testPt = (testPt * game.Data.RuleVar(379)) / 100
+                            End If
+                            pts = pts - testPt
                         End If
-                        pts = pts - testPt
                     End If
                 End If
-            End If
             End If
 
         Next unr
