@@ -1091,9 +1091,7 @@ Partial Public Class NewAIClass
 								If i = 1 Then
 									OkScore = AreaSupplyBorder(CorpsStartLoc(k), EndMove)
 								End If
-								If i >= 1 Then
-									OkThirdTarget = TempSimpleList2.FindNr(k, - 1, - 1, - 1, - 1, - 1)
-								End If
+								OkThirdTarget = TempSimpleList2.FindNr(k, - 1, - 1, - 1, - 1, - 1)
 								If OkThirdTarget > - 1 Then
 									If i = 2 Then
 										OkCurrentGroupTarget = AreaSupplyBorder(TempSimpleList2.Data1(OkThirdTarget), EndMove)
