@@ -1237,7 +1237,7 @@ Partial Public Class CustomBitmapClass
                     If (game.Data.HistoricalUnitObj(HisID).Type < 5 Or i = -9999) AndAlso i <> -9999 Then
                         tmpstr = Trim(Str(i))
                         sz = g2.MeasureString(tmpstr, stdFont2)
-                        DrawMod.DrawTextVert(g3, Trim(Str(i)), stdFont2, CInt(tx + 1), CInt(ty + 26 - (sz.Width / 2)))
+                        DrawMod.DrawTextVert(g2, Trim(Str(i)), stdFont2, CInt(tx + 1), CInt(ty + 26 - (sz.Width / 2)))
 
                     End If
                 End If

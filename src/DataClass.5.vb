@@ -623,20 +623,21 @@ Partial Public Class DataClass
     End Sub
 
     ''' <summary>
-    ''' Shifts events down over nr first, renumbering refs upward from nr + 1, and only then clears
-    ''' refs to the old last index. For events 0..3 removing 1: refs 2 become 1, 3 become 2, then
-    ''' refs to 3 become -1, of which none remain.
+    ''' Clears refs to nr first, then shifts events down over nr, renumbering refs upward from
+    ''' nr + 1, and finally clears refs to the old last index. For events 0..3 removing 1: refs 1
+    ''' become -1, 2 become 1, 3 become 2, then refs to 3 become -1, of which none remain.
     ''' </summary>
     Sub RemoveEvent(ByVal nr As Integer)
         Dim counter As Integer
+        ChangeEventNr2(nr, -1)
         If nr < EventCounter Then
             For counter = nr To EventCounter - 1
                 EventObj(counter) = EventObj(counter + 1)
                 ChangeEventNr2(counter + 1, counter)
             Next counter
         End If
-        ' Only when nr was the last event do references still hold EventCounter here, so only then
-        ' are they set to -1.
+        ' References to nr were cleared above, and those to EventCounter were renumbered, so none
+        ' still hold EventCounter here.
         ChangeEventNr2(EventCounter, -1)
         EventCounter = EventCounter - 1
         If EventCounter <> -1 Then

@@ -18,12 +18,11 @@ Partial Public Class DataClass
 
         c = UnitCounter
         While c >= 0
-            ' With Newnr above -1, only units whose Map equals Oldnr are moved. The removal branch
-            ' below is taken for index c on every pass where Newnr is -1.
+            ' Only units whose Map equals Oldnr are moved, or with Newnr -1 removed.
             If UnitObj(c).Map = Oldnr And Newnr > -1 Then
                 UnitObj(c).Map = Newnr
             End If
-            If Newnr = -1 Then
+            If UnitObj(c).Map = Oldnr And Newnr = -1 Then
                 RemoveUnit(c, Nothing)
             End If
             c -= 1
@@ -33,7 +32,7 @@ Partial Public Class DataClass
             If LocObj(c).Map = Oldnr And Newnr > -1 Then
                 LocObj(c).Map = Newnr
             End If
-            If Newnr = -1 Then
+            If LocObj(c).Map = Oldnr And Newnr = -1 Then
                 RemoveLoc(c)
             End If
             c -= 1

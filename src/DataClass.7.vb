@@ -599,6 +599,7 @@ Partial Public Class DataClass
     Public Shared Function deserialize(ByVal fileloc As String) As DataClass
         Dim fs As New System.IO.FileStream(fileloc, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite)
         Dim binaryReader As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+        binaryReader.Binder = New SaveFileBinder
 
         Dim Obj As DataClass = binaryReader.Deserialize(fs)
         fs.Flush()
@@ -621,4 +622,23 @@ Partial Public Class DataClass
         Return Obj
     End Function
 
+    ''' <summary>
+    ''' Lets a save or scenario file name only the program's own types and the primitives,
+    ''' strings and arrays of them that these hold. Any other type is refused before an object of
+    ''' it is made.
+    ''' </summary>
+    Private Class SaveFileBinder
+        Inherits System.Runtime.Serialization.SerializationBinder
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim t As Type = Type.GetType(typeName & ", " & assemblyName)
+            Dim e As Type = t
+            While Not IsNothing(e) AndAlso e.IsArray
+                e = e.GetElementType()
+            End While
+            If IsNothing(e) OrElse Not (e.Assembly Is GetType(DataClass).Assembly OrElse e.IsPrimitive OrElse e Is GetType(String)) Then
+                Throw New System.Runtime.Serialization.SerializationException("A save file may not hold the type " & typeName & ".")
+            End If
+            Return t
+        End Function
+    End Class
 End Class

@@ -419,11 +419,11 @@ Public Class Form5
             ' Val turns text that is not a number into 0, which counts as an invalid step.
             Game.NewAIObj.BestStrategy.Data1(EnemySignt) = Val(InputBox("STEP 1"))
             If Game.NewAIObj.BestStrategy.Data1(EnemySignt) < 1 Or Game.NewAIObj.BestStrategy.Data1(EnemySignt) > Game.NewAIObj.AreaCount Then
-                Game.NewAIObj.BestStrategy.Data1(EnemySignt) = Game.NewAIObj.CorpsLoc(ss)
-                Game.NewAIObj.BestStrategy.Data2(EnemySignt) = Game.NewAIObj.CorpsLoc(ss)
-                Game.NewAIObj.BestStrategy.Data3(EnemySignt) = Game.NewAIObj.CorpsLoc(ss)
-                Game.NewAIObj.BestStrategy.Data4(EnemySignt) = Game.NewAIObj.CorpsLoc(ss)
-                Game.NewAIObj.BestStrategy.Data5(EnemySignt) = Game.NewAIObj.CorpsLoc(ss)
+                Game.NewAIObj.BestStrategy.Data1(EnemySignt) = Game.NewAIObj.CorpsLoc(tListItem.ID)
+                Game.NewAIObj.BestStrategy.Data2(EnemySignt) = Game.NewAIObj.CorpsLoc(tListItem.ID)
+                Game.NewAIObj.BestStrategy.Data3(EnemySignt) = Game.NewAIObj.CorpsLoc(tListItem.ID)
+                Game.NewAIObj.BestStrategy.Data4(EnemySignt) = Game.NewAIObj.CorpsLoc(tListItem.ID)
+                Game.NewAIObj.BestStrategy.Data5(EnemySignt) = Game.NewAIObj.CorpsLoc(tListItem.ID)
             Else
                 ' A step is valid only if it lies in 1..AreaCount and differs from the step before
                 ' it. The first invalid entry ends the prompts, and the remaining steps repeat the

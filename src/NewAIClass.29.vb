@@ -272,15 +272,15 @@ Partial Public Class NewAIClass
                 If AdvanceAxisMatrix(ix, iy) = 0 Then TS = TS * 2
             End If
             ' Thresholds are tested from RuleVar(53) down, so only one branch applies. Beyond
-            ' RuleVar(53) the score is 0, beyond RuleVar(52) it keeps three quarters, and beyond
-            ' RuleVar(51) half. At or below RuleVar(51) it is unchanged.
+            ' RuleVar(53) the score is 0, beyond RuleVar(52) it keeps half, and beyond
+            ' RuleVar(51) three quarters. At or below RuleVar(51) it is unchanged.
             If game.Data.RuleVar(53) < SupplyMatrixPrognosisEasyRoads(ix, iy) Then
                 'impossible to draw supplies there so no score
                 TS = 0
             ElseIf game.Data.RuleVar(52) < SupplyMatrixPrognosisEasyRoads(ix, iy) Then
-                TS = TS * 0.75
-            ElseIf game.Data.RuleVar(51) < SupplyMatrixPrognosisEasyRoads(ix, iy) Then
                 TS = TS * 0.5
+            ElseIf game.Data.RuleVar(51) < SupplyMatrixPrognosisEasyRoads(ix, iy) Then
+                TS = TS * 0.75
             End If
         End If
         If MakeLog Then
@@ -521,10 +521,12 @@ Partial Public Class NewAIClass
                                             counter += 1
                                             AirMarkerList.Add(counter, 1, tAirMarkers.Data1(2), tAirMarkers.Data2(2), ix, iy, TS, True)
                                         End If
-                                        UnitFoundAirfield(Hex.X, Hex.Y) = UnitFoundAirfield(Hex.X, Hex.Y) + 1
+                                        For d = 0 To Math.Min(2, tAirMarkers.Counter)
+                                            UnitFoundAirfield(tAirMarkers.Data1(d), tAirMarkers.Data2(d)) = UnitFoundAirfield(tAirMarkers.Data1(d), tAirMarkers.Data2(d)) + 1
+                                        Next d
                                     Else
                                         'try to spread the airspace defence a little
-                                        If UnitFoundAirfield(tAirMarkers.Data1(2), tAirMarkers.Data2(2)) = 0 Then
+                                        If tAirMarkers.Counter > 1 AndAlso UnitFoundAirfield(tAirMarkers.Data1(2), tAirMarkers.Data2(2)) = 0 Then
                                             ' Unseen enemies add only one marker, at the
                                             ' third-ranked airfield, and only while that airfield
                                             ' has none yet.
@@ -625,7 +627,7 @@ Partial Public Class NewAIClass
                                 For i = 1 To 6
                                     Hex = game.HandyFunctionsObj.HexNeighbour(ix, iy, 0, i)
                                     If Hex.onmap Then
-                                        If game.Data.MapObj(0).HexObj(Hex.X, Hex.Y).VP > 0 And game.Data.UnitObj(HqUnit).AIAttackStyle = 1 Then
+                                        If game.Data.MapObj(0).HexObj(Hex.X, Hex.Y).VP > 0 AndAlso HqUnit > -1 AndAlso game.Data.UnitObj(HqUnit).AIAttackStyle = 1 Then
                                             IsAirfield = 0
                                             Exit For
                                         End If
@@ -676,7 +678,7 @@ Partial Public Class NewAIClass
                                     ' artillery copy under style 3.
                                     If Not (game.HandyFunctionsObj.IsHostileNotSelf2(game.Data.Turn, game.Data.MapObj(0).HexObj(ix, iy).Regime)) Then
                                         If MarkerHex(ix, iy) = 0 Then
-                                            If OpenField = 1 Or game.Data.UnitObj(HqUnit).AIAttackStyle = 1 Then
+                                            If OpenField = 1 OrElse (HqUnit > -1 AndAlso game.Data.UnitObj(HqUnit).AIAttackStyle = 1) Then
                                                 MarkerList.Add(counter, 3, ix, iy, -1, -1, TS, True)
                                                 MarkerHex(ix, iy) = MarkerHex(ix, iy) + 1
                                                 ArtMarkerList.Add(counter, 3, ix, iy, -1, -1, TS, True)
@@ -687,7 +689,7 @@ Partial Public Class NewAIClass
                                         If MarkerHexArt(ix, iy) = 0 Then
                                             MarkerList.Add(counter, 2, ix, iy, -1, -1, TS, True)
                                             MarkerHex(ix, iy) = MarkerHex(ix, iy) + 1
-                                            If game.Data.UnitObj(HqUnit).AIAttackStyle = 3 Then
+                                            If HqUnit > -1 AndAlso game.Data.UnitObj(HqUnit).AIAttackStyle = 3 Then
                                                 ArtMarkerList.Add(counter, 2, ix, iy, -1, -1, TS, True)
                                                 MarkerHexArt(ix, iy) = MarkerHexArt(ix, iy) + 1
                                             End If

@@ -48,7 +48,7 @@ Partial Public Class ProcessingClass
         'Are we building on top of something? 
         'In that case we remove the old location
         '---------------------------------------------
-        Dummy = game.Data.MapObj(game.EditObj.MapSelected).HexObj(x, y).Location
+        Dummy = game.Data.MapObj(map).HexObj(x, y).Location
         ' The old location is removed first, so the hex ends up pointing only at the new one.
         If Dummy > -1 Then
             game.Data.RemoveLoc(Dummy)
@@ -431,14 +431,14 @@ Partial Public Class ProcessingClass
         '---------------------------------------------
         'Check if there is a card attached
         '---------------------------------------------
-        If game.Data.MapObj(map).HexObj(x, y).CardUponConquest > -1 Then
-            game.EditObj.AreaX = x
-            game.EditObj.AreaY = y
+        If game.Data.MapObj(map).HexObj(NeighbourXY.x, NeighbourXY.y).CardUponConquest > -1 Then
+            game.EditObj.AreaX = NeighbourXY.x
+            game.EditObj.AreaY = NeighbourXY.y
             game.EditObj.AreaMap = map
             If game.Data.RegimeObj(game.Data.Turn).AI Then
-                PlayCard(game.Data.MapObj(map).HexObj(x, y).CardUponConquest)
+                PlayCard(game.Data.MapObj(map).HexObj(NeighbourXY.x, NeighbourXY.y).CardUponConquest)
             Else
-                game.EditObj.DoCardSlot = game.Data.MapObj(map).HexObj(x, y).CardUponConquest
+                game.EditObj.DoCardSlot = game.Data.MapObj(map).HexObj(NeighbourXY.x, NeighbourXY.y).CardUponConquest
             End If
         End If
         '---------------------------------------------

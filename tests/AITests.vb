@@ -91,6 +91,14 @@ Public Class AITests
         Assert.True(blue.X > 2)
         Assert.True(Troops(data, 1) < 3)
         Assert.Contains("ATTACK ON", File.ReadAllText(log))
+
+        ' A hex beyond RuleVar(52) of supply distance keeps half its target score, less than the
+        ' three quarters it keeps beyond RuleVar(51).
+        Dim ai As NewAIClass = game.NewAIObj
+        ai.SupplyMatrixPrognosisEasyRoads(6, 6) = CInt(data.RuleVar(51)) + 1
+        Dim nearer As Integer = ai.GetTScore2(6, 6)
+        ai.SupplyMatrixPrognosisEasyRoads(6, 6) = CInt(data.RuleVar(52)) + 1
+        Assert.InRange(ai.GetTScore2(6, 6), 1, nearer - 1)
     End Sub
 
     ''' <summary>

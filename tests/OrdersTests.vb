@@ -239,12 +239,16 @@ Public Class OrdersTests
         Assert.Equal(8, FirstSf(data, 0).EP)
 
         ' A road north (facing 0) to 2,1 costs 4 engineer points of road type RuleVar(32) and
-        ' the 10 AP of the move there; the regime pays RuleVar(823) from slot RuleVar(822).
+        ' the 10 AP of the move there; the regime pays RuleVar(823) from slot RuleVar(822). The
+        ' conquest card of 2,1, the hex entered, is queued for the player.
         data.RoadTypeObj(0).EPCost = 4
         data.RuleVar(822) = 2
         data.RuleVar(823) = 3
+        data.MapObj(0).HexObj(2, 1).CardUponConquest = 0
         r = game.ProcessingObj.BuildInfra(0, 2, 2, 0, 0)
         Assert.True(r.OK)
+        Assert.Equal(0, game.EditObj.DoCardSlot)
+        Assert.Equal(1, game.EditObj.AreaY)
         Assert.Equal(0, data.MapObj(0).HexObj(2, 2).RoadType(0))
         Assert.Equal(0, data.MapObj(0).HexObj(2, 1).RoadType(3))
         Assert.Equal(2, data.UnitObj(0).X)
@@ -286,6 +290,14 @@ Public Class OrdersTests
         Assert.False(data.MapObj(0).HexObj(2, 0).Bridge(3))
         Assert.False(data.MapObj(0).HexObj(2, 1).Bridge(0))
         Assert.Equal(0, FirstSf(data, 0).EP)
+
+        ' Building over the depot on map 0 while a second map is shown replaces it.
+        data.AddMap(data.MapObj(0).MapWidth, data.MapObj(0).MapHeight)
+        game.EditObj.MapSelected = 1
+        r = game.ProcessingObj.Build(-1, 2, 2, 0, 0)
+        Assert.True(r.OK)
+        Assert.Equal(0, data.LocCounter)
+        Assert.Equal(0, data.MapObj(0).HexObj(2, 2).Location)
     End Sub
 
     <Fact>
