@@ -1037,7 +1037,7 @@ Partial Public Class CustomBitmapClass
 
                         Else
                             If CanMove = True Or OverruleHis > -1 Then
-                                If game.Data.Turn = game.Data.UnitObj(nr).Regime And (game.Data.UnitObj(nr).DidMove Or game.Data.UnitObj(nr).DidAttack) Then
+                                If nr > -1 AndAlso (game.Data.Turn = game.Data.UnitObj(nr).Regime And (game.Data.UnitObj(nr).DidMove Or game.Data.UnitObj(nr).DidAttack)) Then
                                     DrawMod.DrawTextColouredBradatroCounter(g2, Trim(tmpstr), stdFont1, CInt(tx + OverrideText), CInt(ty + 22), Color.FromArgb(255, HisR, HisG, HisB), False)
                                 Else
                                     DrawMod.DrawTextColouredBradatroCounter(g2, Trim(tmpstr), stdFont1, CInt(tx + OverrideText), CInt(ty + 22), Color.FromArgb(255, HisR / 1.2, HisG / 1.2, HisB / 1.2), False)
@@ -1052,7 +1052,7 @@ Partial Public Class CustomBitmapClass
                             ' the number and its suffix stay joined below the HQ symbol.
                             OverrideText = OverrideText + (sz.Width - 4)
                             If CanMove = True Or OverruleHis > -1 Then
-                                If game.Data.Turn = game.Data.UnitObj(nr).Regime And (game.Data.UnitObj(nr).DidMove Or game.Data.UnitObj(nr).DidAttack) Then
+                                If nr > -1 AndAlso (game.Data.Turn = game.Data.UnitObj(nr).Regime And (game.Data.UnitObj(nr).DidMove Or game.Data.UnitObj(nr).DidAttack)) Then
                                     DrawMod.DrawTextColouredBradatroCounter(g2, Trim(tmpstr2), stdFont2, CInt(tx + OverrideText), CInt(ty + 22), Color.FromArgb(255, HisR, HisG, HisB), False)
                                 Else
                                     DrawMod.DrawTextColouredBradatroCounter(g2, Trim(tmpstr2), stdFont2, CInt(tx + OverrideText), CInt(ty + 22), Color.FromArgb(255, HisR / 1.2, HisG / 1.2, HisB / 1.2), False)

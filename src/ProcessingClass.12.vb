@@ -126,7 +126,7 @@ Partial Public Class ProcessingClass
         If game.Data.LocTypeObj(loctype).SetPeopleToSlotX > -1 Then
             ' The hex's area code in the type's chosen slot becomes the people. It is accepted
             ' only when it lies in 0..PeopleCounter; otherwise the people set above is kept.
-            Dummy = game.Data.MapObj(0).HexObj(x, y).AreaCode(game.Data.LocTypeObj(loctype).SetPeopleToSlotX)
+            Dummy = game.Data.MapObj(map).HexObj(x, y).AreaCode(game.Data.LocTypeObj(loctype).SetPeopleToSlotX)
             If Dummy > -1 And Dummy <= game.Data.PeopleCounter Then
                 game.Data.LocObj(game.Data.LocCounter).People = Dummy
             End If

@@ -291,13 +291,19 @@ Public Class OrdersTests
         Assert.False(data.MapObj(0).HexObj(2, 1).Bridge(0))
         Assert.Equal(0, FirstSf(data, 0).EP)
 
-        ' Building over the depot on map 0 while a second map is shown replaces it.
+        ' Building over the depot on map 0 while a second map is shown replaces it. A depot
+        ' built on the second map takes its people from the area code of that map's hex.
         data.AddMap(data.MapObj(0).MapWidth, data.MapObj(0).MapHeight)
         game.EditObj.MapSelected = 1
         r = game.ProcessingObj.Build(-1, 2, 2, 0, 0)
         Assert.True(r.OK)
         Assert.Equal(0, data.LocCounter)
         Assert.Equal(0, data.MapObj(0).HexObj(2, 2).Location)
+        data.AddPeople()
+        data.LocTypeObj(0).SetPeopleToSlotX = 1
+        data.MapObj(1).HexObj(2, 3).AreaCode(1) = 1
+        game.ProcessingObj.Build(-1, 2, 3, 1, 0)
+        Assert.Equal(1, data.LocObj(data.MapObj(1).HexObj(2, 3).Location).People)
     End Sub
 
     <Fact>

@@ -200,6 +200,13 @@ Public Class TurnLoopTests
         Dim data As DataClass = game.Data
         TestGame.AddTemplate(data, 0, 30)
         AddTurnEvent(data, 1, 1, 6, 0, 2, 2, 1)
+        ' Blue's HQ is the historical 7th, shown by its number under the symbol (rule 344).
+        data.RuleVar(344) = 1
+        data.AddHistoricalUnit()
+        data.HistoricalUnitObj(0).Type = 5
+        data.HistoricalUnitObj(0).CounterString = "7"
+        data.UnitObj(2).Historical = 0
+        game.EditObj.HideUnit = 2
         Dim form As Form1 = NewForm()
         Dim s As ScreenClass = EndBluesFirstTurn(game, form)
         Dim ed As EditClass = game.EditObj
