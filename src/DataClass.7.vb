@@ -492,6 +492,11 @@ Partial Public Class DataClass
 
         MasterfileReadPeople = info.GetBoolean("MasterfileReadPeople")
         Try
+            AutoSave = info.GetBoolean("AutoSave")
+        Catch
+            AutoSave = False
+        End Try
+        Try
             SystemGfx = info.GetString("SystemGfx")
         Catch
             SystemGfx = ""

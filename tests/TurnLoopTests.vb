@@ -305,6 +305,7 @@ Public Class TurnLoopTests
         Assert.Equal(1, saved.Round)
         Assert.Equal(1, saved.Turn)
         Assert.False(saved.InTurn)
+        Assert.True(saved.AutoSave)
         Assert.Equal(0, saved.RegimeObj(1).SProd(0, 1))
         game.Data = saved
         game.Data.LoadGraphics(Nothing)
