@@ -178,24 +178,27 @@ Public Class Form5
         End If
 
         ListBox3.Items.Clear()
-        ' One line per group, labelled with the group name for index i. The record found by FindNr
-        ' with i as its first key holds the five area steps in Data1..Data5, shown by area name.
+        ' One line per group that has a strategy, labelled with the group name for index i. The
+        ' record found by FindNr with i as its first key holds the five area steps in Data1..Data5,
+        ' shown by area name.
         For i = 0 To Game.NewAIObj.GroupCounter
             oldturn = Game.Data.Turn
             Game.Data.Turn = Game.EditObj.TempAIRegime
             EnemySignt = Game.NewAIObj.BestStrategy.FindNr(i, -1, -1, -1, -1, -1)
-            txt = Game.NewAIObj.GroupName(i) & ") STEP1 = " & Game.NewAIObj.GetAreaName(Game.NewAIObj.BestStrategy.Data1(EnemySignt), True)
-            txt = txt & ", STEP2 = " & Game.NewAIObj.GetAreaName(Game.NewAIObj.BestStrategy.Data2(EnemySignt), True)
-            txt = txt & ", STEP3 = " & Game.NewAIObj.GetAreaName(Game.NewAIObj.BestStrategy.Data3(EnemySignt), True)
-            txt = txt & ", STEP4 = " & Game.NewAIObj.GetAreaName(Game.NewAIObj.BestStrategy.Data4(EnemySignt), True)
-            txt = txt & ", STEP5 = " & Game.NewAIObj.GetAreaName(Game.NewAIObj.BestStrategy.Data5(EnemySignt), True)
+            If EnemySignt > -1 Then
+                txt = Game.NewAIObj.GroupName(i) & ") STEP1 = " & Game.NewAIObj.GetAreaName(Game.NewAIObj.BestStrategy.Data1(EnemySignt), True)
+                txt = txt & ", STEP2 = " & Game.NewAIObj.GetAreaName(Game.NewAIObj.BestStrategy.Data2(EnemySignt), True)
+                txt = txt & ", STEP3 = " & Game.NewAIObj.GetAreaName(Game.NewAIObj.BestStrategy.Data3(EnemySignt), True)
+                txt = txt & ", STEP4 = " & Game.NewAIObj.GetAreaName(Game.NewAIObj.BestStrategy.Data4(EnemySignt), True)
+                txt = txt & ", STEP5 = " & Game.NewAIObj.GetAreaName(Game.NewAIObj.BestStrategy.Data5(EnemySignt), True)
 
 
-            ' A second record, keyed by group index + 99000, holds the group's stance in Data1.
-            EnemySignt = Game.NewAIObj.BestStrategy.FindNr(i + 99000, -1, -1, -1, -1, -1)
-            txt = txt & ", STANCE = " & Str(Game.NewAIObj.BestStrategy.Data1(EnemySignt))
+                ' A second record, keyed by group index + 99000, holds the group's stance in Data1.
+                EnemySignt = Game.NewAIObj.BestStrategy.FindNr(i + 99000, -1, -1, -1, -1, -1)
+                txt = txt & ", STANCE = " & Str(Game.NewAIObj.BestStrategy.Data1(EnemySignt))
+                ListBox3.Items.Add(New ListItem(i, Game.NewAIObj.GroupName(i) & "...." & txt, ""))
+            End If
             Game.Data.Turn = oldturn
-            ListBox3.Items.Add(New ListItem(i, Game.NewAIObj.GroupName(i) & "...." & txt, ""))
         Next i
 
 
@@ -470,7 +473,7 @@ Public Class Form5
         End If
 
         ListBox3.Items.Clear()
-        ' Unlike the listing in Initialize, this rebuild skips groups whose FindNr lookup returns
+        ' As in the listing in Initialize, this rebuild skips groups whose FindNr lookup returns
         ' -1, so ListBox3 can become shorter than the group list.
         For i = 0 To Game.NewAIObj.GroupCounter
             oldturn = Game.Data.Turn

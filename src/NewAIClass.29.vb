@@ -707,7 +707,7 @@ Partial Public Class NewAIClass
     End Sub
     ''' <summary>
     ''' Adds markers for hexes the group's units can reach. For each category-1 unit, every unmarked
-    ''' hex whose MoveMatrix value is at least the unit's lowest AP becomes a kind-2 ground marker;
+    ''' hex whose MoveMatrix value is at most the unit's lowest AP becomes a kind-2 ground marker;
     ''' category-2 units do the same for artillery. MarkerHex and MarkerHexArt are seeded from the
     ''' current lists, so each hex counts once and the first unit to reach it claims it.
     ''' </summary>
@@ -746,7 +746,7 @@ Partial Public Class NewAIClass
                         For iy = 0 To game.Data.MapObj(0).MapHeight
                             ' The hex is claimed even when its score is 0 and no marker is added,
                             ' so later units skip it too.
-                            If MarkerHex(ix, iy) = 0 AndAlso MoveMatrix(i, ix, iy) >= shift Then
+                            If MarkerHex(ix, iy) = 0 AndAlso MoveMatrix(i, ix, iy) <= shift Then
                                 MarkerHex(ix, iy) = 1
 
                                 counter = counter + 1
@@ -774,7 +774,7 @@ Partial Public Class NewAIClass
                         For iy = 0 To game.Data.MapObj(0).MapHeight
                             ' Same claiming rule as for ground units, against the artillery grid,
                             ' so a hex can hold both a ground and an artillery marker.
-                            If MarkerHexArt(ix, iy) = 0 AndAlso MoveMatrix(i, ix, iy) >= shift Then
+                            If MarkerHexArt(ix, iy) = 0 AndAlso MoveMatrix(i, ix, iy) <= shift Then
                                 MarkerHexArt(ix, iy) = 1
 
                                 counter = counter + 1
