@@ -99,6 +99,16 @@ Public Class AITests
         Dim nearer As Integer = ai.GetTScore2(6, 6)
         ai.SupplyMatrixPrognosisEasyRoads(6, 6) = CInt(data.RuleVar(52)) + 1
         Assert.InRange(ai.GetTScore2(6, 6), 1, nearer - 1)
+
+        ' The extra markers (ids from 10000) that fine-tuning tries lie within the unit's 100 AP.
+        Dim extra As Integer = 0
+        For k As Integer = 0 To ai.MarkerList.Counter
+            If ai.MarkerList.Id(k) >= 10000 Then
+                extra += 1
+                Assert.InRange(ai.MoveMatrix(1, ai.MarkerList.Data1(k), ai.MarkerList.Data2(k)), 0, 100)
+            End If
+        Next
+        Assert.True(extra > 0)
     End Sub
 
     ''' <summary>
