@@ -624,8 +624,7 @@ Partial Public Class DataClass
 
     ''' <summary>
     ''' Clears refs to nr first, then shifts events down over nr, renumbering refs upward from
-    ''' nr + 1, and finally clears refs to the old last index. For events 0..3 removing 1: refs 1
-    ''' become -1, 2 become 1, 3 become 2, then refs to 3 become -1, of which none remain.
+    ''' nr + 1. For events 0..3 removing 1: refs 1 become -1, 2 become 1 and 3 become 2.
     ''' </summary>
     Sub RemoveEvent(ByVal nr As Integer)
         Dim counter As Integer
@@ -636,9 +635,6 @@ Partial Public Class DataClass
                 ChangeEventNr2(counter + 1, counter)
             Next counter
         End If
-        ' References to nr were cleared above, and those to EventCounter were renumbered, so none
-        ' still hold EventCounter here.
-        ChangeEventNr2(EventCounter, -1)
         EventCounter = EventCounter - 1
         If EventCounter <> -1 Then
             ReDim Preserve EventObj(EventCounter)
